@@ -1,0 +1,357 @@
+Imports System.Security.Cryptography
+Imports System.Web.HttpServerUtility
+Imports CalveTra
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+Imports System.Web
+Imports System.Windows.Forms
+Imports Xheo.Licensing
+
+Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebControl
+
+    Dim p_treeVoiceSeparatorForeground As String
+    Dim p_dynamic As Boolean
+    Dim p_treeStyle As UTMTStyle
+    Dim p_lineStyle As UTMTLineStyle
+    Dim p_hierarchySeparator As String
+    Dim p_uniqueKey As String
+    Dim p_subMarginTop As Integer
+    Dim p_subMarginLeft As Integer
+    Dim p_collapsedTrees As Boolean
+    Dim p_collapsabelTrees As Boolean
+    Dim p_treeVoiceSeparatorBackground As String
+    Dim p_isPopUp As Boolean
+    Dim p_autoSelect As Boolean
+    Dim p_WysiwygStyle As Boolean
+    Dim p_iconWidth As Integer
+    Dim p_bar As String
+    Dim p_MenuAtLevel As Boolean
+    Dim p_toolTip As String
+    Dim p_useMargins As Boolean
+
+    REM /// create line browse
+
+    Private Sub createLine(ByRef e As MELDENORNode, ByRef tString As String, ByRef tStringWysiwyg As String, _
+    ByRef iTabs As String, ByRef func_call_1 As String, ByRef func_call_2 As String, ByRef func_call_3 As String, ByRef dynamic_targets As String)
+
+        ' Builds the shared attribute fragments for one entry, then hands them to the line and
+        ' call builders. wasClosed and NeedAddClose are passed by reference from the line builders
+        ' into createSecondCall, so those calls must keep their order.
+        Dim wasClosed As Boolean
+        Dim NeedAddClose As Boolean
+        Dim altText As String
+        Dim queryText As String
+        Dim linkHref As String
+        Dim nameText As String
+        Dim targetText As String
+        Dim titleText As String
+
+        ' linkHref is assigned only for dynamic menus with a non-empty LinkAnchor. Otherwise it
+        ' reaches the builders unassigned.
+        If p_dynamic Then
+
+            nameText = " NAME=""" & p_uniqueKey & e.Key & """ "
+
+            If Len(e.LinkAnchor) <> 0 Then
+                If e.LinkAnchor = "utm_" & p_uniqueKey Then
+                    linkHref = "#utm_" & p_uniqueKey
+                Else
+                    ' These checks run in order and later ones overwrite earlier ones. For an
+                    ' entry with children, no URL and an ExtendURL, the anchor set first is
+                    ' cleared to "".
+                    If Len(e.URL) = 0 And e.Children > 0 And Not p_isPopUp Then
+                        linkHref = "#" & p_uniqueKey & e.LinkAnchor
+                    End If
+                    If Len(e.URL) > 0 And e.Children = 0 And Not p_isPopUp Then
+                        linkHref = ""
+                    End If
+                    If Len(e.ExtendURL) > 0 And e.Children > 0 And Len(e.URL) = 0 And Not p_isPopUp Then
+                        linkHref = ""
+                    End If
+
+                    ' Popup menus point parents at the "expcss" anchor when trees are collapsed.
+                    ' With p_MenuAtLevel, leaves get no href.
+                    If p_isPopUp Then
+                        If p_collapsedTrees Then
+                            If e.Children > 0 Then
+                                If Len(e.ExtendURL) <> 0 Then
+                                    If p_uniqueKey <> e.LinkAnchor Then
+                                        linkHref = "#" & p_uniqueKey & e.LinkAnchor & "expcss"
+                                    Else
+                                        linkHref = "#" & p_uniqueKey & e.LinkAnchor & "expcss"
+                                    End If
+                                Else
+                                    linkHref = "#" & p_uniqueKey & e.LinkAnchor & "expcss"
+                                End If
+                            ElseIf p_MenuAtLevel Then
+                                linkHref = ""
+                            ElseIf e.Key = e.LinkAnchor Then
+                                linkHref = "#" & p_uniqueKey & e.LinkAnchor
+                            Else
+                                linkHref = "#" & p_uniqueKey & e.LinkAnchor & "expcss"
+                            End If
+                        ElseIf Not p_MenuAtLevel Then
+                            linkHref = "#" & p_uniqueKey & e.LinkAnchor
+                        ElseIf e.Children > 0 Then
+                            linkHref = "#" & p_uniqueKey & e.LinkAnchor
+                        Else
+                            linkHref = ""
+                        End If
+                    End If
+                End If
+            End If
+
+        End If
+
+        ' With no hierarchy separator, this parameter starts the query string; otherwise it is
+        ' appended to one. For example, key "m1" and e.Key "5" give "?sm1=5" or "&sm1=5".
+        If Len(p_hierarchySeparator) = 0 Then
+            queryText = "?s" & p_uniqueKey & "=" & e.Key
+        Else
+            queryText = "&s" & p_uniqueKey & "=" & e.Key
+        End If
+
+        If Len(e.Target) = 0 Then
+            targetText = ""
+        Else
+            targetText = " TARGET=""" & e.Target & """ "
+        End If
+
+        If Len(p_toolTip) = 0 Then
+            altText = ""
+        Else
+            altText = " ALT=""" & p_toolTip & """ "
+        End If
+
+        If Len(p_toolTip) <> 0 Then
+            titleText = " TITLE=""" & p_toolTip & """ "
+        Else
+            titleText = ""
+        End If
+
+        If p_collapsedTrees Then
+
+            If p_useMargins Then
+                If e.Level = 0 Then
+                    ' The first argument is 0 for root entries and 1 for nested ones. For example,
+                    ' key "m1", level 0 and key "5" give m1KD(0,'0','5');. This script text is
+                    ' appended to titleText, so it travels with the title attribute.
+                    titleText = titleText & " onMouseOver=""" & p_uniqueKey & "KD(0,'" & CStr(e.Level) & "','" & e.Key & "');"" "
+                Else
+                    titleText = titleText & " onMouseOver=""" & p_uniqueKey & "KD(1,'" & CStr(e.Level) & "','" & e.Key & "');"" "
+                End If
+            End If
+
+            If p_treeStyle = UTMTStyle.Tree Then
+                ' The spacer is appended to tString before any line builder runs.
+                go_Line(e, tString, 0)
+                createTabbedLine(e, 0, 0, iTabs, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref, func_call_3, dynamic_targets)
+                createFirstCall(e, func_call_1, altText, dynamic_targets)
+                createSecondCall(e, func_call_2, NeedAddClose, wasClosed, titleText, targetText, altText, dynamic_targets)
+            End If
+
+        Else
+
+            If p_treeStyle = UTMTStyle.Tree Then
+                go_Line(e, tString, 0)
+                ' The wysiwyg line is built only for non-collapsed trees, and before the tabbed
+                ' line.
+                createWysiwygLine(e, 0, 0, tStringWysiwyg, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref)
+                createTabbedLine(e, 0, 0, iTabs, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref, func_call_3, dynamic_targets)
+                createFirstCall(e, func_call_1, altText, dynamic_targets)
+                createSecondCall(e, func_call_2, NeedAddClose, wasClosed, titleText, targetText, altText, dynamic_targets)
+            End If
+
+        End If
+
+    End Sub
+
+    Private Sub go_rootLine(ByRef e As MELDENORNode, ByRef tString As String)
+        go_Line(e, tString, 1)
+    End Sub
+#Region "browse"
+    ''' <summary>
+    ''' Appends one transparent spacer image to tString for entry e. A level of 1 marks a root line:
+    ''' the width is only the level indent, and the height is only p_subMarginLeft, with no e.Margin
+    ''' or e.Rows added. When neither width nor height is positive, nothing is appended.
+    ''' </summary>
+    Private Sub go_Line(ByRef e As MELDENORNode, ByRef tString As String, ByRef level As Integer)
+
+        Dim cellWidth As Integer
+        Dim cellHeight As Integer
+        Dim newWidth As Integer
+        Dim i As Integer
+        Dim imgAlign As String
+
+        ' Adds p_subMarginTop once per level, skipping the first level unless the line style is
+        ' Indented. For example, with Level 3 and p_subMarginTop 10, this gives 20, or 30 when
+        ' Indented. Level 0 gives 0.
+        For i = 1 To e.Level
+            If i = 1 Then
+                If p_lineStyle = UTMTLineStyle.Indented Then
+                    cellWidth = cellWidth + p_subMarginTop
+                End If
+            Else
+                cellWidth = cellWidth + p_subMarginTop
+            End If
+        Next
+
+        ' A bar ending in "#bt" or "#bm" takes p_treeVoiceSeparatorBackground in place of middle
+        ' alignment. This alignment is used only for entries whose text holds "~img".
+        If Right(p_bar, 3) <> "#bt" And Right(p_bar, 3) <> "#bm" Then
+            imgAlign = " ALIGN=""middle"""
+        Else
+            imgAlign = p_treeVoiceSeparatorBackground
+        End If
+
+        If level = 1 Then
+            newWidth = cellWidth
+            cellHeight = p_subMarginLeft
+        Else
+            newWidth = cellWidth + e.Margin
+            cellHeight = p_subMarginLeft + e.Rows
+        End If
+
+        ' A negative e.Margin can push the width below zero, so it is clamped here.
+        If newWidth < 0 Then
+            cellWidth = 0
+        Else
+            cellWidth = newWidth
+        End If
+
+        ' In collapsed trees with margins, these two steps replace the computed indent entirely.
+        ' The result is 0 for "#bt" and "#bm" bars, or the raw e.Margin otherwise.
+        If p_collapsedTrees And p_useMargins And (Right(p_bar, 3) = "#bm" Or Right(p_bar, 3) = "#bt") Then
+            cellWidth = 0
+        End If
+        If p_collapsedTrees And p_useMargins And Not (Right(p_bar, 3) = "#bm" Or Right(p_bar, 3) = "#bt") Then
+            cellWidth = e.Margin
+        End If
+
+        If cellHeight < 0 Then
+            cellHeight = 0
+        End If
+
+        If cellWidth > 0 Then
+            ' Entries without an image get p_iconWidth added so their text lines up with entries
+            ' that have an icon. autoSelect adds one more pixel. For example, width 20 with
+            ' p_iconWidth 16 and autoSelect gives 37.
+            If p_WysiwygStyle Then
+                If e.Image Is Nothing Then
+                    If p_autoSelect Then
+                        tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                            " WIDTH=""" & CStr(cellWidth + p_iconWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+                    Else
+                        tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                            " WIDTH=""" & CStr(cellWidth + p_iconWidth) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+                    End If
+                ElseIf InStr(e.Text, "~img") < 1 Then
+                    tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                        " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+                Else
+                    tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & imgAlign & _
+                        " WIDTH=""" & CStr(cellWidth) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+                End If
+            ElseIf InStr(e.Text, "~img") < 1 Then
+                tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                    " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+            Else
+                tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & imgAlign & _
+                    " WIDTH=""" & CStr(cellWidth) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+            End If
+        Else
+            If p_WysiwygStyle Then
+                If e.Image Is Nothing Then
+                    If p_autoSelect Then
+                        If cellHeight > 0 Then
+                            tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                                " WIDTH=""" & CStr(cellWidth + p_iconWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+                        Else
+                            tString = tString & ""
+                        End If
+                    Else
+                        If cellHeight > 0 Then
+                            tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                                " WIDTH=""" & CStr(cellWidth + p_iconWidth) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+                        Else
+                            tString = tString & ""
+                        End If
+                    End If
+                ElseIf InStr(e.Text, "~img") < 1 Then
+                    If cellHeight > 0 Then
+                        tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                            " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+                    Else
+                        tString = tString & ""
+                    End If
+                Else
+                    ' With no positive width, "~img" entries size the spacer by e.Rows alone
+                    ' rather than cellHeight, and are skipped when e.Rows is not positive.
+                    If e.Rows > 0 Then
+                        tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & imgAlign & _
+                            " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(e.Rows) & """ BORDER=""0"">"
+                    Else
+                        tString = tString & ""
+                    End If
+                End If
+            ElseIf InStr(e.Text, "~img") < 1 Then
+                If cellHeight > 0 Then
+                    tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                        " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+                Else
+                    tString = tString & ""
+                End If
+            Else
+                If e.Rows > 0 Then
+                    tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & imgAlign & _
+                        " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(e.Rows) & """ BORDER=""0"">"
+                Else
+                    tString = tString & ""
+                End If
+            End If
+        End If
+
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' Returns the spacer image for e's margin, or "n" when the width is not positive. Callers must
+    ''' test for "n" rather than for an empty string.
+    ''' </summary>
+    Private Function getCell(ByRef e As MELDENORNode) As String
+
+        Dim cellWidth As Integer
+        Dim cellHeight As Integer
+
+        cellWidth = e.Margin
+        If cellWidth < 0 Then
+            cellWidth = 0
+        End If
+        If p_collapsedTrees And p_useMargins Then
+            cellWidth = e.Margin
+        End If
+
+        ' For example, Rows 4 and p_subMarginLeft 2 give a height of 6. The height is clamped at
+        ' 0.
+        cellHeight = e.Rows + p_subMarginLeft
+        If cellHeight < 0 Then
+            cellHeight = 0
+        End If
+
+        If cellWidth > 0 Then
+            ' The extra pixel is added only when p_subMarginLeft is positive.
+            If p_subMarginLeft > 0 Then
+                Return "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                    " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+            Else
+                Return "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                    " WIDTH=""" & CStr(cellWidth) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
+            End If
+        End If
+
+        Return "n"
+
+    End Function
+
+End Class

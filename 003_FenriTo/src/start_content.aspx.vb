@@ -1,0 +1,26 @@
+Public Class start_content
+    Inherits System.Web.UI.Page
+
+    Public Res As New FenriTo.resource
+    Public rs As Resources.ResourceSet = Res.rs
+    Private license As System.ComponentModel.License = Nothing
+
+    Public Sub New()
+        license = System.ComponentModel.LicenseManager.Validate(GetType(start_content), Me)
+    End Sub
+
+    Public Overloads Sub Dispose()
+        MyBase.Dispose()
+        If Not license Is Nothing Then
+            license.Dispose()
+            license = Nothing
+        End If
+    End Sub
+
+    '------- Error Handler -------
+    Sub Page_Error(Source As Object, E As EventArgs)
+        Dim errmess As String
+        errmess = Replace(Server.GetLastError.ToString, vbNewLine, " ")
+        response.redirect("error.aspx?errmess=" & errmess)
+    End Sub
+End Class
