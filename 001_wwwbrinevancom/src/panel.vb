@@ -347,6 +347,7 @@ Public Class panel
         Me.HelpVersion.Visible = False
         Me.HelpMX.Visible = False
         Me.HelpVS.Visible = False
+        Me.VersionCheck.Visible = False
 
 
     End Sub

@@ -1,0 +1,90 @@
+Imports www.brinevan.com
+
+' The panel as its Main builds it: New panel(), shown so that its Load runs.
+Public Class PanelTests
+    Implements IDisposable
+
+    Private ReadOnly form As New panel()
+
+    Public Sub New()
+        form.Show()
+        Application.DoEvents()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not form.IsDisposed Then form.Close()
+    End Sub
+
+    Private Function Find(ByVal name As String) As Control
+        Return form.Controls.Find(name, True)(0)
+    End Function
+
+    Private Function Tree() As TreeView
+        Return CType(Find("TreeView1"), TreeView)
+    End Function
+
+    Private Shared ReadOnly Pages As String() = {"BasicGB", "InstallNew", "InstallUpdate", "FuncApp", "FuncRights", "FuncConfig", "HelpMX", "HelpVS", "HelpDB", "HelpVersion", "VersionCheck"}
+
+    Private Function Showing() As String()
+        Return Array.FindAll(Pages, Function(p) Find(p).Visible)
+    End Function
+
+    Private Function Node(ByVal text As String) As TreeNode
+        For Each parent As TreeNode In Tree().Nodes
+            If parent.Text = text Then Return parent
+            For Each child As TreeNode In parent.Nodes
+                If child.Text = text Then Return child
+            Next
+        Next
+        Return Nothing
+    End Function
+
+    Friend Shared Sub ClickOn(ByVal c As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub StartsOnTheOverviewWithComputerNameAndTreeExpanded()
+        Assert.Equal({"BasicGB"}, Showing())
+        Assert.Equal("Control Panel Übersicht", Find("BasicGB").Text)
+        Assert.Equal("NetBios: " & SystemInformation.ComputerName, Find("TextBox1").Text)
+        Assert.True(Node("Quick Hilfe").IsExpanded)
+    End Sub
+
+    <Theory>
+    <InlineData("Neu Installation", "InstallNew")>
+    <InlineData("Update Installation", "InstallUpdate")>
+    <InlineData("Applikation im IIS", "FuncApp")>
+    <InlineData("Rechte für ASPNET", "FuncRights")>
+    <InlineData("UTM/web.config", "FuncConfig")>
+    <InlineData("Dreamweaver MX", "HelpMX")>
+    <InlineData("Visual Studio .NET", "HelpVS")>
+    <InlineData("SQL Server Installieren", "HelpDB")>
+    <InlineData("Versionen", "HelpVersion")>
+    <InlineData("Version checken", "VersionCheck")>
+    Public Sub EachLeafShowsItsPageAlone(ByVal leaf As String, ByVal page As String)
+        Tree().SelectedNode = Node(leaf)
+        Assert.Equal({page}, Showing())
+        Tree().SelectedNode = Node("Quick Hilfe")
+        Assert.Equal({page}, Showing())
+    End Sub
+
+    <Fact>
+    Public Sub RefreshPictureCollapsesTreeAndReturnsToOverview()
+        Tree().SelectedNode = Node("Version checken")
+        ClickOn(Find("PictureBox8"))
+        Assert.Equal({"BasicGB"}, Showing())
+        Assert.False(Node("Quick Hilfe").IsExpanded)
+    End Sub
+
+    <Fact>
+    Public Sub CloseButtonClosesTheWindow()
+        CType(Find("Button1"), Button).PerformClick()
+        Assert.True(form.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub CheckVersReturnsTheFenriToAssemblyVersion()
+        Assert.Equal(GetType(FenriTo.CheckVers).Assembly.GetName().Version.ToString(), New FenriTo.CheckVers().Version())
+    End Sub
+End Class
