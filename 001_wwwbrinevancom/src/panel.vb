@@ -184,7 +184,7 @@ Public Class panel
                 Exit Sub
         End Select
         'Prüfe ob Dateiordner bin ist.
-        If Microsoft.VisualBasic.Right(FileName, 5) = "\bin\" Then
+        If Microsoft.VisualBasic.Right(Replace(FileName, "/", "\"), 5) = "\bin\" Then
             ' The earlier error message is hidden once a valid bin folder has been chosen.
             Me.Label4.Visible = False
             ' Einfügen aller DLLs
@@ -245,7 +245,7 @@ Public Class panel
                 Exit Sub
         End Select
         'Prüfe ob Dateiordner bin ist.
-        If Microsoft.VisualBasic.Right(FileName, 5) = "\bin\" Then
+        If Microsoft.VisualBasic.Right(Replace(FileName, "/", "\"), 5) = "\bin\" Then
             Me.Label4a.Visible = False
             ' Einfügen aller DLLs
             Dim Dateien As String()
@@ -302,7 +302,7 @@ Public Class panel
         Diagnostics.Process.Start("http://de.vendor.example/license.aspx?iid=license")
     End Sub
 
-    Private Sub Security_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Security_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox7.Click
         Dim fStream As System.IO.Stream
         Dim openFile As New OpenFileDialog
         Dim retString As String
@@ -358,7 +358,7 @@ Public Class panel
         Diagnostics.Process.Start("http://de.vendor.example/knowledgebase.aspx?TB=2")
     End Sub
 
-    Private Sub AForumToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub AForumToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox10.Click
         'Forum
         Diagnostics.Process.Start("http://de.vendor.example/instantforum/default.aspx?TB=3")
     End Sub
@@ -422,13 +422,13 @@ Public Class panel
 
     End Sub
 
-    Private Sub Panel3_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Panel3_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Button4.MouseMove
         Label5.Visible = True
         Button5.Visible = False
         Label5.Text = "Bitte warten Sie bis der Abgleich erfolgt ist!"
     End Sub
 
-    Private Sub PictureBox16_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PictureBox16_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         Dim Check As Boolean
         ' checkVersion runs only when Label5 already holds text, such as the wait message set by
         ' Panel3_MouseMove.
