@@ -28,6 +28,7 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
     Dim p_MenuAtLevel As Boolean
     Dim p_toolTip As String
     Dim p_useMargins As Boolean
+    Dim p_selectedKey As String
 
     REM /// create line browse
 
@@ -132,13 +133,13 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
         If p_collapsedTrees Then
 
             If p_useMargins Then
-                If e.Level = 0 Then
+                If e.ExtraLevels = 0 Then
                     ' The first argument is 0 for root entries and 1 for nested ones. For example,
                     ' key "m1", level 0 and key "5" give m1KD(0,'0','5');. This script text is
                     ' appended to titleText, so it travels with the title attribute.
-                    titleText = titleText & " onMouseOver=""" & p_uniqueKey & "KD(0,'" & CStr(e.Level) & "','" & e.Key & "');"" "
+                    titleText = titleText & " onMouseOver=""" & p_uniqueKey & "KD(0,'" & CStr(e.ExtraLevels) & "','" & e.Key & "');"" "
                 Else
-                    titleText = titleText & " onMouseOver=""" & p_uniqueKey & "KD(1,'" & CStr(e.Level) & "','" & e.Key & "');"" "
+                    titleText = titleText & " onMouseOver=""" & p_uniqueKey & "KD(1,'" & CStr(e.ExtraLevels) & "','" & e.Key & "');"" "
                 End If
             End If
 
@@ -186,7 +187,7 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
         ' Adds p_subMarginTop once per level, skipping the first level unless the line style is
         ' Indented. For example, with Level 3 and p_subMarginTop 10, this gives 20, or 30 when
         ' Indented. Level 0 gives 0.
-        For i = 1 To e.Level
+        For i = 1 To e.ExtraLevels
             If i = 1 Then
                 If p_lineStyle = UTMTLineStyle.Indented Then
                     cellWidth = cellWidth + p_subMarginTop
@@ -353,5 +354,42 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
         Return "n"
 
     End Function
+
+    ''' <summary>
+    ''' For a menu whose branches the server opens, starts e's line with the link that opens or closes
+    ''' e; MNode writes it for nodes with children only. NeedAddClose asks createTabbedLine to close it.
+    ''' </summary>
+    Private Sub createWysiwygLine(ByRef e As MELDENORNode, ByRef lLevel As Integer, ByRef lNr As Integer, ByRef tStringWysiwyg As String, ByRef wasClosed As Boolean, ByRef NeedAddClose As Boolean, _
+    ByRef titleText As String, ByRef targetText As String, ByRef altText As String, ByRef queryText As String, ByRef nameText As String, ByRef linkHref As String)
+        MNode(e, lLevel, p_lineStyle, tStringWysiwyg, wasClosed, False, nameText & titleText, "", "", queryText, "", linkHref)
+        NeedAddClose = Len(tStringWysiwyg) > 0
+    End Sub
+
+    ''' <summary>
+    ''' Writes e's images into iTabs, closing the link createWysiwygLine opened, and the tag that opens
+    ''' e's text into func_call_3. NeedAddClose and wasClosed then tell createSecondCall whether that
+    ''' text needs a closing A and a closing SPAN.
+    ''' </summary>
+    Private Sub createTabbedLine(ByRef e As MELDENORNode, ByRef lLevel As Integer, ByRef lNr As Integer, ByRef iTabs As String, ByRef wasClosed As Boolean, ByRef NeedAddClose As Boolean, _
+    ByRef titleText As String, ByRef targetText As String, ByRef altText As String, ByRef queryText As String, ByRef nameText As String, ByRef linkHref As String, ByRef func_call_3 As String, ByRef dynamic_targets As String)
+        Dim sOut As String = ""
+        BuildNodeImage(e, iTabs, altText, p_selectedKey)
+        If NeedAddClose Then iTabs = iTabs & "</A>"
+        RenderNode(e, e.ExtraLevels, p_lineStyle, func_call_3, NeedAddClose, wasClosed, targetText & titleText, "", sOut, queryText, nameText, linkHref, dynamic_targets, p_selectedKey)
+        NeedAddClose = InStr(func_call_3, "<A ") >= 1
+        wasClosed = InStr(func_call_3, "<SPAN") >= 1
+    End Sub
+
+    'writes e's text, with the pictures it names, into func_call_1
+    Private Sub createFirstCall(ByRef e As MELDENORNode, ByRef func_call_1 As String, ByRef altText As String, ByRef dynamic_targets As String)
+        RenderNodeImage(e, func_call_1, False, False, "", dynamic_targets, altText, p_selectedKey)
+    End Sub
+
+    'closes the tags createTabbedLine opened around e's text
+    Private Sub createSecondCall(ByRef e As MELDENORNode, ByRef func_call_2 As String, ByRef NeedAddClose As Boolean, ByRef wasClosed As Boolean, _
+    ByRef titleText As String, ByRef targetText As String, ByRef altText As String, ByRef dynamic_targets As String)
+        If NeedAddClose Then func_call_2 = func_call_2 & "</A>"
+        If wasClosed Then func_call_2 = func_call_2 & "</SPAN>"
+    End Sub
 
 End Class

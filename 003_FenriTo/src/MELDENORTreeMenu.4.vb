@@ -1,6 +1,12 @@
 Partial Public Class MELDENORTreeMenu
     Inherits System.Web.UI.WebControls.WebControl
 
+    ' Set by Page_Init from the control's settings and request, mQuery for each node.
+    Private mPage, mQuery, mControlName, mNetscapeCSS, mSelectedCSS As String
+    Private mUseQueryString, mMaintainState, mPictureDisabled, mUseImages As Boolean
+    Private mMenuStyle As MELDENORTreeMenu.UTMTStyle
+    Private mRequest As System.Web.HttpRequest
+
 #Region "Private Methods"
     ''' <summary>
     ''' Builds the opening tag for one node into sBuffer and returns it, with sBCss, bLast, bSetLast

@@ -617,4 +617,115 @@ Partial Public Class MELDENORTreeMenu
 
     End Sub
 
+    ''' <summary>
+    ''' Writes the menu, one table row per node whose parents are all open, after handing the
+    ''' settings to the fields the drawing routines read. The links carry the open branches: every key
+    ''' listed under MenuID is open with its parents, and the node named by s[MenuID] opens or closes
+    ''' as [MenuID]Exp says ("Exp" alone for the MenuID "Node"). A [MenuID]_cs value the links carry
+    ''' for KeepMenu is sent on to the content frame.
+    ''' </summary>
+    Private Sub Page_Init()
+        Dim e As MELDENORNode
+        Dim keys As String = ""
+
+        d = _Nodes
+        n = _MenuID
+        c49dc36b2f55ccf0 = _GlobalVariable
+        fb846e1be87a2485 = _AutoMatic
+        p_uniqueKey = _MenuID
+        tMenuKey = _MenuID
+        mControlName = _MenuID
+        USF = _MenuID
+        clientPrefix = _MenuID
+        gifpath = _WebImages
+        imagePath = _WebImages
+        p_treeVoiceSeparatorForeground = _WebImages
+        rgt = _TbAlign
+        defaultImageAlign = _TbAlign
+        p_treeVoiceSeparatorBackground = _TbAlign
+        p_bar = _EnBaseUrl
+        alignMarker = _EnBaseUrl
+        r = _Rq
+        mRequest = _Rq
+        currentRequest = _Rq
+        tBaseURL = _Rq.Path
+        mPage = _Rq.Path
+        bNewNav = _FrameSet
+        mUseQueryString = _FrameSet
+        bPostMenu = _KeepMenu
+        mMaintainState = _KeepMenu
+        bShowLinks = _PlusMinus
+        m_showExpander = _PlusMinus
+        OverImage = _ShowImages
+        mUseImages = _ShowImages
+        p_WysiwygStyle = _ShowImages
+        transparentRows = _ShowImages
+        RightToLeft = _RightEdge
+        mPictureDisabled = _RightEdge
+        fullScript = _RightEdge
+        m_imageWidth = _ImageWidth
+        p_iconWidth = _ImageWidth
+        m_imageHeight = _ImageHeight
+        imgHeight = _RowHeight
+        p_subMarginLeft = _RowHeight
+        p_subMarginTop = _TreeSpace
+        m_imageFirst = _CheckFirst
+        BeThere = _UpdateTree
+        p_useMargins = _Hilight
+        p_isPopUp = _WinOpen
+        p_dynamic = _Link
+        p_collapsedTrees = _DHTML
+        p_toolTip = ToolTip
+        mNetscapeCSS = _Browser
+        mSelectedCSS = _ActiveClass
+        mMenuStyle = _TreeMenuStyle
+        p_lineStyle = _LineStyle
+        ' createLine draws the lines of this tree style only
+        p_treeStyle = UTMTStyle.Tree
+
+        p_selectedKey = _Rq.QueryString("s" & _MenuID) & ""
+        For Each k As String In Split(_Rq.QueryString(_MenuID) & "", ",")
+            If k <> "" Then
+                e = d(k)
+                While e IsNot Nothing
+                    e.Expanded = True
+                    e = e.Parent
+                End While
+            End If
+        Next
+        Select Case _Rq.QueryString(IIf(_MenuID = "Node", "", _MenuID) & "Exp")
+            Case "Y"
+                d(p_selectedKey).Expanded = True
+            Case "N"
+                d(p_selectedKey).Expanded = False
+        End Select
+        For Each e In d
+            If e.Expanded And IsShown(e) Then keys = keys & e.Key & ","
+        Next
+
+        _w.Write("<TABLE WIDTH=""" & _TbWidth & """" & _TbHeight & _TbAlign & " BGCOLOR=""" & _TbColor & """ CELLSPACING=""" & _CellSpace & """ CELLPADDING=""" & _CellPad & """ BORDER=""0"" CLASS=""" & _CSSClass & """>")
+        For Each e In d
+            If IsShown(e) Then
+                Dim tString As String = "", tStringWysiwyg As String = "", iTabs As String = "", func_call_1 As String = "", func_call_2 As String = "", func_call_3 As String = "", dynamic_targets As String = ""
+                f1fd09386b5d213e = e
+                funWriteLink(keys, _Content, "")
+                mQuery = f34e9285bfa197b3
+                tQueryString = mQuery
+                p_hierarchySeparator = mQuery
+                createLine(e, tString, tStringWysiwyg, iTabs, func_call_1, func_call_2, func_call_3, dynamic_targets)
+                _w.Write("<TR><TD NOWRAP>" & tString & tStringWysiwyg & iTabs & func_call_3 & func_call_1 & func_call_2 & "</TD></TR>")
+            End If
+        Next
+        _w.Write("</TABLE>")
+        If Len(_Rq.QueryString(_MenuID & "_cs")) > 2 Then _w.Write(funOpenLink(_Content & IIf(_Trans, "#p2i", ""), _Rq.QueryString(_MenuID & "_cs"), _Rq.QueryString.ToString()))
+    End Sub
+
+    'a node is shown when all its parents are open, or when AllNodesVisible is set
+    Private Function IsShown(ByVal e As MELDENORNode) As Boolean
+        Do
+            e = e.Parent
+        Loop While e IsNot Nothing AndAlso (e.Expanded Or _AllNodesVisible)
+        Return e Is Nothing
+    End Function
+
 End Class

@@ -15,6 +15,11 @@ Imports Xheo.Licensing
 Partial Public Class MELDENORTreeMenu
 	Inherits System.Web.UI.WebControls.WebControl
 
+	' Set by Page_Init from the control's settings; m_nodeId, m_upTree and m_upTree1 by BuildNodeImage.
+	Private gifpath, rgt, USF, m_nodeId, m_upTree, m_upTree1 As String
+	Private m_imageWidth, m_imageHeight, imgHeight As Integer
+	Private m_showExpander, m_imageFirst, RightToLeft, OverImage, BeThere As Boolean
+
 #Region "BuildNodeImage"
 
 	''' <summary>

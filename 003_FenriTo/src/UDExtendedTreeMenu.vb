@@ -11,7 +11,6 @@ Partial Public Class MELDENORTreeMenu
     Private f34e9285bfa197b3 As String
     Private c49dc36b2f55ccf0 As String
     Private n As String
-    Private f16d877ad29a8cf1 As System.Web.SessionState.HttpSessionState
 
 #Region "for back compatibility"
     ''' <summary>
@@ -147,9 +146,9 @@ Partial Public Class MELDENORTreeMenu
         Else
             sbNavigate.Append("var correct_frame = 0 + (parent.nav ? 1 : 0); if (parent.location.href == self.location.href || !correct_frame){")
             If bln_P2IOpen Then
-                sbNavigate.Append("parent." & FrameNameVar & ".location.href('" & NewLocationVar & "?" & NewURL & "');")
+                sbNavigate.Append("parent." & FrameNameVar & ".location.href = '" & NewLocationVar & "?" & NewURL & "';")
             Else
-                sbNavigate.Append(FrameNameVar & ".location.href('" & NewLocationVar & "?" & NewURL & "');")
+                sbNavigate.Append(FrameNameVar & ".location.href = '" & NewLocationVar & "?" & NewURL & "';")
             End If
 
             sbNavigate.Append("}")
@@ -165,12 +164,12 @@ Partial Public Class MELDENORTreeMenu
     ''' </summary>
     Private Function funSetNav(ByVal newP As Object, ByVal strName As String, ByVal strPath As String, ByVal strDefault As String) As String
         If strName <> "" Then
-            Me.f16d877ad29a8cf1(newP.ToString & "udn5787b") = strName
+            Me._Ses1(newP.ToString & "udn5787b") = strName
         End If
 
-        If Me.f16d877ad29a8cf1(newP.ToString & "udn5787b") IsNot Nothing Then
+        If Me._Ses1(newP.ToString & "udn5787b") IsNot Nothing Then
             Try
-                funSetNav = strPath & Me.f16d877ad29a8cf1(newP.ToString & "udn5787b").ToString() & ".ascx"
+                funSetNav = strPath & Me._Ses1(newP.ToString & "udn5787b").ToString() & ".ascx"
             Catch ex As Exception
                 funSetNav = strPath & strDefault
             End Try
@@ -228,11 +227,17 @@ Partial Public Class MELDENORTreeMenu
 
     Public Enum UTMTStyle As Integer
         utmtsCascading1 = 1
+        Standard = 0
+        Tree = 2
+        Explorer = 3
     End Enum
 
     Public Enum UTMTLineStyle As Integer
         utmtlNone = 0
         utmtlStyle1 = 1
+        None = utmtlNone
+        Normal = 2
+        Indented = 3
     End Enum
 
 End Class
@@ -530,6 +535,12 @@ Public Class MELDENORNode
 
     Dim intLevelIndex As Int32
     Dim intMouseOVerChg As Integer
+
+    ' Margin widens the node's indent and Rows heightens its line, in pixels; the designer keeps
+    ' them in m_ts and m_rh. MarkCurrent marks the node of the current page.
+    Public Margin As Integer
+    Public Rows As Integer
+    Public MarkCurrent As Boolean
 
     Friend Property LevelIndex() As Integer
         Get
