@@ -88,3 +88,60 @@ Public Class PanelTests
         Assert.Equal(GetType(FenriTo.CheckVers).Assembly.GetName().Version.ToString(), New FenriTo.CheckVers().Version())
     End Sub
 End Class
+
+' The install pages: their save dialog keeps the marker name, and the user chooses a folder.
+Public Class PanelInstallTests
+    Implements IDisposable
+
+    Private ReadOnly start As String = IO.Directory.GetCurrentDirectory()
+    Private ReadOnly root As String = IO.Path.Combine(IO.Path.GetTempPath(), "panel-install-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly form As panel
+
+    Public Sub New()
+        IO.Directory.CreateDirectory(root & "/setup")
+        IO.Directory.CreateDirectory(root & "/site/bin")
+        IO.File.WriteAllText(root & "/setup/Menu.dll", "new")
+        IO.File.WriteAllText(root & "/setup/Menu.LIC", "lic")
+        IO.File.WriteAllText(root & "/setup/readme.txt", "txt")
+        IO.File.WriteAllText(root & "/site/bin/Menu.dll", "old")
+        IO.Directory.SetCurrentDirectory(root & "/setup")
+        form = New panel()
+        form.Show()
+        Application.DoEvents()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.Close()
+        IO.Directory.SetCurrentDirectory(start)
+        IO.Directory.Delete(root, True)
+    End Sub
+
+    ' What the page's save dialog hands on: the chosen folder and the name in its name box, '/'-separated on Mono.
+    Private Sub Choose(ByVal paste As String, ByVal folder As String, ByVal name As String)
+        form.Controls.Find(If(paste = "PasteDll", "InstallNew", "InstallUpdate"), True)(0).Visible = True
+        GetType(panel).GetMethod(paste, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form, New Object() {root & folder & "/" & name})
+    End Sub
+
+    <Theory>
+    <InlineData("PasteDll", "Label4")>
+    <InlineData("PasteDll2", "Label4a")>
+    Public Sub CopiesDllsAndLicencesIntoTheChosenBinFolder(ByVal paste As String, ByVal label As String)
+        Choose(paste, "/site/bin", "All Menu dll's & lic's")
+        Assert.Equal("new", IO.File.ReadAllText(root & "/site/bin/Menu.dll"))
+        Assert.Equal("lic", IO.File.ReadAllText(root & "/site/bin/Menu.LIC"))
+        Assert.False(IO.File.Exists(root & "/site/bin/readme.txt"))
+        Assert.False(form.Controls.Find(label, True)(0).Visible)
+    End Sub
+
+    <Theory>
+    <InlineData("PasteDll", "Label4", "/site", "All Menu dll's & lic's", "Sie können nur in den \bin Ordner kopieren")>
+    <InlineData("PasteDll", "Label4", "/site/bin", "Menu.dll", "Error: Sie haben eine Datei gewählt, wiederholen Sie den Vorgang")>
+    <InlineData("PasteDll2", "Label4a", "/site", "All Menu dll's & lic's", "Sie können nur in den \bin Ordner kopieren")>
+    <InlineData("PasteDll2", "Label4a", "/site/bin", "Menu.dll", "Error: Sie haben eine Datei gewählt, wiederholen Sie den Vorgang")>
+    Public Sub RefusesAnotherFolderOrAFileName(ByVal paste As String, ByVal label As String, ByVal folder As String, ByVal name As String, ByVal message As String)
+        Choose(paste, folder, name)
+        Assert.Equal("old", IO.File.ReadAllText(root & "/site/bin/Menu.dll"))
+        Assert.True(form.Controls.Find(label, True)(0).Visible)
+        Assert.Equal(message, form.Controls.Find(label, True)(0).Text)
+    End Sub
+End Class
