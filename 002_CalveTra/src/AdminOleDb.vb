@@ -163,7 +163,7 @@ Public Class AdminOleDb
             Else
                 With utmNode
                     .Relative = ltr.Item("m_parent")
-                    .Relationship = MELDENORTreeMenu.UTMTRelationship.IsSubMenuOf
+                    .Relationship = MELDENORTreeMenu.UTMTRelationship.Child
                     .Key = ltr.Item("m_child")
                 End With
             End If
@@ -247,15 +247,15 @@ Public Class AdminOleDb
 
             ' A null m_ts or m_rh becomes 0.
             If (IsDBNull(ltr.Item("m_ts")) = True) Then
-                utmNode.Timestamp = 0
+                utmNode.TextSize = 0
             Else
-                utmNode.Timestamp = ltr.Item("m_ts")
+                utmNode.TextSize = ltr.Item("m_ts")
             End If
             Select Case IsDBNull(ltr.Item("m_rh"))
                 Case False
-                    utmNode.RelationshipHash = ltr.Item("m_rh")
+                    utmNode.RowHeight = ltr.Item("m_rh")
                 Case True
-                    utmNode.RelationshipHash = 0
+                    utmNode.RowHeight = 0
             End Select
 
             utmNode.AltBgColor = CellBGColor

@@ -161,7 +161,7 @@ Inherits System.Web.UI.Page
             Else
                 'SET PARENT NODE REL
                 myNode.Relative = dara.Item("m_parent")
-                myNode.Relationship = CalveTra.MELDENORTreeMenu.UTMTRelationship.rel_parent
+                myNode.Relationship = CalveTra.MELDENORTreeMenu.UTMTRelationship.Child
                 myNode.Key = dara.Item("m_child") 'This is the CHILD NODE REL
             End If
 

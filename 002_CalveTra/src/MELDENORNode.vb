@@ -36,6 +36,14 @@ Imports System.ComponentModel
     Private m_intIndex As Integer
     Private m_intChildOrder, m_intOriginalChildOrder As Integer
     Private m_strMember As String
+    ' Selected to NodeHeight are set by the menu as it draws the node; TextSize and RowHeight hold m_ts and m_rh.
+    Public Property Selected As Boolean
+    Public Property ImageWidth As Integer
+    Public Property ImageHeight As Integer
+    Public Property NodeLevel As Integer
+    Public Property NodeHeight As Integer
+    Public Property TextSize As Integer
+    Public Property RowHeight As Integer
 
     Public Sub New()
         MyBase.New()

@@ -134,10 +134,10 @@ Partial Public Class MELDENORTreeMenu
             ' The first argument is 0 for root-level nodes and 1 for deeper ones, so the script
             ' can tell top-level items apart.
             If m_HighlightOn Then
-                If eNode.Level = 0 Then
-                    sTitle = sTitle & " onMouseOver=""" & m_MELDENORTreeMenuCallLetter & "KD(0,'" & eNode.Level & "','" & eNode.Key & "');"" "
+                If eNode.NodeDepth = 0 Then
+                    sTitle = sTitle & " onMouseOver=""" & m_MELDENORTreeMenuCallLetter & "KD(0,'" & eNode.NodeDepth & "','" & eNode.Key & "');"" "
                 Else
-                    sTitle = sTitle & " onMouseOver=""" & m_MELDENORTreeMenuCallLetter & "KD(1,'" & eNode.Level & "','" & eNode.Key & "');"" "
+                    sTitle = sTitle & " onMouseOver=""" & m_MELDENORTreeMenuCallLetter & "KD(1,'" & eNode.NodeDepth & "','" & eNode.Key & "');"" "
                 End If
             End If
             ' bExpanded and bSelected start False and are passed by reference to the fill
@@ -189,7 +189,7 @@ Partial Public Class MELDENORTreeMenu
         ' Level 1 adds padding only for the period line style, and each deeper level always adds
         ' m_iHorzPadding. Example: Level 3 with padding 10 gives 20, or 30 with period lines.
         ' Level 0 gives 0.
-        For iLevel = 1 To eNode.Level
+        For iLevel = 1 To eNode.NodeDepth
             If iLevel = 1 Then
                 If m_lTreeLineStyle = UTMTLineStyle.gcST_PERIOD Then
                     iWidth = iWidth + m_iHorzPadding

@@ -9,9 +9,9 @@ Partial Public Class MELDENORTreeMenu
     Private optionFlag2 As Boolean
     Private imageAlign As String
     Private transparentImages As Boolean
-    Private imageId As String
-    Private linkAttributes As String
-    Private imageAttributes As String
+    Private nodeId As String
+    Private upTreeAttr As String
+    Private upTreeAttr1 As String
     Private layoutStyle As String
     Private alternateLink As Boolean
     Private currentRequest As System.Web.HttpRequest
@@ -97,14 +97,14 @@ Partial Public Class MELDENORTreeMenu
         ' This clears the fields themselves, so the empty attributes stay in place for later
         ' calls too.
         If useKeyedImages Then
-            linkAttributes = ""
-            imageAttributes = ""
+            upTreeAttr = ""
+            upTreeAttr1 = ""
         End If
-        imageId = node.Key
+        nodeId = node.Key
         nodeKey = node.Key
         ' The IMG ID carries clientPrefix plus a trailing "i". The mouse-over hooks get only
         ' nodeKey plus "i", with the prefix applied to the function name instead.
-        imageId = clientPrefix & imageId
+        nodeId = clientPrefix & nodeId
 
         ' linkOpened goes back to the caller through ByRef. When renderLink is False it keeps
         ' the value the caller passed in.
@@ -139,38 +139,38 @@ Partial Public Class MELDENORTreeMenu
             ' ones are tagged key="ex".
             If node.Expanded Then
                 If Len(node.ExpandedImage) = 0 Then
-                    html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & imageAttributes & ">"
+                    html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & upTreeAttr1 & ">"
                 ElseIf Not useKeyedImages Then
-                    html = html & "<IMG SRC=""" & imagesPath & node.ExpandedImage & """ name=""eximage"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & imageAttributes & ">"
+                    html = html & "<IMG SRC=""" & imagesPath & node.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & upTreeAttr1 & ">"
                 ElseIf Len(node.OverImage) = 0 Then
-                    html = html & "<IMG SRC=""" & imagesPath & node.ExpandedImage & """ name=""eximage"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & imageAttributes & ">"
+                    html = html & "<IMG SRC=""" & imagesPath & node.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & upTreeAttr1 & ">"
                 Else
-                    html = html & "<IMG SRC=""" & imagesPath & node.ExpandedImage & """ name=""eximage"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "OV('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "OT('" & nodeKey & "i','" & node.Image & "','" & node.ExpandedImage & "')"" " & imageAttributes & " key=""true"">"
+                    html = html & "<IMG SRC=""" & imagesPath & node.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "OV('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "OT('" & nodeKey & "i','" & node.Image & "','" & node.ExpandedImage & "')"" " & upTreeAttr1 & " key=""true"">"
                 End If
             ElseIf selectedKey.ToString() = node.Key Then
                 ' A selected node with no children always shows ExpandedImage and omits
-                ' imageAttributes. If ExpandedImage is empty, SRC is just imagesPath.
+                ' upTreeAttr1. If ExpandedImage is empty, SRC is just imagesPath.
                 If node.Children <= 0 Then
-                    html = html & "<IMG SRC=""" & imagesPath & node.ExpandedImage & """ name=""eximage"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" >"
+                    html = html & "<IMG SRC=""" & imagesPath & node.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" >"
                 ElseIf Len(node.ExpandedImage) = 0 Then
-                    html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & imageAttributes & ">"
+                    html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & upTreeAttr1 & ">"
                 ElseIf Len(node.OverImage) = 0 Then
-                    html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & imageAttributes & ">"
+                    html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & upTreeAttr1 & ">"
                 ElseIf Not useKeyedImages Then
                     ' Without keyed images, rollover uses the two-argument US/UR hooks. The
                     ' keyed variant uses OV/OT and also passes ExpandedImage.
-                    html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "US('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "UR('" & nodeKey & "i','" & node.Image & "')"" " & imageAttributes & ">"
+                    html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "US('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "UR('" & nodeKey & "i','" & node.Image & "')"" " & upTreeAttr1 & ">"
                 Else
-                    html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "OV('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "OT('" & nodeKey & "i','" & node.Image & "','" & node.ExpandedImage & "')"" " & imageAttributes & " key=""ex"">"
+                    html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "OV('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "OT('" & nodeKey & "i','" & node.Image & "','" & node.ExpandedImage & "')"" " & upTreeAttr1 & " key=""ex"">"
                 End If
             ElseIf Len(node.ExpandedImage) = 0 Then
-                html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & imageAttributes & ">"
+                html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & upTreeAttr1 & ">"
             ElseIf Len(node.OverImage) = 0 Then
-                html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & imageAttributes & ">"
+                html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" " & upTreeAttr1 & ">"
             ElseIf Not useKeyedImages Then
-                html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "US('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "UR('" & nodeKey & "i','" & node.Image & "')"" " & imageAttributes & ">"
+                html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "US('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "UR('" & nodeKey & "i','" & node.Image & "')"" " & upTreeAttr1 & ">"
             Else
-                html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "OV('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "OT('" & nodeKey & "i','" & node.Image & "','" & node.ExpandedImage & "')"" " & imageAttributes & " key=""ex"">"
+                html = html & "<IMG SRC=""" & imagesPath & node.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "OV('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "OT('" & nodeKey & "i','" & node.Image & "','" & node.ExpandedImage & "')"" " & upTreeAttr1 & " key=""ex"">"
             End If
         Else
             ' The font wrapper is applied only when ud_check is set and the browser is

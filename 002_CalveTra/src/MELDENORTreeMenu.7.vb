@@ -228,9 +228,14 @@ Partial Public Class MELDENORTreeMenu
     Public Enum UTMTLineStyle
         TreeLines = 0
         RootLines = 1
+        None = 2
+        gcST_PERIOD = 3
     End Enum
     Public Enum UTMTStyle
         PictureText = 1
+        NodeMenu = 2
+        gcST_CUSTOM = 3
+        Selected = 4
     End Enum
     Public Enum UTMTRelationship
         Child = 4

@@ -126,6 +126,7 @@ Partial Public Class MELDENORTreeMenu
         ' LicenseManager.Validate throws a LicenseException when no valid licence is granted, so
         ' construction fails rather than producing an unlicensed control.
         _licence = LicenseManager.Validate(GetType(MELDENORTreeMenu), Me)
+        m_sesCurrent = _mySession
     End Sub
 
 #Region " Properties "
@@ -619,6 +620,7 @@ Partial Public Class MELDENORTreeMenu
         End If
 
         GetLicenseInfo()
+        DrawMenu()
     End Sub
 
 #End Region
