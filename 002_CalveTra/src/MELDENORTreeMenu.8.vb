@@ -36,6 +36,7 @@ Partial Public Class MELDENORTreeMenu
         lineStyle = _TMLStyle
         m_iHorzPadding = _TreeSpace
         m_iVertPadding = _CellPadding
+        m_iIconGap = _ImageWidth
         o = _CellPadding
         m_strImageAlign = _Align
         y = _Align

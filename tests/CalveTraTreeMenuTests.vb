@@ -1,0 +1,113 @@
+Imports System.Web
+Imports System.Web.UI
+Imports CalveTra
+
+Public Class CalveTraTreeMenuTests
+
+    ' The page of a request; it holds the control under test and writes to the response.
+    Private Class HostPage
+        Inherits Page
+        Public Held As Control
+        Protected Overrides Sub OnInit(ByVal e As EventArgs)
+            Controls.Add(Held)
+            If TypeOf Held Is UserControl Then CType(Held, UserControl).InitializeAsUserControl(Me)
+            MyBase.OnInit(e)
+        End Sub
+    End Class
+
+    ' The example user control with the menu its markup holds in menus_sql/samplemenu.ascx.
+    Private Class SampleMenu
+        Inherits SqlMenu
+        Sub New()
+            Menu = New MELDENORTreeMenu With {.MenuID = "samplemenu"}
+            Controls.Add(Menu)
+        End Sub
+    End Class
+
+    ' A request for page.aspx with the given query, under a test licence. Mono's pages need an application path.
+    Private Shared Sub Begin(ByVal query As String, Optional ByVal trial As Boolean = False)
+        AppDomain.CurrentDomain.SetData(".appPath", IO.Path.GetTempPath())
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/page.aspx", query), New HttpResponse(New IO.StringWriter()))
+        Xheo.Licensing.ExtendedLicenseProvider.InstallTestLicense(New Xheo.Licensing.ExtendedLicense With {.SerialNumber = "T-1", .IsTrial = trial})
+    End Sub
+
+    ' Runs a page holding the control that make gives once the request has begun; returns what it wrote.
+    Private Shared Function Serve(ByVal query As String, ByVal make As Func(Of Control), Optional ByVal trial As Boolean = False) As String
+        Begin(query, trial)
+        Dim page As New HostPage With {.Held = make()}
+        page.ProcessRequest(HttpContext.Current)
+        Return HttpContext.Current.Response.Output.ToString()
+    End Function
+
+    ' A parent "Alpha" holding "Child", and a second root "Beta".
+    Private Shared Function CodeMenu() As Control
+        Dim menu As New MELDENORTreeMenu With {.MenuID = "m", .PlusMinus = True}
+        menu.Node = New MELDENORNode With {.Key = "a", .Text = "Alpha"}
+        menu.Node = New MELDENORNode With {.Key = "a_1", .Text = "Child", .URL = "/c.aspx", .Relative = "a", .Relationship = MELDENORTreeMenu.UTMTRelationship.Child}
+        menu.Node = New MELDENORNode With {.Key = "b", .Text = "Beta"}
+        Return menu
+    End Function
+
+    Private Shared Function QueryOfLink(ByVal html As String, ByVal id As String) As String
+        Return Text.RegularExpressions.Regex.Match(html, "ID=""" & id & """ HREF=""/page.aspx\?([^""]*)""").Groups(1).Value
+    End Function
+
+    <Fact>
+    Public Sub MenuGivenNodesByCodeRendersItsRoots()
+        Dim html As String = Serve("", AddressOf CodeMenu)
+        Assert.Contains(">Alpha</A>", html)
+        Assert.Contains(">Beta</TD>", html)
+        Assert.DoesNotContain("Child", html)
+        Assert.DoesNotContain("trial", html)
+    End Sub
+
+    <Fact>
+    Public Sub ParentLinkOpensItsChildrenAndClosesThemAgain()
+        Dim opened As String = Serve(QueryOfLink(Serve("", AddressOf CodeMenu), "ma"), AddressOf CodeMenu)
+        Assert.Contains("<A HREF=""/c.aspx""", opened)
+        Assert.Contains(">Child</A>", opened)
+        Dim closed As String = Serve(QueryOfLink(opened, "ma"), AddressOf CodeMenu)
+        Assert.DoesNotContain("Child", closed)
+        Assert.Contains(">Alpha</A>", closed)
+    End Sub
+
+    <Fact>
+    Public Sub TrialLicenceShowsItsNoticeAboveTheMenu()
+        Dim html As String = Serve("", AddressOf CodeMenu, True)
+        Assert.StartsWith("This is a unregistered trial version", html)
+        Assert.Contains(">Alpha</A>", html)
+    End Sub
+
+    ' Needs the SQL Server stand-in on 127.0.0.1,14330 with the sample menu.
+    <Fact>
+    Public Sub ExampleShowsTheSampleMenuFromTheDatabase()
+        Dim conn As String = "Data Source=127.0.0.1,14330;Initial Catalog=menus;User ID=sa;Password=standin"
+        Begin("")
+        System.Configuration.ConfigurationSettings.AppSettings("SqlConn") = conn
+        System.Configuration.ConfigurationSettings.AppSettings("Remote-SqlConn") = conn
+        Dim roots As Data.SqlClient.SqlDataReader = New AdminSql().GetData(conn, "SELECT m_text FROM samplemenu WHERE m_parent = '0'")
+        Assert.True(roots.Read())
+        Dim first As String = roots("m_text")
+        roots.Close()
+        Assert.Contains(first, Serve("", Function() New SampleMenu()))
+    End Sub
+
+    <Fact>
+    Public Sub ResServerAnswersTheScriptWithTheMenusName()
+        Begin("men_name=samplemenu&m_script=CalveTra.menu.js")
+        Call New ResServer().ProcessRequest(HttpContext.Current)
+        Dim js As String = HttpContext.Current.Response.Output.ToString()
+        Assert.Contains("function samplemenuUS(id, over)", js)
+        Assert.DoesNotContain("#MENU#", js)
+    End Sub
+
+    <Fact>
+    Public Sub ResServerRefusesAnUnknownScript()
+        Begin("men_name=samplemenu&m_script=nothing.js")
+        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Sub() Call New ResServer().ProcessRequest(HttpContext.Current))
+        Assert.IsType(Of ArgumentException)(ex.GetBaseException())
+        Assert.Contains("does not contain a resource called 'nothing.js'", ex.GetBaseException().Message)
+    End Sub
+
+End Class
