@@ -27,7 +27,7 @@ Public Class err
     '------- Error Handler -------
     Sub Page_Error(Source As Object, E As EventArgs)
         Dim errmess As String
-        errmess = Replace(Server.GetLastError.ToString, vbNewLine, " ")
+        errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
         response.redirect("error.aspx?errmess=" & errmess)
     End Sub
 End Class

@@ -27,7 +27,7 @@ Public Class index
   End Sub
     Overridable Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim mystr As String
-        mystr = Replace(Server.GetLastError.ToString, vbCrLf, " ")
+        mystr = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & mystr)
     End Sub
     Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)

@@ -34,7 +34,7 @@ Public Class redirect
     End Sub
     Overridable Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim mystr As String
-        mystr = Replace(Server.GetLastError.ToString, vbCrLf, " ")
+        mystr = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & mystr)
     End Sub
 End Class

@@ -39,7 +39,7 @@ Public Class start_menu
     End Sub
     Overridable Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim mystr As String
-        mystr = Replace(Server.GetLastError.ToString, vbCrLf, " ")
+        mystr = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & mystr)
     End Sub
     Sub Login_Click(ByVal Src As Object, ByVal E As EventArgs)

@@ -1,0 +1,7 @@
+<%@ Page Inherits="FenriTo.redirect" %>
+<html>
+<head><title>Colour</title></head>
+<body>
+<img src="<%= picker %>" alt="Colour picker">
+</body>
+</html>

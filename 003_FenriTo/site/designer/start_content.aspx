@@ -1,0 +1,8 @@
+<%@ Page Inherits="FenriTo.start_content" %>
+<html>
+<head><title>Menu Designer</title></head>
+<body>
+<h3>Menu Designer</h3>
+<p>Log in on the left, then open a menu or make a new one.</p>
+</body>
+</html>
