@@ -11,6 +11,7 @@ Public Class DesignerHost
     Private unlicensedRunning As Boolean
 
     Public Sub New()
+        SqlStandIn.Start()
         Start(Port.ToString(), IO.Path.Combine(Root, "tests/TestLicence/bin/Debug/net48/TestLicence.dll"))
     End Sub
 
