@@ -83,6 +83,29 @@ Public Class PanelTests
         Assert.True(form.IsDisposed)
     End Sub
 
+    <Theory>
+    <InlineData("Neu Installation", "Button2", "UTM.exe")>
+    <InlineData("Update Installation", "Button6", "UTM_Update.exe")>
+    Public Sub InstallerButtonsStartTheirProgram(ByVal leaf As String, ByVal button As String, ByVal program As String)
+        Dim start As String = IO.Directory.GetCurrentDirectory()
+        ' Shell finds the installer in the panel's folder, where the panel is started.
+        IO.Directory.SetCurrentDirectory(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../001_wwwbrinevancom/src/bin/Debug/net48"))
+        Try
+            Tree().SelectedNode = Node(leaf)
+            CType(Find(button), Button).PerformClick()
+        Finally
+            IO.Directory.SetCurrentDirectory(start)
+        End Try
+        Dim started As Diagnostics.Process = Nothing
+        For i As Integer = 1 To 50
+            started = Array.Find(Diagnostics.Process.GetProcesses(), Function(p) IO.File.Exists("/proc/" & p.Id & "/cmdline") AndAlso IO.File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains(program))
+            If started IsNot Nothing Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.NotNull(started)
+        started.Kill()
+    End Sub
+
     <Fact>
     Public Sub CheckVersReturnsTheFenriToAssemblyVersion()
         Assert.Equal(GetType(FenriTo.CheckVers).Assembly.GetName().Version.ToString(), New FenriTo.CheckVers().Version())
@@ -143,5 +166,59 @@ Public Class PanelInstallTests
         Assert.Equal("old", IO.File.ReadAllText(root & "/site/bin/Menu.dll"))
         Assert.True(form.Controls.Find(label, True)(0).Visible)
         Assert.Equal(message, form.Controls.Find(label, True)(0).Text)
+    End Sub
+End Class
+
+' The version check against the version service stand-in, which the designer's host serves; the
+' panel's .config points Service1 at that host as its proxy, as the test does here.
+<Collection("Designer")>
+Public Class PanelVersionTests
+    Implements IDisposable
+
+    Private ReadOnly form As New panel()
+    Private ReadOnly config As String
+
+    Public Sub New(ByVal host As DesignerHost)
+        config = host.Folder & "/webservice/web.config"
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & DesignerHost.Port)
+        form.Show()
+        form.Controls.Find("VersionCheck", True)(0).Visible = True
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.Close()
+    End Sub
+
+    Private Sub PointAtAndClick()
+        Dim button As Control = form.Controls.Find("Button4", True)(0)
+        GetType(Control).GetMethod("OnMouseEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(button, New Object() {EventArgs.Empty})
+        Assert.Equal("Bitte warten Sie bis der Abgleich erfolgt ist!", form.Controls.Find("Label5", True)(0).Text)
+        CType(button, Button).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub ReportsTheCurrentOrANewVersion()
+        PointAtAndClick()
+        Assert.Equal("Sie haben die aktuellste Version. Ein erneuter Download ist nicht nötig!", form.Controls.Find("Label5", True)(0).Text)
+        Assert.False(form.Controls.Find("Button5", True)(0).Visible)
+        Dim shipped As String = IO.File.ReadAllText(config)
+        Try
+            IO.File.WriteAllText(config, shipped.Replace("""1.0.0.0""", """99.0"""))
+            ' The host restarts the service for its new web.config: wait until the asynchronous pair answers.
+            Dim service As New Service1 With {.Timeout = 5000}, answer As String = Nothing
+            For i As Integer = 1 To 12
+                Try
+                    answer = service.EndCheckVersion(service.BeginCheckVersion("1.0.0.0", Nothing, Nothing))
+                    Exit For
+                Catch ex As Net.WebException
+                End Try
+            Next
+            Assert.Equal("True", answer)
+            PointAtAndClick()
+            Assert.StartsWith("Es ist eine neue Version verfügbar.", form.Controls.Find("Label5", True)(0).Text)
+            Assert.True(form.Controls.Find("Button5", True)(0).Visible)
+        Finally
+            IO.File.WriteAllText(config, shipped)
+        End Try
     End Sub
 End Class

@@ -422,7 +422,7 @@ Public Class panel
 
     End Sub
 
-    Private Sub Panel3_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Button4.MouseMove
+    Private Sub Panel3_MouseMove(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.MouseEnter
         Label5.Visible = True
         Button5.Visible = False
         Label5.Text = "Bitte warten Sie bis der Abgleich erfolgt ist!"

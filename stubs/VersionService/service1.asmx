@@ -1,0 +1,1 @@
+<%@ WebService Class="VersionService.Service1" %>
