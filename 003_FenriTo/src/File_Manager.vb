@@ -31,14 +31,14 @@ Public Class quick_index
 	End Sub
 
 	Public Sub Page_Load(ByVal Sender As System.Object, ByVal E As System.EventArgs)
-		Dim urls As string() = System.IO.Directory.GetFiles(Server.MapPath(""), "*.ascx")
+		Dim urls As string() = System.IO.Directory.GetFiles(Server.MapPath("."), "*.ascx")
 		Dim CurrentItem As String
 		Dim i As Integer
 		Dim FarList As String = ""
 		Dim FarString As String = ""
 	
 		For Each CurrentItem In urls
-			Dim TXT_NAME As New System.IO.FileInfo(Server.MapPath("") & "\" & System.IO.Path.GetFileName(CurrentItem).ToString())
+			Dim TXT_NAME As New System.IO.FileInfo(Server.MapPath(".") & "\" & System.IO.Path.GetFileName(CurrentItem).ToString())
 			Dim StreamReader As System.IO.StreamReader
 			Dim Mystring As string
 			Dim title As string
@@ -115,14 +115,14 @@ Public Class step_index
 	End Sub
 
 	Public Sub Page_Load(ByVal Sender As Object, ByVal E As EventArgs)
-		Dim urls As string() = System.IO.Directory.GetFiles(Server.MapPath(""), "*.ascx")
+		Dim urls As string() = System.IO.Directory.GetFiles(Server.MapPath("."), "*.ascx")
 		Dim CurrentItem As String
 		Dim i As Integer
 		Dim FarList As String = ""
 		Dim FarString As String = ""
 
 		For Each CurrentItem In urls
-			Dim TXT_NAME As New System.IO.FileInfo(Server.MapPath("") & "\" & System.IO.Path.GetFileName(CurrentItem).ToString())
+			Dim TXT_NAME As New System.IO.FileInfo(Server.MapPath(".") & "\" & System.IO.Path.GetFileName(CurrentItem).ToString())
 			Dim StreamReader As System.IO.StreamReader
 			Dim Mystring As string
 			Dim title As string

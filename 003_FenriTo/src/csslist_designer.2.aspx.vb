@@ -94,7 +94,7 @@ Public Class csslist_designer
 
     Sub Page_Error(ByVal Source As Object, ByVal e As System.EventArgs)
         Dim ErrMessage As String
-        ErrMessage = Replace(Server.GetLastError.ToString, Chr(13) & Chr(10), " ")
+        ErrMessage = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" + ErrMessage)
     End Sub
 

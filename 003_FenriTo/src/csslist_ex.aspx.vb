@@ -108,7 +108,7 @@ Public Class csslist_ex
     End Sub
 
     Public Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
-        Dim strerror As String = Replace(Server.GetLastError.ToString(), vbCrLf, " ")
+        Dim strerror As String = Replace(Server.GetLastError.ToString(), Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" + strerror)
     End Sub
 

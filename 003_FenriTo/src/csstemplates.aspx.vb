@@ -62,7 +62,7 @@ Imports System.Web.UI.HtmlControls
 
 	Sub Page_Error(Source As Object, E As EventArgs)
 		Dim errmess As String
-		errmess = Replace(Server.GetLastError.ToString, vbCrLf, " ")
+		errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
 		Response.Redirect("error.aspx?errmess=" & errmess)
 	End Sub
 
@@ -168,7 +168,7 @@ End Class
 
 		Sub Page_Error(Source As Object, E As EventArgs)
 			Dim errmess As String
-			errmess = Replace(Server.GetLastError.ToString, vbCrLf, " ")
+			errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
 			Response.Redirect("error.aspx?errmess=" & errmess)
 		End Sub
 
@@ -321,7 +321,7 @@ End Class
 
 	Sub Page_Error(Source As Object, E As EventArgs)
 		Dim errmess As String
-		errmess = Replace(Server.GetLastError.ToString, vbCrLf, " ")
+		errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
 		Response.Redirect("error.aspx?errmess=" & errmess)
 	End Sub
 

@@ -58,7 +58,7 @@ Public Class filebrowser
                 End If
 
                 strCurrentDir = dropFolder
-                strParentDir = strCurrentDir.Substring(0, strCurrentDir.LastIndexOf("\"))
+                strParentDir = strCurrentDir.Substring(0, strCurrentDir.LastIndexOf(System.IO.Path.DirectorySeparatorChar))
                 strParentDir = strParentDir + IIf(strParentDir.EndsWith(":"), "\", "")
 
                 If strCurrentDir.ToString() <> Request.PhysicalApplicationPath Then

@@ -264,7 +264,7 @@ Imports Xheo.Licensing
 
 
     Public Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
-        Dim strError As String = Replace(Server.GetLastError.ToString, vbCrLf, " ")
+        Dim strError As String = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & strError)
     End Sub
 
