@@ -31,7 +31,8 @@ CREATE TABLE basics (
 
 -- The sample menu. A root node has m_parent '0' and its own number as m_child and m_lfd;
 -- a child's m_child is its parent's m_child plus "_n", and it keeps its root's m_lfd.
--- m_sort 0 sorts by text.
+-- m_sort 0 sorts by text. m_ts and m_rh (text size, row height) are 0 unless set: the designer's
+-- node form (content.aspx) posts them back as numbers.
 CREATE TABLE samplemenu (
     m_id int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     m_lfd int NULL,
@@ -54,8 +55,8 @@ CREATE TABLE samplemenu (
     m_csstd nvarchar(50) NULL,
     m_indexid nvarchar(50) NULL,
     m_member nvarchar(255) NULL,
-    m_ts int NULL,
-    m_rh int NULL
+    m_ts int NULL DEFAULT 0,
+    m_rh int NULL DEFAULT 0
 );
 
 INSERT INTO basics (b_menu, b_path, b_tablebgcolor, b_altcellbg, b_tablewidth, b_cellspacing,

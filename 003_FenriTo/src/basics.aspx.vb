@@ -46,7 +46,7 @@ Inherits System.Web.UI.Page
     End Sub
     Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim strErrorType As String
-        strErrorType = Replace(Server.GetLastError().ToString(), Chr(13) & Chr(10), " ")
+        strErrorType = Replace(Server.GetLastError().ToString(), Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & strErrorType)
     End Sub
     Private Sub BasicsTable()

@@ -57,7 +57,7 @@ Public Class basics_select
     Public Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim merror As String
         Dim lasterr As Exception = Server.GetLastError()
-        merror = Replace(lasterr.ToString, Chr(13) & Chr(10), " ")
+        merror = Replace(lasterr.ToString, Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & merror)
     End Sub
 

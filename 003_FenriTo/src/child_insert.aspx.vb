@@ -39,7 +39,7 @@ Imports System.Web.UI.WebControls
 
 
     Sub Page_Error(ByVal [Source] As Object, ByVal E As EventArgs)
-        Dim the_error As String = Replace(Server.GetLastError.ToString(), vbCrLf, " ")
+        Dim the_error As String = Replace(Server.GetLastError.ToString(), Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & the_error)
     End Sub
 

@@ -56,7 +56,7 @@ public Class child_insert_power
     End Sub
 
     Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
-        Dim strerrmess As String = Replace(Server.GetLastError.ToString, vbCrLf, " ")
+        Dim strerrmess As String = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & strerrmess)
     End Sub
 

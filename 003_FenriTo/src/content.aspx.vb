@@ -147,7 +147,7 @@ Public Class content
     End Sub
     Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim errorMsg as String
-        errorMsg = Replace(Server.GetLastError().ToString(), ChrW(13) & ChrW(10), " ")
+        errorMsg = Replace(Server.GetLastError().ToString(), Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & errorMsg)
     End Sub
     Private Sub Set_Table()

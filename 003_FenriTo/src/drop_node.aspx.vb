@@ -23,7 +23,7 @@ Public Class drop_node
             pageLicense = Nothing
         End If
     End Sub
-    Sub Page_load(sender As Object, e As EventArgs)
+    Sub Page_Load(sender As Object, e As EventArgs)
         Reload.Text = rs.GetString("16-butt")
     End Sub
     Sub Reload_Drop(sender As Object, e As EventArgs)
@@ -41,7 +41,7 @@ Public Class drop_node
     End Sub
     Overridable Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim mystr As String
-        mystr = Replace(Server.GetLastError.ToString, vbCrLf, " ")
+        mystr = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & mystr)
     End Sub
 End Class

@@ -46,7 +46,7 @@ Imports system.Data
         get_css()
     End Sub
     Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
-        Dim errm As String = Replace(Server.GetLastError.ToString(), chr(13) + chr(10), " ")
+        Dim errm As String = Replace(Server.GetLastError.ToString(), Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" + errm)
     End Sub
     Private Sub get_css()

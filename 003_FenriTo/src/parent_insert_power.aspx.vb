@@ -53,7 +53,7 @@ Private objLicense As System.ComponentModel.License = Nothing
     Sub Page_Error(ByVal Source As System.Object, ByVal E As System.EventArgs)
         Dim strOutput, strMess As String
         strOutput = Server.GetLastError.ToString
-        strMess = Replace(strOutput, vbCrLf, " ")
+        strMess = Replace(strOutput, Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & strMess)
     End Sub
 

@@ -172,7 +172,7 @@ Public Class remove_cache
   '= catch execption  =
   '=====================
   Sub Page_Error(source as Object, E as EventArgs)
-    Dim error1 As String = Replace(Server.GetLastError().ToString(), vbCrLf, " ")
+    Dim error1 As String = Replace(Server.GetLastError().ToString(), Environment.NewLine, " ")
     Response.Redirect("error.aspx?errmess=" & error1)
   End Sub
 '=================================================================================================

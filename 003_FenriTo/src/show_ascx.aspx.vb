@@ -54,7 +54,7 @@ Public Class show_ascx
     End Sub
     Overridable Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim mystr As String
-        mystr = Replace(Server.GetLastError.ToString, vbCrLf, " ")
+        mystr = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & mystr)
     End Sub
     Private Function IsInsideFolder(ByVal filePath As String, ByVal folderPath As String) As Boolean

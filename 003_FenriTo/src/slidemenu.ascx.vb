@@ -75,7 +75,7 @@ Public Class slidemenu
         open_quick.Text= rs.GetString ("1-open_quick")
         open_meldenor.Text = rs.GetString("1-open_meldenor")
         show_control.navigateUrl = "../show_ascx.aspx?ascx=" & Session ("table")
-        edit_basics.NavigateUrl = "../basics_select.aspx?basicid=" & Session ("basics_id") & "&table=" & _
+        edit_basics.NavigateUrl = "../basics_select.aspx?basicid=" & Session ("basics") & "&table=" & _
         Session("table") & "&goback=no"
         edit_menu.navigateUrl = "../db_schema.aspx?sess=" & Session ("table")
     End Sub

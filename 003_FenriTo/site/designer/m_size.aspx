@@ -1,0 +1,1 @@
+<%@ Page Inherits="FenriTo.m_size" %>
