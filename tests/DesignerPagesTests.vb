@@ -239,7 +239,7 @@ Public Class DesignerPagesTests
     <Fact>
     Public Sub CacheRefreshNewGuidAndMenuScripts()
         Choose("samplemenu")
-        Assert.Contains("A menu's control keeps its basics and nodes", web.Get("designer/remove_cache.aspx?action=refcache"))
+        Assert.Contains("The menu's pages keep its nodes in the web server's cache", web.Get("designer/remove_cache.aspx?action=refcache"))
         Assert.Contains("CalveTrasamplemenu, CalveTraBasicssamplemenu removed from the cache.", web.Post("submit", "Refresh cache"))
         Dim guid As String = Regex.Match(web.Post("submit1", "Write new GUID in samplemenu.ascx"), "samplemenu.ascx has a new GUID:<br>""(\.MELDENOR-GUID-[0-9a-f-]{36})""").Groups(1).Value
         Assert.Contains("&amp;" & guid & """ ></script>", IO.File.ReadAllText(host.Folder & "/samplemenu/menus_sql/samplemenu.ascx"))

@@ -1,6 +1,12 @@
 Imports www.brinevan.com
 
+' Tests that change the process's working folder, as the panel's start and Shell use it, run alone.
+<CollectionDefinition("Working folder", DisableParallelization:=True)>
+Public Class WorkingFolderCollection
+End Class
+
 ' The panel as its Main builds it: New panel(), shown so that its Load runs.
+<Collection("Working folder")>
 Public Class PanelTests
     Implements IDisposable
 
@@ -113,6 +119,7 @@ Public Class PanelTests
 End Class
 
 ' The install pages: their save dialog keeps the marker name, and the user chooses a folder.
+<Collection("Working folder")>
 Public Class PanelInstallTests
     Implements IDisposable
 
@@ -210,7 +217,7 @@ Public Class PanelVersionTests
                 Try
                     answer = service.EndCheckVersion(service.BeginCheckVersion("1.0.0.0", Nothing, Nothing))
                     Exit For
-                Catch ex As Net.WebException
+                Catch ex As Exception
                 End Try
             Next
             Assert.Equal("True", answer)
