@@ -34,7 +34,7 @@ Inherits System.Web.UI.Page
         If resources Is Nothing Then
             resources = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceNames()
             System.Array.Sort(resources, System.Collections.CaseInsensitiveComparer.Default)
-            System.Web.HttpContext.Current.Application("UTMResServer") = resources
+            System.Web.HttpContext.Current.Application("UTMRServerAMJava") = resources
         End If
         If resources.Length > 0 Then
             Dim i As Integer = System.Array.BinarySearch(resources, m_script, System.Collections.CaseInsensitiveComparer.Default)

@@ -55,7 +55,7 @@ Inherits System.Web.UI.Page
             '  sort the resources alphabetically 
             Array.Sort(resourceNames, Collections.CaseInsensitiveComparer.Default)
             ' store the resource names in the cache 
-            HttpContext.Current.Application("UTMResServer") = resourceNames
+            HttpContext.Current.Application("UTMRServerImage") = resourceNames
         End If
         If resourceNames.Length > 0 Then
             ' search the resource that fits  
@@ -99,7 +99,7 @@ Inherits System.Web.UI.Page
             ' sort the resources alphabetically 
             Array.Sort(resourceNames, Collections.CaseInsensitiveComparer.Default)
             ' store the resource names in the cache 
-            HttpContext.Current.Application("UTMResServer") = resourceNames
+            HttpContext.Current.Application("UTMRServerJava") = resourceNames
         End If
         If resourceNames.Length > 0 Then
             Dim index As Integer = Array.BinarySearch(resourceNames, manifestResourceName, Collections.CaseInsensitiveComparer.Default)
@@ -140,7 +140,7 @@ Inherits System.Web.UI.Page
             '  sort the resources alphabetically 
             Array.Sort(resourceNames, Collections.CaseInsensitiveComparer.Default)
             ' store the resource names in the cache 
-            HttpContext.Current.Application("UTMResServer") = resourceNames
+            HttpContext.Current.Application("UTMRServerCSS") = resourceNames
         End If
         If resourceNames.Length > 0 Then
             ' search the resource that fits  
@@ -184,7 +184,7 @@ Inherits System.Web.UI.Page
             '  sort the resources alphabetically 
             Array.Sort(resourceNames, Collections.CaseInsensitiveComparer.Default)
             ' store the resource names in the cache 
-            HttpContext.Current.Application("UTMResServer") = resourceNames
+            HttpContext.Current.Application("UTMRServerMJava") = resourceNames
         End If
         If resourceNames.Length > 0 Then
             ' search the resource that fits  
