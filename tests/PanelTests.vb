@@ -211,14 +211,15 @@ Public Class PanelVersionTests
         Dim shipped As String = IO.File.ReadAllText(config)
         Try
             IO.File.WriteAllText(config, shipped.Replace("""1.0.0.0""", """99.0"""))
-            ' The host restarts the service for its new web.config: wait until the asynchronous pair answers.
+            ' The host restarts the service for its new web.config: ask the asynchronous pair until it has.
             Dim service As New Service1 With {.Timeout = 5000}, answer As String = Nothing
-            For i As Integer = 1 To 12
+            For i As Integer = 1 To 30
                 Try
                     answer = service.EndCheckVersion(service.BeginCheckVersion("1.0.0.0", Nothing, Nothing))
-                    Exit For
+                    If answer = "True" Then Exit For
                 Catch ex As Exception
                 End Try
+                Threading.Thread.Sleep(500)
             Next
             Assert.Equal("True", answer)
             PointAtAndClick()
