@@ -1,5 +1,3 @@
-Imports System.Data
-Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
 
 ' The designer's menu pages through the host in SQL Server mode, as a browser uses them (issue 9's
@@ -12,7 +10,6 @@ Public Class DesignerPagesTests
     Private Shared count As Integer
     Private ReadOnly host As DesignerHost
     Private ReadOnly web As New Browser()
-    Private ReadOnly conn As String = SqlStandIn.Start()
     Private menu As String
 
     Public Sub New(ByVal host As DesignerHost)
@@ -30,10 +27,7 @@ Public Class DesignerPagesTests
     Private Sub NewMenu()
         count += 1
         menu = "pagesmenu" & count
-        Dim schema As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../003_FenriTo/db/menus.sql"))
-        For Each statement As Match In Regex.Matches(schema, "(CREATE TABLE samplemenu|INSERT INTO) .*?\);", RegexOptions.Singleline)
-            Query(statement.Value.Replace("samplemenu", menu))
-        Next
+        SqlStandIn.CopySample(menu)
         Choose(menu)
     End Sub
 
@@ -49,9 +43,7 @@ Public Class DesignerPagesTests
 
     ' The rows a statement gives, "," between rows and "|" between columns; "{m}" stands for the menu's table.
     Private Function Query(ByVal sql As String) As String
-        Dim table As New DataTable()
-        Call New SqlDataAdapter(sql.Replace("{m}", menu), conn).Fill(table)
-        Return String.Join(",", Array.ConvertAll(table.Select(), Function(r) String.Join("|", r.ItemArray)))
+        Return SqlStandIn.Query(sql.Replace("{m}", menu))
     End Function
 
     ' Posts the last page's form as a browser sends it (its fields' values, checked boxes, chosen options), then the pairs given.

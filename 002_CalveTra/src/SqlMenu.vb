@@ -15,7 +15,13 @@ Public Class SqlMenu
         If Cache("CalveTraBasics" & strMenu) Is Nothing Then Cache("CalveTraBasics" & strMenu) = data.GetBasics(strMenu, strConn)
         Dim row As DataRowView = CType(Cache("CalveTraBasics" & strMenu), DataView)(0)
         If Cache("CalveTra" & strMenu) Is Nothing Then Cache("CalveTra" & strMenu) = data.GetNodes(strConn, strMenu, strMenu, row("b_altcellbg") & "", Val(row("b_anchor") & ""))
-        With Menu
+        Configure(Menu, row)
+        Menu.Nodes = Cache("CalveTra" & strMenu)
+    End Sub
+
+    ' Sets a menu's properties from its row in basics (also for the designer's m_size.aspx).
+    Public Shared Sub Configure(ByVal menu As MELDENORTreeMenu, ByVal row As DataRowView)
+        With menu
             .Path = row("b_path") & ""
             .TableBgColor = row("b_tablebgcolor") & ""
             .TableWidth = row("b_tablewidth") & ""
@@ -35,12 +41,11 @@ Public Class SqlMenu
             .IE_DHTMLMenu = Flag(row("b_ie_dhtmlmenu"))
             .AllNodesVisible = Flag(row("b_allnodesvisible"))
             .CSSFile = row("b_cssfile") & ""
-            .Nodes = Cache("CalveTra" & strMenu)
         End With
     End Sub
 
     ' A yes/no column holds 1/0 or True/False; an empty one is no.
-    Private Function Flag(ByVal value As Object) As Boolean
+    Private Shared Function Flag(ByVal value As Object) As Boolean
         Return (value & "") <> "" AndAlso CBool(value)
     End Function
 

@@ -36,29 +36,9 @@ Public Class m_size
         Dim basics As DataView = AD.GetBasics(Request("table") & "", strAConn)
         Dim row As DataRowView = basics(0)
         Dim tm As New CalveTra.MELDENORTreeMenu
-        With tm
-            .MenuID = row("b_menu")
-            .Path = row("b_path") & ""
-            .TableBgColor = row("b_tablebgcolor") & ""
-            .TableWidth = row("b_tablewidth") & ""
-            .CellSpacing = Val(row("b_cellspacing") & "")
-            .CellPadding = Val(row("b_cellpadding") & "")
-            .RowHeight = Val(row("b_rowheight") & "")
-            .TreeSpace = Val(row("b_treespace") & "")
-            .ShowImages = (row("b_showimages") & "" = "True")
-            .ImageWidth = Val(row("b_imagewidth") & "")
-            .ImageHeight = Val(row("b_imageheight") & "")
-            .PlusMinus = (row("b_plusminus") & "" = "True")
-            .AutoMenu = (row("b_automenu") & "" = "True")
-            .AutoExpand = (row("b_autoexpand") & "" = "True")
-            .QueryString = row("b_querystring") & ""
-            .FrameSet = (row("b_frameset") & "" = "True")
-            .ContentFrame = row("b_contentframe") & ""
-            .IE_DHTMLMenu = (row("b_ie_dhtmlmenu") & "" = "True")
-            .AllNodesVisible = (row("b_allnodesvisible") & "" = "True")
-            .CSSFile = row("b_cssfile") & ""
-            .Nodes = AD.GetNodes(strAConn, .MenuID, .MenuID, row("b_altcellbg") & "", Val(row("b_anchor") & ""))
-        End With
+        tm.MenuID = row("b_menu")
+        CalveTra.SqlMenu.Configure(tm, row)
+        tm.Nodes = AD.GetNodes(strAConn, tm.MenuID, tm.MenuID, row("b_altcellbg") & "", Val(row("b_anchor") & ""))
         Controls.Add(tm)
     End Sub
 
