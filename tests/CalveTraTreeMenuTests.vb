@@ -2,6 +2,9 @@ Imports System.Web
 Imports System.Web.UI
 Imports CalveTra
 
+' In the collection "Designer": its example test needs the test site, and its licence, installed in
+' this process, touches no test of the collection "SqlStandIn", which runs after the others.
+<Collection("Designer")>
 Public Class CalveTraTreeMenuTests
 
     ' The page of a request; it holds the control under test and writes to the response.
@@ -10,17 +13,7 @@ Public Class CalveTraTreeMenuTests
         Public Held As Control
         Protected Overrides Sub OnInit(ByVal e As EventArgs)
             Controls.Add(Held)
-            If TypeOf Held Is UserControl Then CType(Held, UserControl).InitializeAsUserControl(Me)
             MyBase.OnInit(e)
-        End Sub
-    End Class
-
-    ' The example user control with the menu its markup holds in menus_sql/samplemenu.ascx.
-    Private Class SampleMenu
-        Inherits SqlMenu
-        Sub New()
-            Menu = New MELDENORTreeMenu With {.MenuID = "samplemenu"}
-            Controls.Add(Menu)
         End Sub
     End Class
 
@@ -79,18 +72,15 @@ Public Class CalveTraTreeMenuTests
         Assert.Contains(">Alpha</A>", html)
     End Sub
 
-    ' Needs the SQL Server stand-in on 127.0.0.1,14330 with the sample menu.
+    ' The library's example page on the licensed test site: the sample menu from the database.
     <Fact>
-    Public Sub ExampleShowsTheSampleMenuFromTheDatabase()
-        Dim conn As String = "Data Source=127.0.0.1,14330;Initial Catalog=menus;User ID=sa;Password=standin"
-        Begin("")
-        System.Configuration.ConfigurationSettings.AppSettings("SqlConn") = conn
-        System.Configuration.ConfigurationSettings.AppSettings("Remote-SqlConn") = conn
-        Dim roots As Data.SqlClient.SqlDataReader = New AdminSql().GetData(conn, "SELECT m_text FROM samplemenu WHERE m_parent = '0'")
-        Assert.True(roots.Read())
-        Dim first As String = roots("m_text")
-        roots.Close()
-        Assert.Contains(first, Serve("", Function() New SampleMenu()))
+    Public Sub ExamplePageShowsTheSampleMenuWithItsStyleSheet()
+        Dim web As New Browser()
+        Dim page As String = web.Get("samplemenu/default.aspx")
+        Assert.Contains(">Products</A>", page)
+        Assert.Contains("<LINK REL=""stylesheet"" HREF=""/samplemenu/styles/default.css"">", page)
+        Assert.DoesNotContain("Product A", page)
+        Assert.Contains(">Product A</TD>", web.Get(Text.RegularExpressions.Regex.Match(page, "ID=""samplemenu2"" HREF=""/([^""]*)""").Groups(1).Value))
     End Sub
 
     <Fact>

@@ -77,13 +77,17 @@ Public Class DesignerPagesTests
     Public Sub BasicsAreShownFromTheRowAndAnUpdateSavesThem()
         NewMenu()
         Assert.Contains("<input name=""b_tablebgcolor"" value=""#FFFFFF"">", web.Get("designer/basics.aspx"))
-        Submit("b_tablebgcolor", "#000000", "break", "#bm", "extra", "#c", "reverse", "#re", "b_querystring", "x=1", "b_link", "#link", "b_frameset", "True", "b_contentframe", "main", "Update", "Save")
+        Submit("b_tablebgcolor", "#000000", "break", "#bm", "extra", "#c", "reverse", "#re", "b_querystring", "x=1", "b_link", "#link", "b_frameset", "True", "b_contentframe", "main", "p2i", "#p2i", "Update", "Save")
         Assert.Contains("header('header.aspx');menu('menu.aspx?", web.Page)
-        Assert.Equal("#000000|180#bm#c#re|x=1#link00000|True|main", Query("SELECT b_tablebgcolor, b_tablewidth, b_querystring, b_frameset, b_contentframe FROM basics WHERE b_menu = '{m}'"))
+        Assert.Equal("#000000|180#bm#c#re|x=1#link00000|True|main#p2i", Query("SELECT b_tablebgcolor, b_tablewidth, b_querystring, b_frameset, b_contentframe FROM basics WHERE b_menu = '{m}'"))
         ' shown again as saved
         Assert.Contains("<input name=""b_tablewidth"" value=""180"">", web.Page)
         Assert.Contains("value=""#bm"" checked>", web.Page)
         Assert.Contains("value=""#link"" checked>", web.Page)
+        Assert.Contains("<input name=""b_contentframe"" value=""main""> <input type=""checkbox"" name=""p2i"" value=""#p2i"" checked>", web.Page)
+        ' and saved again as it is shown
+        Submit("Update", "Save")
+        Assert.Equal("main#p2i", Query("SELECT b_contentframe FROM basics WHERE b_menu = '{m}'"))
     End Sub
 
     <Fact>
@@ -257,11 +261,36 @@ Public Class DesignerPagesTests
     End Sub
 
     <Fact>
+    Public Sub MenuFrameIndentsByTheMenusTreeSpaceAndShowsImageNodes()
+        NewMenu()
+        Query("UPDATE basics SET b_treespace = 30 WHERE b_menu = '{m}'")
+        Query("UPDATE {m} SET m_text = '~img-Home', m_image = 'a.gif', m_eximage = 'ax.gif' WHERE m_id = 1")
+        Query("INSERT INTO {m} (m_lfd, m_parent, m_child, m_sort, m_text) VALUES (2, '2_1', '2_1_1', 0, 'Part')")
+        web.Get("designer/db_schema.aspx?sess=" & menu)
+        web.Get("designer/menu.aspx?" & menu & "=2,2_1")
+        Assert.Matches("<IMG SRC=""/" & menu & "/m_i/sys/sp.gif"" +WIDTH=""31"" [^>]*><IMG SRC=""/" & menu & "/m_i/sys/f.gif"" ID=""" & menu & "2_1_1pm""", web.Page)
+        Assert.Contains("<IMG SRC=""/" & menu & "/m_i/a.gif"" name=""image""", web.Page)
+    End Sub
+
+    <Fact>
+    Public Sub ManyNodeAndBasicsViewsInARowAllAnswer()
+        Choose("samplemenu")
+        For i As Integer = 1 To 110
+            Assert.Contains("<h3>Node Product A (2_1, 0 children)</h3>", web.Get("designer/content.aspx?iid=3&ssamplemenu=2_1"))
+            Assert.Contains("<h3>Basics of samplemenu</h3>", web.Get("designer/basics.aspx"))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub HeaderShowsTheSizeOfTheMenusOutput()
         Assert.Contains(">Home<", New Browser().Get("designer/m_size.aspx?table=samplemenu"))
         Choose("samplemenu")
         web.Get("designer/header.aspx")
-        Assert.Matches("value=""Output: [\d.]+ kb""", web.Post("size1", "Output: "))
+        Dim size As String = Regex.Match(web.Post("size1", "Output: "), "value=""Output: [\d.]+ kb""").Value
+        Assert.NotEqual("", size)
+        ' the same after the header was loaded with a query of its own
+        web.Get("designer/header.aspx?refresh=frames")
+        Assert.Contains(size, web.Post("size1", "Output: "))
     End Sub
 
 End Class

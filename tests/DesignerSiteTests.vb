@@ -76,6 +76,17 @@ Public Class DesignerSiteTests
         Assert.Contains("<span id=""m_modus"">MS- Access</span>", web.Get("designer/header.aspx?utm_db_conn=OleDbConn"))
     End Sub
 
+    ' Mono's OleDbConnection throws from its finalizer too; the host lives on through it.
+    <Fact>
+    Public Sub AccessModeDataPagesLeaveTheHostRunning()
+        web.LogIn()
+        web.Get("designer/header.aspx?utm_db_conn=OleDbConn")
+        For i As Integer = 1 To 30
+            Assert.Contains("OleDb%20is%20not%20implemented", web.Get("designer/basics_select.aspx") & web.Address.Query)
+        Next
+        Assert.Contains("<iframe name=""header"" src=""header.aspx""", web.Get("designer/default.aspx"))
+    End Sub
+
     <Fact>
     Public Sub HelpAndQuickButtonsLoadTheirFrames()
         web.LogIn()

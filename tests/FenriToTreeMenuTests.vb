@@ -5,6 +5,7 @@ Imports FenriTo
 
 ' FenriTo's tree menu on a page of the designer's menu frame; each request is a new context, the
 ' next one carrying the query of a link the last one rendered.
+<Collection("SqlStandIn")>
 Public Class FenriToTreeMenuTests
     Implements IDisposable
 

@@ -1,8 +1,9 @@
 ' The SQL Server stand-in (stubs/SqlServer, built by Tests.vbproj) for tests that need a database:
 ' SqlStandIn.Start() starts it once per test run on a fresh database (its menus.db is deleted, so
 ' the stand-in builds it again from menus.sql) and returns the connection string; the stand-in
-' stops when the test run ends. Test classes that use it join the collection "SqlStandIn", whose
-' tests run alone, after the others (so a licence a test installs or removes touches no other).
+' stops when the test run ends. Test classes that use it, or that remove the licence they install,
+' join the collection "SqlStandIn", whose tests run alone, after the others (so a licence a test
+' installs or removes touches no other).
 <CollectionDefinition("SqlStandIn", DisableParallelization:=True)>
 Public Class SqlStandIn
 

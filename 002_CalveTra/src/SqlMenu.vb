@@ -40,7 +40,8 @@ Public Class SqlMenu
             .ContentFrame = row("b_contentframe") & ""
             .IE_DHTMLMenu = Flag(row("b_ie_dhtmlmenu"))
             .AllNodesVisible = Flag(row("b_allnodesvisible"))
-            .CSSFile = row("b_cssfile") & ""
+            ' the menu's style sheets lie in <b_path>/styles/, where the designer's CSS tools edit them
+            .CSSFile = IIf(row("b_cssfile") & "" = "", "", row("b_path") & "/styles/" & row("b_cssfile"))
         End With
     End Sub
 

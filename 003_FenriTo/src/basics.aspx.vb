@@ -19,6 +19,7 @@ Inherits System.Web.UI.Page
     Public str_b_tablewidth, r_tbwidth, r_break, r_align As String
     Public str_b_link As String
     Public str_b_querystring As String
+    Public str_b_contentframe, str_p2i As String
     Public str_reverse As Boolean
     Public picker As String = "colorsystem/picker_site.gif"
     Public d_slide, d_align, d_shadow, d_mouse, d_cells As Boolean
@@ -49,6 +50,10 @@ Inherits System.Web.UI.Page
         strErrorType = Replace(Server.GetLastError().ToString(), Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & strErrorType)
     End Sub
+    ' The view reads UR while it is drawn: its reader (and connection) is closed when the page unloads.
+    Sub Page_Unload(ByVal Source As Object, ByVal E As EventArgs)
+        If Not UR Is Nothing Then UR.Close()
+    End Sub
     Private Sub BasicsTable()
         strASQL = "SELECT * FROM basics where b_id=" & Val(CStr(Session("basics")))
         Dim bas As Object
@@ -60,6 +65,7 @@ Inherits System.Web.UI.Page
             bas = New AdminSql()
             strAConn = GlobConn.SqlConn
         End If
+        If Not UR Is Nothing Then UR.Close()
         UR = bas.GetData(strAConn, strASQL)
         UR.Read()
         bas = Nothing
@@ -99,6 +105,10 @@ Inherits System.Web.UI.Page
             str_b_tablewidth = r_tbwidth.ToString
             r_break = "yyy"
         End If
+
+        ' The content frame's "page to iframe" flag is shown as its box, not in the frame's name.
+        str_b_contentframe = Replace(UR("b_contentframe") & "", "#p2i", "")
+        str_p2i = IIf(InStr(UR("b_contentframe") & "", "#p2i") >= 1, "#p2i", "")
 
         str_b_link = ""
         str_b_querystring = ""

@@ -150,6 +150,10 @@ Public Class content
         errorMsg = Replace(Server.GetLastError().ToString(), Environment.NewLine, " ")
         Response.Redirect("error.aspx?errmess=" & errorMsg)
     End Sub
+    ' The view reads UR while it is drawn: its reader (and connection) is closed when the page unloads.
+    Sub Page_Unload(ByVal Source As Object, ByVal E As EventArgs)
+        If Not UR Is Nothing Then UR.Close()
+    End Sub
     Private Sub Set_Table()
         strASQL="SELECT * FROM basics where b_menu='" & Session("table") & "'"
         Dim Vseg
@@ -169,6 +173,7 @@ Public Class content
             p_ovmbga.Visible=True
             ts_align.Visible=True
         End if
+        BR.Close()
     End Sub
     Private Sub chacksort()
         strBSQL="select max(m_sort) as mx from "  & Session("table") & " where m_parent='" & Replace(Session("parent").ToString, "'", "''") & "'"
@@ -182,6 +187,7 @@ Public Class content
         End If
         MaxS=Vser.GetData(strAConn,strBSQL)
         MaxS.Read()
+        MaxS.Close()
         Vser=Nothing
     End Sub
     Private Sub set_var()
@@ -271,6 +277,7 @@ Public Class content
             ConnRead=new AdminSql
             strAConn=GlobConn.SqlConn
         End if
+        If Not UR Is Nothing Then UR.Close()
         UR=ConnRead.GetData(strAConn,strASQL)
         Dim ConnAdminOle
         If Cache("utm_db_conn").ToString = "OleDbConn" then
@@ -519,6 +526,7 @@ Public Class content
             ConnItem=New AdminSql
             strAConn=GlobConn.SqlConn
         End If
+        If Not UR Is Nothing Then UR.Close()
         UR=ConnItem.GetData(strAConn,strASQL)
         UR.Read()
         Session("m_lfd")=UR("m_lfd")

@@ -118,7 +118,7 @@ Public Class header
     End Sub
     Sub CheckSize(ByVal Source As Object, ByVal E As EventArgs)
         Dim uri As Uri = Request.Url
-        Dim loc As String = uri.AbsoluteUri
+        Dim loc As String = uri.GetLeftPart(UriPartial.Path)
         Dim newloc As String = Replace(loc, "header.aspx", "m_size.aspx") & "?table=" & Session("table")
 
         Dim req As Net.WebRequest = Net.WebRequest.Create(newloc)

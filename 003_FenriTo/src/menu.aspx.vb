@@ -41,11 +41,12 @@ Public Class menu
             AD = New AdminSql
             strAConn = GlobConn.SqlConn
         End If
-        Dim tm As New MELDENORTreeMenu With {.MenuID = Session("table"), .FrameSet = True, .PlusMinus = True, .Path = Session("b_path"), .ContentFrame = "content"}
+        Dim basics As DataView = AD.GetBasics(Session("table") & "", strAConn)
+        Dim tm As New MELDENORTreeMenu With {.MenuID = Session("table"), .FrameSet = True, .PlusMinus = True, .Path = Session("b_path"), .ContentFrame = "content", .TreeSpace = Val(basics(0)("b_treespace") & "")}
         ' parents come before their children: a parent's key is the start of its children's m_parent
         Dim dr = AD.GetData(strAConn, "SELECT * FROM " & Session("table") & " ORDER BY m_parent, m_sort, m_text")
         While dr.Read()
-            Dim nd As New MELDENORNode With {.Key = dr("m_child"), .Text = dr("m_text") & "", .IID = dr("m_id"), .URL = "content.aspx", .URLString = "true", .Target = "content"}
+            Dim nd As New MELDENORNode With {.Key = dr("m_child"), .Text = dr("m_text") & "", .IID = dr("m_id"), .URL = "content.aspx", .URLString = "true", .Target = "content", .Image = dr("m_image") & "", .OverImage = dr("m_overimage") & "", .ExpandedImage = dr("m_eximage") & ""}
             If dr("m_parent") <> "0" Then nd.Relative = dr("m_parent") : nd.Relationship = MELDENORTreeMenu.UTMTRelationship.utmtrSiblings
             tm.Node = nd
         End While

@@ -28,7 +28,7 @@
 <tr><td>Auto expand</td><td><select name="b_autoexpand"><option>False</option><option<%= FenriTo.Markup.Checked(DataBinder.Eval(UR, "[b_autoexpand]"), "True", "selected") %>>True</option></select></td></tr>
 <tr><td>Query string</td><td><input name="b_querystring" value="<%: str_b_querystring %>"> <input type="checkbox" name="b_link" value="#link"<%= FenriTo.Markup.Checked(str_b_link, "#link") %>>link</td></tr>
 <tr><td>Frameset</td><td><select name="b_frameset"><option>False</option><option<%= FenriTo.Markup.Checked(DataBinder.Eval(UR, "[b_frameset]"), "True", "selected") %>>True</option></select></td></tr>
-<tr><td>Content frame</td><td><input name="b_contentframe" value="<%: DataBinder.Eval(UR, "[b_contentframe]") %>"> <input type="checkbox" name="p2i" value="#p2i">page to iframe</td></tr>
+<tr><td>Content frame</td><td><input name="b_contentframe" value="<%: str_b_contentframe %>"> <input type="checkbox" name="p2i" value="#p2i"<%= FenriTo.Markup.Checked(str_p2i, "#p2i") %>>page to iframe</td></tr>
 <tr><td>IE DHTML menu</td><td><select name="b_ie_dhtmlmenu"><option>False</option><option<%= FenriTo.Markup.Checked(DataBinder.Eval(UR, "[b_ie_dhtmlmenu]"), "True", "selected") %>>True</option></select>
  <input type="checkbox" name="dhtml_slide" value="1"<%= FenriTo.Markup.Checked(d_slide, "True") %>>slide <input type="checkbox" name="dhtml_align" value="1"<%= FenriTo.Markup.Checked(d_align, "True") %>>align
  <input type="checkbox" name="dhtml_shadow" value="1"<%= FenriTo.Markup.Checked(d_shadow, "True") %>>shadow <input type="checkbox" name="dhtml_mouse" value="1"<%= FenriTo.Markup.Checked(d_mouse, "True") %>>mouse

@@ -3,6 +3,6 @@
 <head><title>Menu Designer</title></head>
 <body>
 <h3>Menu Designer</h3>
-<p>Log in on the left, then open a menu or make a new one.</p>
+<p>Log in on the left, then open a menu.</p>
 </body>
 </html>
