@@ -108,8 +108,9 @@ Public Class DesignerSiteTests
         Assert.Contains("<add key=""IframeHeight"" value=""480"" />", shown)
         Dim edited As String = shown.Replace("</configuration>", "<!-- edited --></configuration>")
         web.Post("webconfig", edited, "__EVENTTARGET", "ConfigSave")
-        Assert.Contains("&lt;!-- edited --&gt;&lt;/configuration&gt;", web.Page)
         Assert.Contains("<!-- edited --></configuration>", IO.File.ReadAllText(host.Folder & "/web.config"))
+        ' shown again by the restarted application (the save's own answer can be cut off by that restart)
+        Assert.Contains("&lt;!-- edited --&gt;&lt;/configuration&gt;", web.Get("designer/lic_data.aspx?action=config"))
     End Sub
 
     <Theory>
