@@ -38,8 +38,8 @@ Public Class DesignerSiteTests
     <Fact>
     Public Sub RightLoginSetsTheCookiesAndSendsTheMenuFrameToLoginOk()
         web.LogIn()
-        Assert.Equal("login", web.Cookie("utmlogin_ok"))
-        Assert.Equal("admin", web.Cookie("utmcookie"))
+        Assert.Matches("^[0-9a-f]{32}-[0-9A-F]{64}$", web.Cookie("utmlogin_ok"))
+        Assert.Matches("^[0-9a-f]{32}-[0-9A-F]{64}$", web.Cookie("utmcookie"))
         Assert.Contains("header('header.aspx');menu('login_ok.aspx');", web.Page)
     End Sub
 
@@ -54,6 +54,28 @@ Public Class DesignerSiteTests
         web.Get("designer/header.aspx")
         Assert.Equal("/designer/err.aspx", web.Address.AbsolutePath)
         Assert.Contains("You are not logged in.", web.Page)
+    End Sub
+
+    <Fact>
+    Public Sub SelfMadeLoginCookiesAndPostBacksWithoutTheLoginAreRefused()
+        Dim site As New Uri("http://127.0.0.1:" & DesignerHost.Port & "/")
+        web.Cookies.Add(site, New Net.Cookie("utmlogin_ok", "login"))
+        web.Cookies.Add(site, New Net.Cookie("utmcookie", "admin"))
+        For Each page As String In {"header.aspx", "basics.aspx", "lic_data.aspx?action=config"}
+            web.Get("designer/" & page)
+            Assert.Equal("/designer/err.aspx", web.Address.AbsolutePath)
+        Next
+        web.LogIn()
+        web.Get("designer/header.aspx?utm_db_conn=SqlConn")
+        Try
+            web.Get("designer/basics_select.aspx?basicid=1&table=samplemenu")
+            web.Get("designer/csslist_designer.aspx?css=default.css&Subcss=ok")
+            web.Cookies.GetCookies(site)("utmlogin_ok").Expired = True
+            web.Post("CSSOutput", ".default:link { color: red; }", "__EVENTTARGET", "cssSave")
+            Assert.Equal("/designer/err.aspx", web.Address.AbsolutePath)
+        Finally
+            web.Get("designer/header.aspx?utm_db_conn=OleDbConn")
+        End Try
     End Sub
 
     <Fact>
@@ -103,6 +125,7 @@ Public Class DesignerSiteTests
 
     <Fact>
     Public Sub WebConfigEditorShowsTheFileAndSavesAnEdit()
+        web.LogIn()
         web.Get("designer/lic_data.aspx?action=config")
         Dim shown As String = Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(web.Page, "<textarea[^>]*>\r?\n?([^<]*)</textarea>").Groups(1).Value)
         Assert.Contains("<add key=""IframeHeight"" value=""480"" />", shown)

@@ -37,7 +37,7 @@ Inherits System.Web.UI.Page
         End If
     End Sub
     Public Sub Page_Load(ByVal Sender As Object, ByVal e As EventArgs)
-        If Request.Cookies("utmlogin_ok") Is Nothing Then
+        If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
         Update1.Text = rs.GetString("3-update1")

@@ -35,7 +35,7 @@ Public Class basics_select
     Public Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim cookies As HttpCookieCollection
         cookies = Request.Cookies
-        If cookies("utmlogin_ok") Is Nothing Then
+        If Not LoginMark.IsValid(cookies("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
         If Request("basicid") <> "" Then

@@ -27,7 +27,7 @@ Imports System.Web.UI.WebControls
 
     Public Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
         With Me
-            If .Request.Cookies("utmlogin_ok") Is Nothing Then
+            If Not LoginMark.IsValid(.Request.Cookies("utmlogin_ok")) Then
                 Response.Redirect("err.aspx")
             End If
             InsText.Text = rs.GetString("6-instext")

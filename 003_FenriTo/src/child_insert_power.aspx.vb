@@ -39,7 +39,7 @@ public Class child_insert_power
     End Sub
 
     Public Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        If Request.Cookies("utmlogin_ok") Is Nothing Then
+        If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
         Dim sd As Object

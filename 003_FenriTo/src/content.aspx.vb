@@ -90,7 +90,7 @@ Public Class content
 
     Sub Page_Load (ByVal sender As Object, ByVal e As EventArgs)
         Dim Cook As HttpCookieCollection = Request.Cookies
-        If Cook("utmlogin_ok") Is Nothing Then
+        If Not LoginMark.IsValid(Cook("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
         Dim at As String = Request("reload")

@@ -43,10 +43,10 @@ Public Class csslist_designer
     End Sub
 
     Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
+            Response.Redirect("err.aspx")
+        End If
         If Not Page.IsPostBack Then
-            If Request.Cookies("utmlogin_ok") Is Nothing Then
-                Response.Redirect("err.aspx")
-            End If
 
             strdir = Session("strpath") + Session("b_path") + "/styles/"
             Dim str As String = strdir

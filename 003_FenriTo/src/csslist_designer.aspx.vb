@@ -45,12 +45,12 @@ Public Class csslist_designer1
 
     Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
 
+        Dim cookie As HttpCookie = Request.Cookies("utmlogin_ok")
+        If Not LoginMark.IsValid(cookie) Then
+            Response.Redirect("err.aspx")
+        End If
         If Page.IsPostBack = False Then
 
-            Dim cookie As HttpCookie = Request.Cookies("utmlogin_ok")
-            If cookie Is Nothing Then
-                Response.Redirect("err.aspx")
-            End If
             strdir = Session("strpath") + Session("b_path") + "/styles/"
             Dim strdir1 As String = strdir
             Session("strdir") = strdir

@@ -37,7 +37,7 @@ Public Class csslist_ex
     Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
 
         Dim cookie As HttpCookie = Request.Cookies("utmlogin_ok")
-        If cookie Is Nothing Then
+        If Not LoginMark.IsValid(cookie) Then
             Response.Redirect("err.aspx")
         End If
 

@@ -35,11 +35,11 @@ Imports System.Web.UI.HtmlControls
 	End Sub
 
 	Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
+		'Check Cookie
+		If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
+			Response.Redirect("err.aspx")
+		End If
 		If Not Page.IsPostBack Then
-			'Check Cookie
-			If Request.Cookies("utmlogin_ok") Is Nothing Then
-				Response.Redirect("err.aspx")
-			End If
 			strdir = Session("strpath") + Session("b_path") + "/styles/templates/"
 			Session("strdir") = strdir
 			Dim strfollow As String = strdir
@@ -129,10 +129,10 @@ End Class
 		End Sub
 
 		Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
+			If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
+				Response.Redirect("err.aspx")
+			End If
 			If Not Page.IsPostBack
-				If Request.Cookies("utmlogin_ok") is Nothing Then
-					Response.Redirect("err.aspx")
-				End If
 				If Request.QueryString("box") <> "" Then
 					Session("box") = Request("box")
 				End If
@@ -267,7 +267,7 @@ End Class
 	End Sub
 
 	Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
-		If Request.Cookies("utmlogin_ok") Is Nothing Then
+		If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
 			Response.Redirect("err.aspx")
 		End If
 		If Request("box") <> Nothing Then

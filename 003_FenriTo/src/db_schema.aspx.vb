@@ -26,7 +26,7 @@ Public Class db_schema
     End Sub
 
     Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
-        If Request.Cookies("utmlogin_ok") Is Nothing Then
+        If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
         Dim AD As Object

@@ -28,7 +28,7 @@ Public Class drop_node
     End Sub
     Sub Reload_Drop(sender As Object, e As EventArgs)
         Dim cook As HttpCookieCollection = Request.Cookies
-        If cook("utmlogin_ok") Is Nothing Then
+        If Not LoginMark.IsValid(cook("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
         Dim strJavaScript As String = "<script language=javascript>"

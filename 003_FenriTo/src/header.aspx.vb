@@ -37,10 +37,10 @@ Public Class header
         'Login Check
         If Request.Cookies("utmcookie") Is Nothing Then
             Response.Redirect("err.aspx")
-        ElseIf Me.Request.Cookies("utmcookie").Value.ToString = System.Configuration.ConfigurationSettings.AppSettings("Password").ToString Then
+        ElseIf LoginMark.IsValid(Request.Cookies("utmcookie")) Then
             Dim cook As System.Web.HttpCookie = Request.Cookies("utmlogin_ok")
-            If cook Is Nothing Then
-                Response.Cookies("utmlogin_ok").Value = "login"
+            If Not LoginMark.IsValid(cook) Then
+                Response.Cookies("utmlogin_ok").Value = LoginMark.Make("utmlogin_ok")
             End If
         Else
             Response.Redirect("err.aspx")

@@ -65,7 +65,7 @@ Imports Xheo.Licensing
         Dim strStrongBegin As String
         Dim strStrongEnd As String
 
-        If Request.Cookies("utmlogin_ok") Is Nothing Then
+        If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
 

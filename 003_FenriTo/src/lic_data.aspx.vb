@@ -29,6 +29,7 @@ Public Class lic_data
 
         Select Case Request("action")
             Case "config"
+                If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then Response.Redirect("err.aspx")
                 if Not (Page.IsPostBack) then
                     CurWebConfig()
                     licph.Visible = false
@@ -62,6 +63,7 @@ Public Class lic_data
     End Sub
 
     Sub ConfigSave_Click (sender As Object, e As EventArgs)
+        If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then Response.Redirect("err.aspx")
         dim writer as StreamWriter = File.CreateText(Server.MapPath("../web.config"))
         writer.WriteLine(webconfig.Text)
         writer.Close

@@ -27,7 +27,7 @@ Public Class menu
     End Sub
 
     Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
-        If Request.Cookies("utmlogin_ok") Is Nothing Then
+        If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
         ' basics and content load the frame again with this query (its open branches)

@@ -36,7 +36,7 @@ Imports system.Data
 
     Sub Page_Load(ByVal Sender As Object, ByVal e As EventArgs)
         Dim utmcookies As HttpCookieCollection = Request.Cookies
-        If utmcookies("utmlogin_ok") Is Nothing Then : Response.Redirect("err.aspx")
+        If Not LoginMark.IsValid(utmcookies("utmlogin_ok")) Then : Response.Redirect("err.aspx")
         Else
             'cookie is set and valid
         End If

@@ -33,7 +33,7 @@ Private objLicense As System.ComponentModel.License = Nothing
     End Sub
 
     Sub Page_Load(ByVal Sender As Object, ByVal E As EventArgs)
-        If Request.Cookies("utmlogin_ok") Is Nothing Then
+        If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
         Dim fm

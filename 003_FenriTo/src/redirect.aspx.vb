@@ -25,7 +25,7 @@ Public Class redirect
   Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
         Dim cook As HttpCookie
         cook = Request.Cookies("utmlogin_ok")
-        If cook Is Nothing Then
+        If Not LoginMark.IsValid(cook) Then
             Response.Redirect("err.aspx")
         End If
         If Request("m_sel") <> "" Then

@@ -42,7 +42,7 @@ Public Class remove_cache
 
     Sub Page_Load(Sender As Object, E As EventArgs)
         Dim cookieColl As HttpCookieCollection = Request.Cookies
-        if cookieColl("utmlogin_ok") is nothing then response.redirect("err.aspx")
+        if Not LoginMark.IsValid(cookieColl("utmlogin_ok")) then response.redirect("err.aspx")
 
         If Cache.Item("utm_db_conn").ToString = "OleDbConn" Then
             strdir = Session("strpath").ToString & Session("b_path").ToString & "/menus_oledb/"
@@ -100,7 +100,7 @@ Public Class remove_cache
 '=================================================================================================
     public sub RefreshCache(ByVal sender As Object, ByVal e As EventArgs)
         Dim cookieColl As HttpCookieCollection = Request.Cookies
-        if cookieColl("utmlogin_ok") is nothing then response.redirect("err.aspx")
+        if Not LoginMark.IsValid(cookieColl("utmlogin_ok")) then response.redirect("err.aspx")
 
         If Page.IsPostBack Then
             Cache.Remove("CalveTra" + Session("table"))

@@ -29,7 +29,7 @@ Public Class show_ascx
 
     Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
         Dim cook As System.Web.HttpCookie = Request.Cookies("utmlogin_ok")
-        If cook Is Nothing Then
+        If Not LoginMark.IsValid(cook) Then
             Response.Redirect("err.aspx")
         End If
         If Request("ascx") <> "" Then

@@ -29,10 +29,10 @@ Public Class start_menu
     Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
         If Page.IsPostBack = False Then
             If Request.Cookies("utmcookie") Is Nothing Then
-            ElseIf Me.Request.Cookies("utmcookie").Value.ToString = System.Configuration.ConfigurationSettings.AppSettings("Password").ToString Then
+            ElseIf LoginMark.IsValid(Request.Cookies("utmcookie")) Then
                 Dim cook As System.Web.HttpCookie = Request.Cookies("utmlogin_ok")
-                If cook Is Nothing Then
-                    Response.Cookies("utmlogin_ok").Value = "login"
+                If Not LoginMark.IsValid(cook) Then
+                    Response.Cookies("utmlogin_ok").Value = LoginMark.Make("utmlogin_ok")
                 End If
             End If
         End If
@@ -48,8 +48,8 @@ Public Class start_menu
             Dim upass As String = UserPass.Value
             If uname = ConfigurationSettings.AppSettings("Username") And _
                upass = ConfigurationSettings.AppSettings("Password") Then
-                Response.Cookies("utmlogin_ok").Value = "login"
-                Response.Cookies("utmcookie").Value = ConfigurationSettings.AppSettings("Password")
+                Response.Cookies("utmlogin_ok").Value = LoginMark.Make("utmlogin_ok")
+                Response.Cookies("utmcookie").Value = LoginMark.Make("utmcookie")
                 Dim exp As DateTime = Now()
                 Dim exp_tage As System.Collections.Specialized.NameValueCollection = System.Configuration.ConfigurationSettings.AppSettings
                 Response.Cookies("utmcookie").Expires = exp.AddDays(CInt(exp_tage("CookieExp")))
