@@ -52,7 +52,7 @@ Public Class lic_data
     Sub Page_Error(Source As Object, E As EventArgs)
         Dim errmess As String
         errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        response.redirect("error.aspx?errmess=" & errmess)
+        response.redirect("error.aspx?errmess=" & Server.UrlEncode(errmess))
     End Sub
 
     Private Sub CurWebConfig()

@@ -47,7 +47,7 @@ Imports system.Data
     End Sub
     Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim errm As String = Replace(Server.GetLastError.ToString(), Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" + errm)
+        Response.Redirect("error.aspx?errmess=" + Server.UrlEncode(errm))
     End Sub
     Private Sub get_css()
         strASQL = "SELECT * FROM basics where b_menu='" & Replace(CStr(Session("table")), "'", "''") & "'"

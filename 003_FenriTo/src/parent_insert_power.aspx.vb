@@ -54,7 +54,7 @@ Private objLicense As System.ComponentModel.License = Nothing
         Dim strOutput, strMess As String
         strOutput = Server.GetLastError.ToString
         strMess = Replace(strOutput, Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & strMess)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(strMess))
     End Sub
 
     Private Sub Statistik()

@@ -40,7 +40,7 @@ Public Class start_menu
     Overridable Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim mystr As String
         mystr = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & mystr)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(mystr))
     End Sub
     Sub Login_Click(ByVal Src As Object, ByVal E As EventArgs)
         If Page.IsPostBack Then
