@@ -204,7 +204,7 @@ Public Class PanelVersionTests
     End Sub
 
     <Fact>
-    Public Sub ReportsTheCurrentOrANewVersion()
+    Public Sub ReportsTheCurrentOrANewVersionOrThatTheServiceIsOutOfReach()
         PointAtAndClick()
         Assert.Equal("Sie haben die aktuellste Version. Ein erneuter Download ist nicht nötig!", form.Controls.Find("Label5", True)(0).Text)
         Assert.False(form.Controls.Find("Button5", True)(0).Visible)
@@ -227,6 +227,16 @@ Public Class PanelVersionTests
             Assert.True(form.Controls.Find("Button5", True)(0).Visible)
         Finally
             IO.File.WriteAllText(config, shipped)
+        End Try
+        ' No service behind the proxy: the panel stays and says so, and offers no download.
+        Dim proxy As Net.IWebProxy = Net.WebRequest.DefaultWebProxy
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:1")
+        Try
+            PointAtAndClick()
+            Assert.Equal("Ein Versionsabgleich ist derzeit nicht möglich! Bitte versuchen Sie es später wieder.", form.Controls.Find("Label5", True)(0).Text)
+            Assert.False(form.Controls.Find("Button5", True)(0).Visible)
+        Finally
+            Net.WebRequest.DefaultWebProxy = proxy
         End Try
     End Sub
 End Class

@@ -202,7 +202,13 @@ Public Class panel
                     ' folder, e.g. "D:\Setup\Menu.dll" with Label3 "D:\Setup" becomes
                     ' "C:\...\bin\Menu.dll". True overwrites existing files, so an update replaces
                     ' older DLLs and licences.
-                    System.IO.File.Copy(Dateien(i), Replace(Dateien(i), Me.Label3.Text + "\", FileName), True)
+                    Try
+                        System.IO.File.Copy(Dateien(i), Replace(Dateien(i), Me.Label3.Text + "\", FileName), True)
+                    Catch ex As Exception
+                        Me.Label4.Text = "Error: " + ex.Message
+                        Me.Label4.Visible = True
+                        Exit Sub
+                    End Try
                 End If
             Next i
             Exit Sub
@@ -256,7 +262,13 @@ Public Class panel
                 ' ist die Datei im Verzeichnis eine DLL Datei ?
                 If Microsoft.VisualBasic.Right(LCase(Dateien(i)), 4) = ".dll" Or _
                    Microsoft.VisualBasic.Right(LCase(Dateien(i)), 4) = ".lic" Then
-                    System.IO.File.Copy(Dateien(i), Replace(Dateien(i), Me.Label3.Text + "\", FileName), True)
+                    Try
+                        System.IO.File.Copy(Dateien(i), Replace(Dateien(i), Me.Label3.Text + "\", FileName), True)
+                    Catch ex As Exception
+                        Me.Label4a.Text = "Error: " + ex.Message
+                        Me.Label4a.Visible = True
+                        Exit Sub
+                    End Try
                 End If
             Next i
             Exit Sub
@@ -371,10 +383,10 @@ Public Class panel
         'Hilfe // Öffnen der lokalen Version des IIS Managers
         Try
             ' If starting the console from the first path throws, the older Windows folder is
-            ' tried. An error there is not caught.
+            ' tried. An error there is swallowed by OpenIE.
             Diagnostics.Process.Start("C:\Windows\System32\inetsrv\iis.msc")
         Catch
-            Diagnostics.Process.Start("C:\WINNT\System32\inetsrv\iis.msc")
+            OpenIE("C:\WINNT\System32\inetsrv\iis.msc")
         End Try
     End Sub
 
@@ -452,18 +464,24 @@ Public Class panel
 
         Dim objVC As New FenriTo.CheckVers
         Try
-            ' If Version() throws, the exception text goes to Label5 and VersionCurrent stays
-            ' Nothing, and that value is still sent to the service below.
+            ' If Version() throws, the exception text goes to Label5 and the service is not asked.
             VersionCurrent = objVC.Version()
         Catch ex As Exception
             Me.Label5.Text = ex.ToString
+            Exit Sub
         End Try
 
         ' Aufruf des Webservices
         Dim result As New www.brinevan.com.Service1
         ' The web service call is synchronous, so the window does not respond until the reply
-        ' arrives.
-        blnVerIsNew = CBool(result.CheckVersion(VersionCurrent))
+        ' arrives. If the service cannot be reached, Label5 says so.
+        Try
+            blnVerIsNew = CBool(result.CheckVersion(VersionCurrent))
+        Catch ex As Exception
+            Me.Label5.Visible = True
+            Me.Label5.Text = "Ein Versionsabgleich ist derzeit nicht möglich! Bitte versuchen Sie es später wieder."
+            Exit Sub
+        End Try
         If blnVerIsNew = True Then
             Me.Label5.Visible = True
             Me.Label5.Text = "Es ist eine neue Version verfügbar. Klicken Sie den Download Button! Bevor Sie die aktuelle Verson installieren können, müssen Sie die alte Version deinstalliern. Nutzen Sie hierzu die Software Funktion in der Systemsteuerung."
