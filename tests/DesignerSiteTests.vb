@@ -82,7 +82,7 @@ Public Class DesignerSiteTests
         web.LogIn()
         web.Get("designer/header.aspx?utm_db_conn=OleDbConn")
         For i As Integer = 1 To 30
-            Assert.Contains("OleDb%20is%20not%20implemented", web.Get("designer/basics_select.aspx") & web.Address.Query)
+            Assert.Contains("OleDb+is+not+implemented", web.Get("designer/basics_select.aspx") & web.Address.Query)
         Next
         Assert.Contains("<iframe name=""header"" src=""header.aspx""", web.Get("designer/default.aspx"))
     End Sub

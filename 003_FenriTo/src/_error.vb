@@ -47,7 +47,8 @@ Public Class _error
     Sub Page_Error(Source As Object, E As EventArgs)
         Dim errmess As String
         errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        response.redirect("error.aspx?errmess=" & errmess)
+        ' An error of this page while it shows a message is left to the host: no redirect to itself again.
+        If Request("errmess") = "" Then response.redirect("error.aspx?errmess=" & Server.UrlEncode(errmess))
     End Sub
 
 End Class

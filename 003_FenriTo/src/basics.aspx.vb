@@ -48,7 +48,7 @@ Inherits System.Web.UI.Page
     Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim strErrorType As String
         strErrorType = Replace(Server.GetLastError().ToString(), Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & strErrorType)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(strErrorType))
     End Sub
     ' The view reads UR while it is drawn: its reader (and connection) is closed when the page unloads.
     Sub Page_Unload(ByVal Source As Object, ByVal E As EventArgs)
@@ -253,7 +253,7 @@ Inherits System.Web.UI.Page
             savemeup.UpdateBasics(strAConn, b_id, b_path, b_tablebgcolor, b_altcellbg, b_tablewidth, b_cellspacing, b_cellpadding, b_rowheight, b_treespace, b_showimages, b_imagewidth, b_imageheight, b_plusminus, b_automenu, b_autoexpand, b_querystring, b_frameset, b_contentframe, b_ie_dhtmlmenu, b_allnodesvisible, b_reserve, b_anchor, b_cssfile)
             savemeup = Nothing
             If UR("b_ie_dhtmlmenu") <> Request.Params("b_ie_dhtmlmenu") Then
-                Dim url As String = Replace(Request.Url.AbsoluteUri, "basics.aspx", "m_size.aspx") & "?table=" & Session("table")
+                Dim url As String = Replace(Request.Url.AbsoluteUri, "basics.aspx", "m_size.aspx") & "?table=" & Server.UrlEncode(Session("table"))
                 Dim wreq As System.Net.WebRequest = System.Net.WebRequest.Create(url)
                 Dim wresp As System.Net.WebResponse = wreq.GetResponse()
                 Dim sr As New StreamReader(wresp.GetResponseStream())

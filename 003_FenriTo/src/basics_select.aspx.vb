@@ -58,7 +58,7 @@ Public Class basics_select
         Dim merror As String
         Dim lasterr As Exception = Server.GetLastError()
         merror = Replace(lasterr.ToString, Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & merror)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(merror))
     End Sub
 
     Private Sub BasicListGet()
@@ -92,17 +92,20 @@ Public Class basics_select
             strAConn = GlobConn.SqlConn
         End If
         ra = AD.GetData(strAConn, strSelect)
-        ra.Read()
-        AD = Nothing
-        If Request.ApplicationPath = "/" Then
-            strApath = ""
-        Else
-            strApath = Request.ApplicationPath
-        End If
-        Session("strpath") = strApath
-        Session("b_path") = ra("b_path")
+        Try
+            ra.Read()
+            AD = Nothing
+            If Request.ApplicationPath = "/" Then
+                strApath = ""
+            Else
+                strApath = Request.ApplicationPath
+            End If
+            Session("strpath") = strApath
+            Session("b_path") = ra("b_path")
 
-        ra.Close()
+        Finally
+            ra.Close()
+        End Try
         ra = Nothing
 
         '-------------------------------------------------------------------

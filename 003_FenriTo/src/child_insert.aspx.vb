@@ -40,7 +40,7 @@ Imports System.Web.UI.WebControls
 
     Sub Page_Error(ByVal [Source] As Object, ByVal E As EventArgs)
         Dim the_error As String = Replace(Server.GetLastError.ToString(), Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & the_error)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(the_error))
     End Sub
 
     Private Sub Read()

@@ -57,7 +57,7 @@ public Class child_insert_power
 
     Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim strerrmess As String = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & strerrmess)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(strerrmess))
     End Sub
 
     Private Sub read_struc()

@@ -148,7 +148,7 @@ Public Class content
     Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim errorMsg as String
         errorMsg = Replace(Server.GetLastError().ToString(), Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & errorMsg)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(errorMsg))
     End Sub
     ' The view reads UR while it is drawn: its reader (and connection) is closed when the page unloads.
     Sub Page_Unload(ByVal Source As Object, ByVal E As EventArgs)
@@ -415,8 +415,10 @@ Public Class content
                 result_bach=result_bach & TheRow("m_id") & ","
             End If
         Next
-        result_bach=Left(result_bach,Len(result_bach)-1)
-        ConnAdminOle.ColLevel(Session("table"),strAConn,Col_Param,Col_Table,result_bach)
+        If result_bach<>"" Then
+            result_bach=Left(result_bach,Len(result_bach)-1)
+            ConnAdminOle.ColLevel(Session("table"),strAConn,Col_Param,Col_Table,result_bach)
+        End If
         ConnAdminOle=Nothing
         Col_Layer()
     End Sub

@@ -28,6 +28,6 @@ Public Class err
     Sub Page_Error(Source As Object, E As EventArgs)
         Dim errmess As String
         errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        response.redirect("error.aspx?errmess=" & errmess)
+        response.redirect("error.aspx?errmess=" & Server.UrlEncode(errmess))
     End Sub
 End Class

@@ -30,7 +30,7 @@ Public Class header
     Overridable Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim mystr As String
         mystr = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & mystr)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(mystr))
     End Sub
     Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
 
@@ -119,7 +119,7 @@ Public Class header
     Sub CheckSize(ByVal Source As Object, ByVal E As EventArgs)
         Dim uri As Uri = Request.Url
         Dim loc As String = uri.GetLeftPart(UriPartial.Path)
-        Dim newloc As String = Replace(loc, "header.aspx", "m_size.aspx") & "?table=" & Session("table")
+        Dim newloc As String = Replace(loc, "header.aspx", "m_size.aspx") & "?table=" & Server.UrlEncode(Session("table"))
 
         Dim req As Net.WebRequest = Net.WebRequest.Create(newloc)
         Dim resp As Net.WebResponse = req.GetResponse()

@@ -28,7 +28,7 @@ Public Class index
     Overridable Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim mystr As String
         mystr = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & mystr)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(mystr))
     End Sub
     Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs)
         Dim lic As New slidemenu

@@ -35,6 +35,6 @@ Public Class redirect
     Overridable Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim mystr As String
         mystr = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & mystr)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(mystr))
     End Sub
 End Class

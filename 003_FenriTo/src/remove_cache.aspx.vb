@@ -173,7 +173,7 @@ Public Class remove_cache
   '=====================
   Sub Page_Error(source as Object, E as EventArgs)
     Dim error1 As String = Replace(Server.GetLastError().ToString(), Environment.NewLine, " ")
-    Response.Redirect("error.aspx?errmess=" & error1)
+    Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(error1))
   End Sub
 '=================================================================================================
 
@@ -198,10 +198,13 @@ Public Class remove_cache
                 strAConn = GlobConn.SqlConn
             End If
         reader = allbasics.GetData(strAConn, AllJoin)
-        reader.Read()
-        allbasics = Nothing
-        Session("pre_path") = reader("b_path")
-        reader.Close()
+        Try
+            reader.Read()
+            allbasics = Nothing
+            Session("pre_path") = reader("b_path")
+        Finally
+            reader.Close()
+        End Try
         reader = Nothing
         CreateScripts()
     End Sub

@@ -83,11 +83,12 @@ Inherits System.Web.UI.Page
                 End If
                 .ContentType = "image/gif"
                 image.Save(.OutputStream, System.Drawing.Imaging.ImageFormat.Gif)
+                image.Dispose()
+                stream.Close()
                 .Flush()
                 .End()
             End With
         End With
-        stream.Close()
     End Sub
 
     'METODO QUE DEVUELVE UN SCRIPT DEL ARCHIVO DE RECURSOS DEL DESIGNER
@@ -125,10 +126,10 @@ Inherits System.Web.UI.Page
             End If
             .ContentType = "text/javascript"
             .Write(Acceso.ReadToEnd())
+            Acceso.Close()
             .Flush()
             .End()
         End With
-        Acceso.Close()
     End Sub
 
     'METODO QUE DEVUELVE HOJAS DE ESTILOS DEL ARCHIVO DE RECURSOS DEL DESIGNER
@@ -168,10 +169,10 @@ Inherits System.Web.UI.Page
             End If
             .ContentType = "text/css"
             .Write(Acceso.ReadToEnd())
+            Acceso.Close()
             .Flush()
             .End()
         End With
-        Acceso.Close()
     End Sub
 
     'METODO QUE DEVUELVE EL SCRIPT DE UN MENU DEL ARCHIVO DE RECURSOS DEL DESIGNER
@@ -206,7 +207,7 @@ Inherits System.Web.UI.Page
         Dim Acceso As New System.IO.StreamReader(thisAssembly.GetManifestResourceStream(resourceName))
         Dim Java As String = Acceso.ReadToEnd
         Acceso.Close()
-        Java = Replace(Java, "#MENU#", manifestResourceName)
+        Java = Replace(Java, "#MENU#", HttpUtility.JavaScriptStringEncode(manifestResourceName))
         With HttpContext.Current.Response
             If addCachingHeaders Then
                 .Cache.SetExpires(Date.Now.AddHours(2))

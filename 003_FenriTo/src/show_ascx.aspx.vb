@@ -55,7 +55,7 @@ Public Class show_ascx
     Overridable Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim mystr As String
         mystr = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & mystr)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(mystr))
     End Sub
     Private Function IsInsideFolder(ByVal filePath As String, ByVal folderPath As String) As Boolean
         Dim fullFile As String = System.IO.Path.GetFullPath(filePath)

@@ -21,6 +21,6 @@ Public Class start_content
     Sub Page_Error(Source As Object, E As EventArgs)
         Dim errmess As String
         errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        response.redirect("error.aspx?errmess=" & errmess)
+        response.redirect("error.aspx?errmess=" & Server.UrlEncode(errmess))
     End Sub
 End Class
