@@ -26,17 +26,20 @@ Public Class DesignerToolsTests
         If menuOpened Then web.Get("designer/header.aspx?utm_db_conn=OleDbConn")
     End Sub
 
+    ' A picker's box names the opener's field that a ticked entry fills; it stays a string in the handler.
+    Private Const Fill As String = "onClick=""opener.document.forms[0].elements['m\&quot;url'].value=this.value"""
+
     <Fact>
     Public Sub FileBrowserListsTheApplicationsFolders()
-        web.Get("designer/filebrowser.aspx?box=pick(this)")
+        web.Get("designer/filebrowser.aspx?box=m%22url")
         Dim d As String = Uri.EscapeDataString(host.Folder).ToLower()
         Assert.Contains("<a href=""filebrowser.aspx?d=" & d & "%2fdesigner"" class=""entry"">designer</a>", web.Page)
-        Assert.Contains("<input type=""checkbox"" name=""check"" value=""/resserver.aspx"" onClick=""pick(this)"">&nbsp;resserver.aspx", web.Page)
+        Assert.Contains("<input type=""checkbox"" name=""check"" value=""/resserver.aspx"" " & Fill & ">&nbsp;resserver.aspx", web.Page)
         Assert.Contains("<img src=""images/file.gif"">&nbsp;web.config", web.Page)
         Assert.Contains("<a id=""upLink1"">", web.Page)
         web.Get("designer/filebrowser.aspx?d=" & d & "%2Fdesigner")
         Assert.Contains("<a id=""upLink1"" href=""filebrowser.aspx?d=" & d & """>Up one folder</a>", web.Page)
-        Assert.Contains("value=""/designer/imagelist.aspx"" onClick=""pick(this)""", web.Page)
+        Assert.Contains("value=""/designer/imagelist.aspx"" " & Fill, web.Page)
         For Each outside As String In {"%2Fetc", d & "%2F..%2F"}
             Assert.Contains("Folder: <b>" & host.Folder & "/</b>", web.Get("designer/filebrowser.aspx?d=" & outside))
         Next
@@ -109,13 +112,13 @@ Public Class DesignerToolsTests
     <Fact>
     Public Sub StylePickersListTheStylesWithCheckboxesAndTestStyles()
         OpenSampleMenu()
-        web.Get("designer/csslist_ex.aspx?box=pick(this)&css=default.css&lt=default")
+        web.Get("designer/csslist_ex.aspx?box=m%22url&css=default.css&lt=default")
         Assert.Contains("<link href=/samplemenu/styles/default.css rel=""stylesheet""", web.Page)
-        Assert.Contains("<div  class=""ColumnDIV""><input type=""checkbox"" value=""default"" onClick=""pick(this)"">&nbsp;<a href=""csslist_ex.aspx?style=default"">Test Style</a>", web.Page)
+        Assert.Contains("<div  class=""ColumnDIV""><input type=""checkbox"" value=""default"" " & Fill & ">&nbsp;<a href=""csslist_ex.aspx?style=default"">Test Style</a>", web.Page)
         Assert.DoesNotContain("defaultActive", web.Page)
         Assert.Contains("<a href=""#"" class=""default"">Test style</a>", web.Get("designer/csslist_ex.aspx?style=default"))
-        web.Get("designer/csslist_td.aspx?box=pick(this)&css=default.css&td=td-default")
-        Assert.Contains("bgcolor=""#ffcc00""><input type=""checkbox"" value=""td-default"" onClick=""pick(this)"">&nbsp;<strong>.td-default</strong>", web.Page)
+        web.Get("designer/csslist_td.aspx?box=m%22url&css=default.css&td=td-default")
+        Assert.Contains("bgcolor=""#ffcc00""><input type=""checkbox"" value=""td-default"" " & Fill & ">&nbsp;<strong>.td-default</strong>", web.Page)
         web.Get("designer/csslist1.aspx?css=default.css")
         Assert.Contains("<td width=""45%"" class=""td-default"">", web.Page)
         Assert.Contains("<a href=""csslist1.aspx?style=default#a1"">Test Style</a>", web.Page)
@@ -130,11 +133,13 @@ Public Class DesignerToolsTests
         web.Get("designer/csstemplates.aspx")
         Assert.Contains("<a href=""csstemplates.aspx?css=td_temp.css&Subcss=ok"">Edit</a>", web.Page)
         web.Post("csspass", "wrong", "SetPass", "OK")
-        Assert.DoesNotContain(".#style#:link", web.Get("designer/csstemplates.aspx?css=style_temp.css&Subcss=ok"))
-        web.Get("designer/csstemplates.aspx")
-        web.Post("csspass", "css", "SetPass", "OK")
-        Assert.Contains(".#style#:link {", web.Get("designer/csstemplates.aspx?css=style_temp.css&Subcss=ok"))
         Try
+            Assert.DoesNotContain(".#style#:link", web.Get("designer/csstemplates.aspx?css=style_temp.css&Subcss=ok"))
+            web.Post("CSSOutput", ".#style#:link { color: red; }", "__EVENTTARGET", "cssSave")
+            Assert.Equal(original, IO.File.ReadAllText(template))
+            web.Get("designer/csstemplates.aspx")
+            web.Post("csspass", "css", "SetPass", "OK")
+            Assert.Contains(".#style#:link {", web.Get("designer/csstemplates.aspx?css=style_temp.css&Subcss=ok"))
             web.Post("CSSOutput", ".#style#:link { color: red; }", "__EVENTTARGET", "cssSave")
             Assert.Equal(".#style#:link { color: red; }", IO.File.ReadAllText(template).Trim())
         Finally
@@ -149,10 +154,15 @@ Public Class DesignerToolsTests
         IO.Directory.CreateDirectory(folder)
         Try
             Assert.Contains("<a href=""imagelist.aspx?dir=testdir"">testdir</a>", web.Get("designer/imagelist.aspx"))
-            Assert.Contains("<strong>/m_i/testdir/</strong>", web.Get("designer/imagelist.aspx?dir=testdir"))
+            IO.Directory.CreateDirectory(folder & "a&b")
+            Assert.Contains("<strong>/m_i/testdir/a&amp;b/</strong>", web.Get("designer/imagelist.aspx?dir=testdir%2Fa%26b"))
+            Assert.Contains("<strong>/m_i/testdir/</strong>", web.Get("designer/imagelist.aspx?dir=testdir&box=m%22url"))
             Upload("test.gif", IO.File.ReadAllBytes(host.Folder & "/designer/images/file.gif"))
             Assert.True(IO.File.Exists(folder & "test.gif"))
+            Upload("notes.txt", Text.Encoding.ASCII.GetBytes("notes"))
+            Assert.False(IO.File.Exists(folder & "notes.txt"))
             Assert.Contains("<a href=""imagelist.aspx?FileDelete=test.gif&dir=self"">Delete</a>", web.Get("designer/imagelist.aspx?dir=self"))
+            Assert.Contains("value=""testdir/test.gif"" " & Fill & ">", web.Page)
             web.Get("designer/imagelist.aspx?FileDelete=../../styles/default.css&dir=self")
             Assert.True(IO.File.Exists(styles & "default.css"))
             web.Get("designer/imagelist.aspx?FileDelete=test.gif&dir=self")

@@ -95,7 +95,7 @@ Public Class csslist_designer
     Sub Page_Error(ByVal Source As Object, ByVal e As System.EventArgs)
         Dim ErrMessage As String
         ErrMessage = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" + ErrMessage)
+        Response.Redirect("error.aspx?errmess=" + Server.UrlEncode(ErrMessage))
     End Sub
 
     Private Function StyleFileName(ByVal name As String) As String

@@ -103,7 +103,7 @@ Public Class csslist_designer1
 
     Public Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim strerror As String = Replace(Server.GetLastError.ToString(), Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" + strerror)
+        Response.Redirect("error.aspx?errmess=" + Server.UrlEncode(strerror))
     End Sub
 
     ' take the style to delete from the given parameter

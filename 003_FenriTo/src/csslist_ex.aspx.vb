@@ -58,12 +58,16 @@ Public Class csslist_ex
 
         Dim strReadCSS As String
 
-        strReadCSS = objStreamReader.ReadToEnd()
+        Try
+            strReadCSS = objStreamReader.ReadToEnd()
+        Finally
+            objStreamReader.Close()
+        End Try
 
         Dim lCommentText As String
         lCommentText = Left(Session("css"), Len(Session("css")) - 4)
         strReadCSS = strReadCSS.Replace(vbCrLf, "<br>")
-        Dim xRegex As New Regex("(." + lCommentText + "[^ \t\n]*):")
+        Dim xRegex As New Regex("(." + Regex.Escape(lCommentText) + "[^ \t\n]*):")
 
 
         Dim xMatches As MatchCollection
@@ -88,7 +92,8 @@ Public Class csslist_ex
                     divClass = ""
                 End If
                 If Not styleTested = xMatch.Value Then
-                    strLink = strLink + "<div " + divClass & "><input type=""checkbox"" value=""" + cssName + """ onClick=""" + Session("box") + """>&nbsp;<a href=""csslist_ex.aspx?style=" + cssName + """>Test Style</a>&nbsp;&nbsp;&nbsp;<strong>" + cssName + "</strong></div>"
+                    ' A ticked style fills the opener's field that box names.
+                    strLink = strLink + "<div " + divClass & "><input type=""checkbox"" value=""" + cssName + """ onClick=""opener.document.forms[0].elements['" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Session("box"))) + "'].value=this.value"">&nbsp;<a href=""csslist_ex.aspx?style=" + cssName + """>Test Style</a>&nbsp;&nbsp;&nbsp;<strong>" + cssName + "</strong></div>"
                 End If
             End If
             styleTested = xMatch.Value
@@ -100,7 +105,6 @@ Public Class csslist_ex
             Session("teststyle") = ""
             lblCSSOutput.Text = strReadCSS
         End If
-        objStreamReader.Close()
         If Request.Params("style") <> "" Then
             set_teststyle()
         End If
@@ -109,7 +113,7 @@ Public Class csslist_ex
 
     Public Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim strerror As String = Replace(Server.GetLastError.ToString(), Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" + strerror)
+        Response.Redirect("error.aspx?errmess=" + Server.UrlEncode(strerror))
     End Sub
 
     Private Sub set_teststyle()

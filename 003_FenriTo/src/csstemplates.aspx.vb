@@ -63,7 +63,7 @@ Imports System.Web.UI.HtmlControls
 	Sub Page_Error(Source As Object, E As EventArgs)
 		Dim errmess As String
 		errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-		Response.Redirect("error.aspx?errmess=" & errmess)
+		Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(errmess))
 	End Sub
 
 	Private Sub csslist()
@@ -79,9 +79,11 @@ Imports System.Web.UI.HtmlControls
 	End Sub
 
 	Sub cssSave_Click(ByVal sender As Object, ByVal e As EventArgs)
-		Dim strout As StreamWriter = File.CreateText(MapStylePath(Session("strdir"), Session("cssfile1")))
-		strout.WriteLine(CSSOutput.Text)
-		strout.Close()
+		If Session("csspass") <> "" Then
+			Dim strout As StreamWriter = File.CreateText(MapStylePath(Session("strdir"), Session("cssfile1")))
+			strout.WriteLine(CSSOutput.Text)
+			strout.Close()
+		End If
 	End Sub
 
 	Private Function MapStylePath(ByVal baseDir As String, ByVal name As String) As String
@@ -169,7 +171,7 @@ End Class
 		Sub Page_Error(Source As Object, E As EventArgs)
 			Dim errmess As String
 			errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-			Response.Redirect("error.aspx?errmess=" & errmess)
+			Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(errmess))
 		End Sub
 
 		Private Sub csslist()
@@ -210,7 +212,7 @@ End Class
 			Dim textred As String
 			Dim loopidz As Match
 
-			Dim regexObj As New Regex("(." & cssname & "[^ \t\n]*):")
+			Dim regexObj As New Regex("(." & Regex.Escape(cssname) & "[^ \t\n]*):")
 			Dim matchResults As MatchCollection
 			matchResults = regexObj.Matches(text22)		'found items
 			Dim allfound As String = ""
@@ -297,7 +299,8 @@ End Class
 			Else
 				InputCheck = ""
 			End If
-			allfound = allfound + "<tr><td width=""50%"" " + InputCheck & "><input type=""checkbox"" value=""" + Replace(loopidz.Value, ".", "") + """ onClick=""" + Session("box") + """>&nbsp;<strong>" + loopidz.Value + "</strong></td><td width=""45%"" class=""" + Replace(loopidz.Value, ".", "") + """>&nbsp;</td><td width=""5%"">&nbsp;</td></tr>"
+			' A ticked style fills the opener's field that box names.
+			allfound = allfound + "<tr><td width=""50%"" " + InputCheck & "><input type=""checkbox"" value=""" + Replace(loopidz.Value, ".", "") + """ onClick=""opener.document.forms[0].elements['" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Session("box"))) + "'].value=this.value"">&nbsp;<strong>" + loopidz.Value + "</strong></td><td width=""45%"" class=""" + Replace(loopidz.Value, ".", "") + """>&nbsp;</td><td width=""5%"">&nbsp;</td></tr>"
 		Next
 		allfound = allfound & "</table>"
 		lblNicerOutput.Text = "<link href=" & strdir & " rel=""stylesheet"" type=""text/css"">" & allfound
@@ -322,7 +325,7 @@ End Class
 	Sub Page_Error(Source As Object, E As EventArgs)
 		Dim errmess As String
 		errmess = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-		Response.Redirect("error.aspx?errmess=" & errmess)
+		Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(errmess))
 	End Sub
 
 End Class

@@ -92,8 +92,9 @@ Public Class filebrowser
                     End If
                     txtListing.Text = txtListing.Text & "<tr><td width=""50%"">"
                     If file_check = True Then
+                        ' A ticked page fills the opener's field that box names.
                         txtListing.Text += "&nbsp;<input type=""checkbox"" name=""check"" value=""" & Server.HtmlEncode(strRelPath & _
-                        currentFiles(i).Name) & """ onClick=""" & Server.HtmlEncode(CStr(Session("box"))) & """>&nbsp;"
+                        currentFiles(i).Name) & """ onClick=""opener.document.forms[0].elements['" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(CStr(Session("box")))) & "'].value=this.value"">&nbsp;"
                     Else
                         txtListing.Text = txtListing.Text & "&nbsp;&nbsp;<img src=""images/file.gif"">&nbsp;"
                     End If

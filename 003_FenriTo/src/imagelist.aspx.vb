@@ -124,11 +124,11 @@ Imports Xheo.Licensing
             myList.Add("<img src=""" + Session("idir") + "sys/folderopen.gif"" align=""absmiddle"">&nbsp;<a href=""imagelist.aspx?dir=default""><strong>" & _
                 rs.GetString("18-general") & " ""m_i"" " & rs.GetString("18-folder") & _
                 "</strong></a><br>&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;" & rs.GetString("18-open") & _
-                ": <strong>" + Session("imgroot") + Session("sdir") + "</strong>")
+                ": <strong>" + Server.HtmlEncode(Session("imgroot") & Session("sdir")) + "</strong>")
 
             For intLoopCount = 0 To dirs.Length - 1
 
-                If InStr(Session("sdir"), dirs(intLoopCount).Name) >= 1 Then
+                If InStr(Session("sdir"), dirs(intLoopCount).Name & "/") = 1 Then
                     strIcon = "sys/folderopen.gif"
                     strStrongBegin = "<strong>"
                     strStrongEnd = "</strong>"
@@ -151,7 +151,7 @@ Imports Xheo.Licensing
 
                 For i = 0 To dirs1.Length - 1
 
-                    If InStr(Session("sdir"), dirs1(i).Name) >= 1 Then
+                    If InStr(Session("sdir"), dirs(intLoopCount).Name & "/" & dirs1(i).Name & "/") = 1 Then
                         strIcon = "sys/folderopen.gif"
                         strStrongBegin = "<strong>"
                         strStrongEnd = "</strong>"
@@ -174,7 +174,7 @@ Imports Xheo.Licensing
 
                     For y = 0 To dirs2.Length - 1
 
-                        If InStr(Session("sdir"), dirs2(y).Name) >= 1 Then
+                        If InStr(Session("sdir"), dirs(intLoopCount).Name & "/" & dirs1(i).Name & "/" & dirs2(y).Name & "/") = 1 Then
                             strIcon = "sys/folderopen.gif"
                             strStrongBegin = "<strong>"
                             strStrongEnd = "</strong>"
@@ -237,9 +237,9 @@ Imports Xheo.Licensing
                                 "<font face=""arial"" size=""1"">" & drImages.Width & _
                                 "x" & drImages.Height & "</font></td>" & _
                                 "<td width=""10%""  align=""left""><input type=""checkbox"" name=""check"" value=""" & _
-                                strquerystring & Path.GetFileName(Item) & """ onClick=""" & _
-                                Session("box") & """></td><td width=""40%""  align=""left"">" & _
-                                "<div class=""text""><a href=""imagelist.aspx?FileDelete=" & Path.GetFileName(Item) & _
+                                strquerystring & Path.GetFileName(Item) & """ onClick=""opener.document.forms[0].elements['" & _
+                                HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Session("box"))) & "'].value=this.value""></td><td width=""40%""  align=""left"">" & _
+                                "<div class=""text""><a href=""imagelist.aspx?FileDelete=" & Server.UrlEncode(Path.GetFileName(Item)) & _
                                 "&dir=self"">" & rs.GetString("18-del") & "</a>&nbsp;&nbsp;" & Path.GetFileName(Item) & "</div>" & _
                                 "</td></tr></table>"
 
@@ -265,7 +265,7 @@ Imports Xheo.Licensing
 
     Public Sub Page_Error(ByVal Source As Object, ByVal E As EventArgs)
         Dim strError As String = Replace(Server.GetLastError.ToString, Environment.NewLine, " ")
-        Response.Redirect("error.aspx?errmess=" & strError)
+        Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(strError))
     End Sub
 
 
@@ -282,7 +282,8 @@ Imports Xheo.Licensing
                 filetype = Request.Files(x).ContentType
                 allSize = Request.Files(x).ContentLength
                 If allSize > 0 Then
-                    If (filetype = "image/pjpeg") Or (filetype = "image/jpeg") Or (filetype = "image/gif") Or (Right(LCase(strFilename), 4) = ".png") Then
+                    If ((filetype = "image/pjpeg") Or (filetype = "image/jpeg") Or (filetype = "image/gif") Or (Right(LCase(strFilename), 4) = ".png")) And _
+                       (LCase(Path.GetExtension(strFilename)) = ".gif" Or LCase(Path.GetExtension(strFilename)) = ".jpg" Or LCase(Path.GetExtension(strFilename)) = ".png") Then
                         postedFile = Request.Files(x)
                         Dim strTarget As String = Server.MapPath(Session("idir") + Session("sdir") + strFilename)
                         If IsInImageFolder(strTarget) Then
