@@ -189,8 +189,17 @@ Public Class DesignerToolsTests
         Assert.Contains("<h3>Menu Designer</h3>", web.Get("help/index.aspx?help=overview"))
         Assert.Contains("<a href=""quick/index.aspx?quick=step_index"" target=""content"">", web.Get("help/default.aspx"))
         Dim titles = Function(query As String) String.Join("|", Text.RegularExpressions.Regex.Matches(web.Get("help/quick/index.aspx?quick=" & query), "<li><a name=""[^""]*"" href=""index.aspx\?quick=(\w+)"">").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value))
-        Assert.Equal("q_images|q_refresh_cache|q_css|q_write_scripts", titles("quick_index"))
-        Assert.Equal("s_nodes|s_new_menu|s_publish", titles("step_index"))
+        ' pages without a title are left out, wherever the folder lists them
+        Dim drafts As String() = {host.Folder & "/help/quick/q_draft.ascx", host.Folder & "/help/quick/s_draft.ascx"}
+        Try
+            For Each draft As String In drafts
+                IO.File.WriteAllText(draft, "<%@ Control %>" & vbLf & "<h3>Draft</h3>" & vbLf)
+            Next
+            Assert.Equal("q_images|q_refresh_cache|q_css|q_write_scripts", titles("quick_index"))
+            Assert.Equal("s_nodes|s_new_menu|s_publish", titles("step_index"))
+        Finally
+            Array.ForEach(drafts, AddressOf IO.File.Delete)
+        End Try
         Assert.Contains("<h3>Refresh the cache</h3>", web.Get("help/quick/index.aspx?quick=q_refresh_cache"))
     End Sub
 

@@ -23,11 +23,11 @@ Public Class FenriToTreeMenuTests
         Xheo.Licensing.ExtendedLicenseProvider.InstallTestLicense(Nothing)
     End Sub
 
-    ' Two roots with one child each, as the menu table "m1" holds them.
-    Private Shared Function Render(ByVal query As String, Optional ByVal designer As Boolean = False) As String
-        HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/designer/menu.aspx", query), New HttpResponse(New IO.StringWriter()))
+    ' Two roots with one child each, as the menu table "m1" holds them; home stands for the first root.
+    Private Shared Function Render(ByVal query As String, Optional ByVal designer As Boolean = False, Optional ByVal home As MELDENORNode = Nothing, Optional ByVal file As String = "designer/menu.aspx") As String
+        HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest(file, query, New IO.StringWriter()))
         Dim menu As New MELDENORTreeMenu With {.MenuID = "m1", .Path = "/menus", .PlusMinus = True, .FrameSet = designer, .ContentFrame = "content"}
-        menu.Node = New MELDENORNode With {.Key = "1", .Text = "Home", .IID = "7"}
+        menu.Node = If(home, New MELDENORNode With {.Key = "1", .Text = "Home", .IID = "7"})
         menu.Node = New MELDENORNode With {.Key = "2", .Text = "Shop", .IID = "8"}
         menu.Node = New MELDENORNode With {.Key = "1_1", .Text = "News", .IID = "9", .Relative = "1", .Relationship = MELDENORTreeMenu.UTMTRelationship.utmtrSiblings}
         menu.Node = New MELDENORNode With {.Key = "2_1", .Text = "Cart", .IID = "10", .Relative = "2", .Relationship = MELDENORTreeMenu.UTMTRelationship.utmtrSiblings}
@@ -86,8 +86,25 @@ Public Class FenriToTreeMenuTests
     End Sub
 
     <Fact>
+    Public Sub NodeTextAndAddressReachThePageAsGiven()
+        Assert.Contains(">Sale [#new.gif<", Render("", home:=New MELDENORNode With {.Key = "1", .Text = "Sale [#new.gif"}))
+        ' "~" links to the page itself, here one whose name holds a quote
+        Assert.Contains("<A HREF=""/6&quot; pipes.aspx""", Render("", home:=New MELDENORNode With {.Key = "1", .Text = "Home", .URL = "~"}, file:="6"" pipes.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub ChildAddedWithoutRelationshipIsPlacedUnderItsParent()
+        Dim nodes As New MELDENORNodes
+        nodes.Add(New MELDENORNode With {.Key = "1"})
+        nodes.Add(New MELDENORNode With {.Key = "1_1", .Relative = "1"})
+        nodes.Add(New MELDENORNode With {.Key = "1_2", .Relative = "1", .Relationship = MELDENORTreeMenu.UTMTRelationship.utmtrSiblings})
+        Assert.Equal({"1", "1_1", "1_2"}, nodes.Cast(Of MELDENORNode).Select(Function(n) n.Key))
+    End Sub
+
+    ' The control made with no request, as a designer places it.
+    <Fact>
     Public Sub SetNavSendsTheFrameToThePageWithItsQuery()
-        Render("")
+        HttpContext.Current = Nothing
         Assert.Contains("parent.content.location.href = 'content.aspx?iid=7';", New MELDENORTreeMenu().SetNav("content#p2i", "1-content.aspx", "iid=7"))
     End Sub
 

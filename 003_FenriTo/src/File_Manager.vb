@@ -27,7 +27,7 @@ Public Class quick_index
 		Dim sError As String
 		' Newlines are flattened so the message stays on one line in the query string.
 		sError =Replace(Server.GetLastError().ToString(), vbNewLine, " ")
-		Response.Redirect ("error.aspx?errmess=" & sError)
+		Response.Redirect ("error.aspx?errmess=" & Server.UrlEncode(sError))
 	End Sub
 
 	Public Sub Page_Load(ByVal Sender As System.Object, ByVal E As System.EventArgs)
@@ -41,7 +41,7 @@ Public Class quick_index
 			Dim TXT_NAME As New System.IO.FileInfo(Server.MapPath(".") & "\" & System.IO.Path.GetFileName(CurrentItem).ToString())
 			Dim StreamReader As System.IO.StreamReader
 			Dim Mystring As string
-			Dim title As string
+			Dim title As string = Nothing
 			Dim RegexObj As System.Text.RegularExpressions.Regex
 			Dim MatchObj As System.Text.RegularExpressions.Match
 			StreamReader = TXT_NAME.OpenText()
@@ -55,8 +55,8 @@ Public Class quick_index
 				' leaving 3 characters, "Abc".
 				title =Mid(MatchObj.ToString(), 8, Len(MatchObj.ToString())-15)
 			Next
-			' With no title tag, title is still Nothing, whose Len is 0, so such pages count as
-			' "Index" and are left out.
+			' With no title tag, title is still Nothing (set again for each file), whose Len is 0,
+			' so such pages count as "Index" and are left out.
 			If Len(title) = 0 Then
 				title="Index"
 			End If
@@ -111,7 +111,7 @@ Public Class step_index
 	Sub Page_Error(Source As Object, E As EventArgs)
 		Dim sError As String
 		sError =Replace(Server.GetLastError().ToString(), vbNewLine, " ")
-		Response.Redirect ("error.aspx?errmess=" & sError)
+		Response.Redirect ("error.aspx?errmess=" & Server.UrlEncode(sError))
 	End Sub
 
 	Public Sub Page_Load(ByVal Sender As Object, ByVal E As EventArgs)
@@ -125,7 +125,7 @@ Public Class step_index
 			Dim TXT_NAME As New System.IO.FileInfo(Server.MapPath(".") & "\" & System.IO.Path.GetFileName(CurrentItem).ToString())
 			Dim StreamReader As System.IO.StreamReader
 			Dim Mystring As string
-			Dim title As string
+			Dim title As string = Nothing
 			Dim RegexObj As System.Text.RegularExpressions.Regex
 			Dim MatchObj As System.Text.RegularExpressions.Match
 			StreamReader = TXT_NAME.OpenText()

@@ -115,12 +115,12 @@ Partial Public Class MELDENORTreeMenu
             If Left(sExtendURL, 1) = "/" Then sExtendURL = sAppPath & sExtendURL
 
             ' A "~" anywhere swaps the whole URL for the current request's URL, not just the
-            ' tilde.
+            ' tilde, encoded for the HREF attribute it is written into.
             If InStr(sUse, "~") >= 1 Then
-                sUse = Replace(sUse, sUse, mRequest.ServerVariables("URL"))
+                sUse = Replace(sUse, sUse, System.Web.HttpUtility.HtmlAttributeEncode(mRequest.ServerVariables("URL")))
             End If
             If InStr(sExtendURL, "~") >= 1 Then
-                sExtendURL = Replace(sExtendURL, sExtendURL, mRequest.ServerVariables("URL"))
+                sExtendURL = Replace(sExtendURL, sExtendURL, System.Web.HttpUtility.HtmlAttributeEncode(mRequest.ServerVariables("URL")))
             End If
 
             ' This is set before the spacer exits, so the caller gets sBCss for spacer nodes too.

@@ -43,20 +43,19 @@ Partial Public Class MELDENORTreeMenu
                 appRoot = currentRequest.ApplicationPath & "/"
         End Select
         nodeText = node.Text
-        ' The test ignores case, but Replace uses binary comparison, so only the lowercase
-        ' spelling is rewritten. With appRoot "/shop/", src="/a.gif" becomes src="/shop/a.gif".
-        ' Quoted and unquoted forms are handled separately.
+        ' The test and Replace both ignore case, so SRC="/ is rewritten too. With appRoot "/shop/",
+        ' src="/a.gif" becomes src="/shop/a.gif". Quoted and unquoted forms are handled separately.
         If InStr(LCase(nodeText), "src=""/") >= 1 Then
-            nodeText = Replace(nodeText, "src=""/", "src=""" & appRoot & "")
+            nodeText = Replace(nodeText, "src=""/", "src=""" & appRoot & "", , , CompareMethod.Text)
         End If
         If InStr(LCase(nodeText), "src=/") >= 1 Then
-            nodeText = Replace(nodeText, "src=/", "src=" & appRoot & "")
+            nodeText = Replace(nodeText, "src=/", "src=" & appRoot & "", , , CompareMethod.Text)
         End If
         If InStr(LCase(nodeText), "href=""/") >= 1 Then
-            nodeText = Replace(nodeText, "href=""/", "href=""" & appRoot & "")
+            nodeText = Replace(nodeText, "href=""/", "href=""" & appRoot & "", , , CompareMethod.Text)
         End If
         If InStr(LCase(nodeText), "href=/") >= 1 Then
-            nodeText = Replace(nodeText, "href=/", "href=" & appRoot & "")
+            nodeText = Replace(nodeText, "href=/", "href=" & appRoot & "", , , CompareMethod.Text)
         End If
         ' The split is only used to size the loop, which runs once per "[#". Each pass rewrites
         ' the first token still left, so the passes after the last token do nothing.
@@ -74,11 +73,12 @@ Partial Public Class MELDENORTreeMenu
                     alignAttribute = " ALIGN=""absmiddle"" "
                 End If
                 tokenStart = InStr(1, nodeText, "[#")
-                ' The search starts at the token's own start, so each "[#" needs a "#]" after it.
+                ' The search starts at the token's own start, so each "[#" needs a "#]" after it;
+                ' without one there is no token and the text stays as it is.
                 tokenEnd = InStr(tokenStart, nodeText, "#]")
                 ' The length includes the two closing characters. For example, "[#a.gif(l)#]" at
                 ' position 1 has "#]" at 11, giving 11 - 1 + 2 = 12 characters.
-                imageToken = Mid(nodeText, tokenStart, tokenEnd - tokenStart + 2)
+                imageToken = If(tokenEnd = 0, "", Mid(nodeText, tokenStart, tokenEnd - tokenStart + 2))
                 imageFile = Replace(imageToken, "[#", "")
                 imageFile = Replace(imageFile, "#]", "")
                 If Len(imageToken) >= 1 Then

@@ -98,11 +98,11 @@ Partial Public Class MELDENORTreeMenu
     Private _Rq As HttpRequest
     ''' <summary>
     ''' Field initializers run when the control is constructed, so the context and session are
-    ''' those of the request that creates it. With no current request, reading Session on
-    ''' Nothing raises a NullReferenceException.
+    ''' those of the request that creates it. With no current request, as when a designer
+    ''' places the control, both stay Nothing.
     ''' </summary>
     Private _Ctxt As HttpContext = HttpContext.Current
-    Private _Ses1 As HttpSessionState = _Ctxt.Session
+    Private _Ses1 As HttpSessionState = If(_Ctxt Is Nothing, Nothing, _Ctxt.Session)
 
     Public Sub New()
         MyBase.New()
@@ -649,7 +649,8 @@ Partial Public Class MELDENORTreeMenu
         mRequest = _Rq
         currentRequest = _Rq
         tBaseURL = _Rq.Path
-        mPage = _Rq.Path
+        ' encoded for RenderNode's HREF attributes; MNode encodes tBaseURL itself
+        mPage = HttpUtility.HtmlAttributeEncode(_Rq.Path)
         bNewNav = _FrameSet
         mUseQueryString = _FrameSet
         bPostMenu = _KeepMenu

@@ -219,7 +219,7 @@ Partial Public Class MELDENORTreeMenu
 
 
     ''' <summary>
-    ''' Add treats only utmtrSiblings as a placement rule.
+    ''' Add places a node with a Relative under that parent whatever its relationship.
     ''' </summary>
     Public Enum UTMTRelationship As Integer
         utmtrSiblings = 4
@@ -298,9 +298,8 @@ Public Class MELDENORNodes
         End If
 
         ' With no Relative the node is appended at the end. With a Relative the parent must
-        ' already be in the collection, or the lookup raises an error. Only utmtrSiblings places
-        ' the node in the collection; any other relationship links it to its parent without adding
-        ' it.
+        ' already be in the collection, or the lookup raises an error, and the node is placed
+        ' under that parent whatever its relationship, so a later node can be placed after it.
         Select Case udnTest.Relative
             Case ""
                 mcolNodes.Add(udnTest, udnTest.Key)
@@ -321,7 +320,7 @@ Public Class MELDENORNodes
 
                 Select Case udnTest.Relationship
 
-                    Case MELDENORTreeMenu.UTMTRelationship.utmtrSiblings
+                    Case Else
 
                         ' mnodRoot holds the node added by the previous call. If the new node
                         ' shares that node's parent, or that node is its parent, the new node is
@@ -424,7 +423,7 @@ Public Class MELDENORNodes
         For Each udnTemp In mcolNodes
             udnTemp.Class_Terminate()
         Next
-        mnodRoot.Class_Terminate()
+        If Not mnodRoot Is Nothing Then mnodRoot.Class_Terminate()
         mnodRoot = Nothing
         mcolNodes = Nothing
         udnTemp = Nothing
