@@ -65,6 +65,31 @@ Public Class CalveTraTreeMenuTests
         Assert.Contains(">Alpha</A>", closed)
     End Sub
 
+    ' The page designer makes the control from the toolbox, outside any request.
+    <Fact>
+    Public Sub ControlMadeOutsideARequestDrawsInOne()
+        Begin("")
+        HttpContext.Current = Nothing
+        Dim menu As Control = CodeMenu()
+        Assert.Contains(">Alpha</A>", Serve("", Function() menu))
+    End Sub
+
+    ' Root-relative paths in a node's text, in any case, point into the application's folder; a "[#"
+    ' with no "#]" after it is text.
+    <Fact>
+    Public Sub NodeTextIsDrawnUnderTheApplicationsFolder()
+        Begin("")
+        Dim menu As New MELDENORTreeMenu With {.MenuID = "m"}
+        menu.Node = New MELDENORNode With {.Key = "a", .Text = "<IMG SRC=""/i/a.gif"">Alpha"}
+        menu.Node = New MELDENORNode With {.Key = "b", .Text = "Issue [#12]"}
+        ' drawn in a request to the application /shop
+        HttpContext.Current = New HttpContext(New Hosting.SimpleWorkerRequest("/shop", IO.Path.GetTempPath(), "page.aspx", "", New IO.StringWriter()))
+        Dim html As New IO.StringWriter()
+        menu.RenderControl(New HtmlTextWriter(html))
+        Assert.Contains("src=""/shop/i/a.gif"">Alpha", html.ToString(), StringComparison.OrdinalIgnoreCase)
+        Assert.Contains(">Issue [#12]</TD>", html.ToString())
+    End Sub
+
     <Fact>
     Public Sub TrialLicenceShowsItsNoticeAboveTheMenu()
         Dim html As String = Serve("", AddressOf CodeMenu, True)
@@ -83,13 +108,20 @@ Public Class CalveTraTreeMenuTests
         Assert.Contains(">Product A</TD>", web.Get(Text.RegularExpressions.Regex.Match(page, "ID=""samplemenu2"" HREF=""/([^""]*)""").Groups(1).Value))
     End Sub
 
+    ' The menu script that ResServer serves for a menu name.
+    Private Shared Function Script(ByVal name As String) As String
+        Begin("men_name=" & HttpUtility.UrlEncode(name) & "&m_script=CalveTra.menu.js")
+        Call New ResServer().ProcessRequest(HttpContext.Current)
+        Return HttpContext.Current.Response.Output.ToString()
+    End Function
+
     <Fact>
     Public Sub ResServerAnswersTheScriptWithTheMenusName()
-        Begin("men_name=samplemenu&m_script=CalveTra.menu.js")
-        Call New ResServer().ProcessRequest(HttpContext.Current)
-        Dim js As String = HttpContext.Current.Response.Output.ToString()
-        Assert.Contains("function samplemenuUS(id, over)", js)
+        Dim js As String = Script("samplemenu")
+        Assert.Contains("window['samplemenuUS'] = function (id, over)", js)
         Assert.DoesNotContain("#MENU#", js)
+        ' a name with a quote stays inside the script's strings
+        Assert.Contains("window['Bob\u0027s menuUS']", Script("Bob's menu"))
     End Sub
 
     <Fact>

@@ -144,7 +144,8 @@ Inherits System.Web.UI.Page
         M_OpenNode = "sys/to.gif" ' opened tree node image
 
         Dim strSQL As String
-        strSQL = "SELECT * FROM " + MenuName + " ORDER BY m_parent, m_sort, m_text"
+        'A table name cannot be a parameter: the menu name goes in quoted as a name
+        strSQL = "SELECT * FROM [" + Replace(MenuName, "]", "]]") + "] ORDER BY m_parent, m_sort, m_text"
 
         Dim dara As SqlDataReader
         dara = GetData(M_strConn, strSQL)

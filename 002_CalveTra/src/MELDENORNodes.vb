@@ -31,6 +31,10 @@ Imports System.ComponentModel
 
         If strKey = "" Then
             objnewmember.Key = CStr(m_col.Count + 1)
+            'after a Remove, or beside a node keyed with a number, that key may be taken
+            Do While m_col.Contains(objnewmember.Key)
+                objnewmember.Key = CStr(CInt(objnewmember.Key) + 1)
+            Loop
         End If
         objnewmember.Index = m_col.Count + 1
         objnewmember.URLString = Replace(objnewmember.URLString, "#TV#", objnewmember.Key)
@@ -133,7 +137,7 @@ Imports System.ComponentModel
         For Each obj In m_col
             obj.Dispose2()
         Next
-        m_objFirstNode.Dispose2()
+        If Not m_objFirstNode Is Nothing Then m_objFirstNode.Dispose2()
         m_objFirstNode = Nothing
         m_col = Nothing
         obj = Nothing

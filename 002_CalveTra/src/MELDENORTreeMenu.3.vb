@@ -44,8 +44,8 @@ Partial Public Class MELDENORTreeMenu
             End If
         End If
 
-        ' A level of zero or below yields the literal "n" instead of an image tag.
-        Return "n"
+        ' A level of zero or below needs no spacer.
+        Return ""
 
     End Function
 

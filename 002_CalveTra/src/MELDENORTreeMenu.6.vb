@@ -28,7 +28,7 @@ Partial Public Class MELDENORTreeMenu
         Dim imageAlignAttr As String
 
         ' A site at the root keeps "/" as is. Otherwise one slash is appended, so with
-        ' ApplicationPath "/menu", src="/img/a.gif" becomes src="/menu/img/a.gif".
+        ' ApplicationPath "/menu", src="/img/a.gif" (or SRC="/img/a.gif") becomes src="/menu/img/a.gif".
         If currentRequest.ApplicationPath = "/" Then
             appPath = "/"
         Else
@@ -36,16 +36,16 @@ Partial Public Class MELDENORTreeMenu
         End If
         nodeText = node.Text
         If InStr(LCase(nodeText), "src=""/") >= 1 Then
-            nodeText = Replace(nodeText, "src=""/", "src=""" & appPath & "")
+            nodeText = Replace(nodeText, "src=""/", "src=""" & appPath & "", 1, -1, CompareMethod.Text)
         End If
         If InStr(LCase(nodeText), "src=/") >= 1 Then
-            nodeText = Replace(nodeText, "src=/", "src=" & appPath & "")
+            nodeText = Replace(nodeText, "src=/", "src=" & appPath & "", 1, -1, CompareMethod.Text)
         End If
         If InStr(LCase(nodeText), "href=""/") >= 1 Then
-            nodeText = Replace(nodeText, "href=""/", "href=""" & appPath & "")
+            nodeText = Replace(nodeText, "href=""/", "href=""" & appPath & "", 1, -1, CompareMethod.Text)
         End If
         If InStr(LCase(nodeText), "href=/") >= 1 Then
-            nodeText = Replace(nodeText, "href=/", "href=" & appPath & "")
+            nodeText = Replace(nodeText, "href=/", "href=" & appPath & "", 1, -1, CompareMethod.Text)
         End If
 
         ' Parts only sets the pass count: n tokens give n+1 passes. Each pass replaces the
@@ -65,9 +65,10 @@ Partial Public Class MELDENORTreeMenu
                     alignAttr = " ALIGN=""absmiddle"" "
                 End If
                 startPos = InStr(1, nodeText, "[#")
-                ' Every "[#" must have a later "#]". The token keeps both delimiters, so
+                ' A "[#" with no later "#]" stays text. The token keeps both delimiters, so
                 ' "[#logo.gif(l)#]" gives imageName "logo.gif" with left alignment.
                 endPos = InStr(startPos, nodeText, "#]")
+                If endPos = 0 Then Exit For
                 token = Mid(nodeText, startPos, endPos - startPos + 2)
                 imageName = Replace(token, "[#", "")
                 imageName = Replace(imageName, "#]", "")

@@ -146,8 +146,7 @@ Partial Public Class MELDENORTreeMenu
             blnMocha = False
         End If
         strMocha = Left(site, 1)
-        site = Replace(site, "0-", "")
-        site = Replace(site, "1-", "")
+        If Left(site, 2) = "0-" Or Left(site, 2) = "1-" Then site = Mid(site, 3)
 
         sjs.Append("<script language=javascript>")
         If strMocha = "0" Then
@@ -184,9 +183,8 @@ Partial Public Class MELDENORTreeMenu
         Dim strMocha As String
 
         strMocha = Left(site, 1)
-        site = Replace(site, "0-", "")
-        site = Replace(site, "1-", "")
-        If site Is Nothing Then
+        If Left(site, 2) = "0-" Or Left(site, 2) = "1-" Then site = Mid(site, 3)
+        If site = "" Then
             site = devsite
         End If
 

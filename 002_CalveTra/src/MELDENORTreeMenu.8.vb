@@ -138,7 +138,6 @@ Partial Public Class MELDENORTreeMenu
         nd.NodeLevel = nd.NodeDepth * _TreeSpace
         nd.NodeHeight = IIf(nd.RowHeight > 0, nd.RowHeight, _RowHeight)
         sIndent = GetImgHTML(nd)
-        If sIndent = "n" Then sIndent = ""
         If nd.Children > 0 Then CreateNode(nd, 0, m_lTreeLineStyle, sLink, m_UseImages, False, "", "", "", "", "", "")
         If sLink = "" And Len(nd.URL) > 0 Then
             If Len(sTarget) = 0 Then sTarget = _ContentFrame

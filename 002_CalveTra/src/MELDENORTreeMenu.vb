@@ -114,11 +114,11 @@ Partial Public Class MELDENORTreeMenu
     Private _WebsiteRequest As HttpRequest
     Private _WebsiteRequestFrontPage As String
     ''' <summary>
-    ''' These initializers run before the constructor body, so the control must be created during a
-    ''' request. The session is captured at that moment, not at render time.
+    ''' These initializers run before the constructor body. The session is captured at that moment,
+    ''' not at render time; a control created outside a request (the page designer) has none.
     ''' </summary>
     Private _myContext As HttpContext = System.Web.HttpContext.Current
-    Private _mySession As System.Web.SessionState.HttpSessionState = _myContext.Session
+    Private _mySession As System.Web.SessionState.HttpSessionState = If(_myContext Is Nothing, Nothing, _myContext.Session)
 
 #End Region
 
@@ -484,9 +484,9 @@ Partial Public Class MELDENORTreeMenu
                 Else
                     _QueryOption5 = True
                 End If
-                ' With the flags removed, "name#link10100" leaves "name#link". A value shorter
-                ' than five characters makes Left throw here.
-                helpString = Left(helpString, Len(helpString) - 5)
+                ' With the flags removed, "name#link10100" leaves "name#link". A value of five
+                ' characters or fewer is flags only.
+                helpString = Left(helpString, Math.Max(Len(helpString) - 5, 0))
                 'If only one QueryString is given
                 If Right(helpString, 5) = "#link" Then
                     helpString = Replace(helpString, "#link", "")

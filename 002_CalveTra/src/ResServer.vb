@@ -22,9 +22,13 @@ Inherits System.Web.UI.Page
         Dim Rs As New ResServer()
         Dim nvc As Specialized.NameValueCollection
         nvc = Me.Request.QueryString
-        If (Not nvc("m_script") = "" And Not Request.QueryString("men_name") = "") Then
-            Rs.MServer(Request.QueryString("men_name"), Request.QueryString("m_script"))
-        End If
+        Try
+            If (Not nvc("m_script") = "" And Not Request.QueryString("men_name") = "") Then
+                Rs.MServer(Request.QueryString("men_name"), Request.QueryString("m_script"))
+            End If
+        Finally
+            Rs.Dispose()
+        End Try
     End Sub
 
     Private Sub MServer(ByVal MenuName As String, ByVal m_script As String)
@@ -53,7 +57,8 @@ Inherits System.Web.UI.Page
         Dim reader As New System.IO.StreamReader(assembly.GetManifestResourceStream(resourceName))
         Dim allText As String = reader.ReadToEnd()
         reader.Close()
-        allText = Replace(allText, "#MENU#", MenuName)
+        ' the menu's name stands only in the script's strings, encoded as a string
+        allText = Replace(allText, "#MENU#", System.Web.HttpUtility.JavaScriptStringEncode(MenuName))
 
         Dim response As System.Web.HttpResponse = System.Web.HttpContext.Current.Response
 
