@@ -220,9 +220,9 @@ Public Class DesignerToolsTests
         Assert.Contains(".udcurs { cursor: hand; }", ie.Get("designer/resserver.aspx?s_css=designer.css"))
         Assert.Contains("function openImage(", web.Get("designer/resserver.aspx?s_script=designer.js"))
         Assert.StartsWith("GIF", web.Get("designer/resserver.aspx?s_img=logo.gif"))
-        Assert.Contains("function samplemenuUS(id, over)", web.Get("designer/resserver.aspx?m_script=menu.js&men_name=samplemenu"))
+        Assert.Contains("window['samplemenuUS'] = function (id, over)", web.Get("designer/resserver.aspx?m_script=menu.js&men_name=samplemenu"))
         Assert.Contains("getElementById('o\u0027neil' + id)", web.Get("designer/resserver.aspx?m_script=menu.js&men_name=o'neil"))
-        Assert.Contains("function samplemenuUS(id, over)", web.Get("resserver.aspx?m_script=CalveTra.menu.js&men_name=samplemenu"))
+        Assert.Contains("window['samplemenuUS'] = function (id, over)", web.Get("resserver.aspx?m_script=CalveTra.menu.js&men_name=samplemenu"))
         Assert.Contains("does not contain a resource called &#39;nothing.css&#39;", web.Get("designer/resserver.aspx?s_css=nothing.css"))
     End Sub
 
