@@ -93,7 +93,7 @@ Public Class csslist_ex
                 End If
                 If Not styleTested = xMatch.Value Then
                     ' A ticked style fills the opener's field that box names.
-                    strLink = strLink + "<div " + divClass & "><input type=""checkbox"" value=""" + cssName + """ onClick=""opener.document.forms[0].elements['" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Session("box"))) + "'].value=this.value"">&nbsp;<a href=""csslist_ex.aspx?style=" + cssName + """>Test Style</a>&nbsp;&nbsp;&nbsp;<strong>" + cssName + "</strong></div>"
+                    strLink = strLink + "<div " + divClass & "><input type=""checkbox"" value=""" + cssName + """ onClick=""" + Markup.Pick(Session("box")) + """>&nbsp;<a href=""csslist_ex.aspx?style=" + cssName + """>Test Style</a>&nbsp;&nbsp;&nbsp;<strong>" + cssName + "</strong></div>"
                 End If
             End If
             styleTested = xMatch.Value

@@ -300,7 +300,7 @@ End Class
 				InputCheck = ""
 			End If
 			' A ticked style fills the opener's field that box names.
-			allfound = allfound + "<tr><td width=""50%"" " + InputCheck & "><input type=""checkbox"" value=""" + Replace(loopidz.Value, ".", "") + """ onClick=""opener.document.forms[0].elements['" + HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Session("box"))) + "'].value=this.value"">&nbsp;<strong>" + loopidz.Value + "</strong></td><td width=""45%"" class=""" + Replace(loopidz.Value, ".", "") + """>&nbsp;</td><td width=""5%"">&nbsp;</td></tr>"
+			allfound = allfound + "<tr><td width=""50%"" " + InputCheck & "><input type=""checkbox"" value=""" + Replace(loopidz.Value, ".", "") + """ onClick=""" + Markup.Pick(Session("box")) + """>&nbsp;<strong>" + loopidz.Value + "</strong></td><td width=""45%"" class=""" + Replace(loopidz.Value, ".", "") + """>&nbsp;</td><td width=""5%"">&nbsp;</td></tr>"
 		Next
 		allfound = allfound & "</table>"
 		lblNicerOutput.Text = "<link href=" & strdir & " rel=""stylesheet"" type=""text/css"">" & allfound

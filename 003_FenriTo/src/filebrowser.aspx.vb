@@ -94,7 +94,7 @@ Public Class filebrowser
                     If file_check = True Then
                         ' A ticked page fills the opener's field that box names.
                         txtListing.Text += "&nbsp;<input type=""checkbox"" name=""check"" value=""" & Server.HtmlEncode(strRelPath & _
-                        currentFiles(i).Name) & """ onClick=""opener.document.forms[0].elements['" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(CStr(Session("box")))) & "'].value=this.value"">&nbsp;"
+                        currentFiles(i).Name) & """ onClick=""" & Markup.Pick(Session("box")) & """>&nbsp;"
                     Else
                         txtListing.Text = txtListing.Text & "&nbsp;&nbsp;<img src=""images/file.gif"">&nbsp;"
                     End If

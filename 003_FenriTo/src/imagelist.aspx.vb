@@ -237,8 +237,8 @@ Imports Xheo.Licensing
                                 "<font face=""arial"" size=""1"">" & drImages.Width & _
                                 "x" & drImages.Height & "</font></td>" & _
                                 "<td width=""10%""  align=""left""><input type=""checkbox"" name=""check"" value=""" & _
-                                strquerystring & Path.GetFileName(Item) & """ onClick=""opener.document.forms[0].elements['" & _
-                                HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Session("box"))) & "'].value=this.value""></td><td width=""40%""  align=""left"">" & _
+                                strquerystring & Path.GetFileName(Item) & """ onClick=""" & _
+                                Markup.Pick(Session("box")) & """></td><td width=""40%""  align=""left"">" & _
                                 "<div class=""text""><a href=""imagelist.aspx?FileDelete=" & Server.UrlEncode(Path.GetFileName(Item)) & _
                                 "&dir=self"">" & rs.GetString("18-del") & "</a>&nbsp;&nbsp;" & Path.GetFileName(Item) & "</div>" & _
                                 "</td></tr></table>"
