@@ -25,7 +25,7 @@ Public Class panel
         ' source folder for the DLL and licence files, so the program must be started from the
         ' folder that contains them.
         Me.Label3.Text = System.IO.Directory.GetCurrentDirectory()
-        TextBox1.Text = "NetBios: " + System.Windows.Forms.SystemInformation.ComputerName.ToString
+        TextBox1.Text = "NetBios: " + System.Windows.Forms.SystemInformation.ComputerName
         Button1.Focus() '//Focus Setzen
         ' The tree is sorted, so nodes appear in alphabetical order. Expanding them all keeps
         ' every help page reachable with one click.
@@ -35,7 +35,7 @@ Public Class panel
     End Sub
     Private Sub TreeView1_AfterSelect(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeView1.AfterSelect
         'Maximierte Ausgabe wenn Baum ausgewählt ist
-        Dim txt As String = e.Node.Text.ToString()
+        Dim txt As String = e.Node.Text
 
         ' The cases must match the node texts set in the designer exactly. Parent nodes such as
         ' "Designer Installation" match no case and leave the current page showing. A new page has
@@ -314,7 +314,7 @@ Public Class panel
         Diagnostics.Process.Start("http://de.vendor.example/license.aspx?iid=license")
     End Sub
 
-    Private Sub Security_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox7.Click
+    Private Sub PictureBox7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox7.Click
         Dim fStream As System.IO.Stream
         Dim openFile As New OpenFileDialog
         Dim retString As String
@@ -333,7 +333,7 @@ Public Class panel
 
             If Not (fStream Is Nothing) Then
 
-                retString = openFile.FileName.ToString()
+                retString = openFile.FileName
                 retString = LCase(retString)
                 retString = Replace(retString, openFile.InitialDirectory, "http://localhost")
 
@@ -346,7 +346,7 @@ Public Class panel
 
     End Sub
 
-    Private Sub PictureBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox8.Click
+    Private Sub PictureBox8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox8.Click
         ' This returns the panel to the overview page and collapses the tree.
         TreeView1.CollapseAll()
         Me.BasicGB.Visible = True
@@ -370,7 +370,7 @@ Public Class panel
         Diagnostics.Process.Start("http://de.vendor.example/knowledgebase.aspx?TB=2")
     End Sub
 
-    Private Sub AForumToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox10.Click
+    Private Sub PictureBox10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox10.Click
         'Forum
         Diagnostics.Process.Start("http://de.vendor.example/instantforum/default.aspx?TB=3")
     End Sub
@@ -390,7 +390,7 @@ Public Class panel
         End Try
     End Sub
 
-    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Security.Click
+    Private Sub Security_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Security.Click
         Dim fStream As System.IO.Stream
         Dim openFile As New OpenFileDialog
 
@@ -434,24 +434,16 @@ Public Class panel
 
     End Sub
 
-    Private Sub Panel3_MouseMove(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.MouseEnter
+    Private Sub Button4_MouseEnter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.MouseEnter
         Label5.Visible = True
         Button5.Visible = False
         Label5.Text = "Bitte warten Sie bis der Abgleich erfolgt ist!"
     End Sub
 
-    Private Sub PictureBox16_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
-        Dim Check As Boolean
+    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         ' checkVersion runs only when Label5 already holds text, such as the wait message set by
-        ' Panel3_MouseMove.
-        If Me.Label5.Text = "" Then
-            Check = False
-        Else
-            Check = True
-        End If
-
-
-        If Check = True Then
+        ' Button4_MouseEnter.
+        If Me.Label5.Text <> "" Then
 
             checkVersion()
 
@@ -472,11 +464,11 @@ Public Class panel
         End Try
 
         ' Aufruf des Webservices
-        Dim result As New www.brinevan.com.Service1
+        Dim service As New www.brinevan.com.Service1
         ' The web service call is synchronous, so the window does not respond until the reply
         ' arrives. If the service cannot be reached, Label5 says so.
         Try
-            blnVerIsNew = CBool(result.CheckVersion(VersionCurrent))
+            blnVerIsNew = CBool(service.CheckVersion(VersionCurrent))
         Catch ex As Exception
             Me.Label5.Visible = True
             Me.Label5.Text = "Ein Versionsabgleich ist derzeit nicht möglich! Bitte versuchen Sie es später wieder."
@@ -486,7 +478,7 @@ Public Class panel
             Me.Label5.Visible = True
             Me.Label5.Text = "Es ist eine neue Version verfügbar. Klicken Sie den Download Button! Bevor Sie die aktuelle Verson installieren können, müssen Sie die alte Version deinstalliern. Nutzen Sie hierzu die Software Funktion in der Systemsteuerung."
             ' The download button is shown only when a newer version is reported. It starts out
-            ' hidden in the designer, and Panel3_MouseMove hides it again.
+            ' hidden in the designer, and Button4_MouseEnter hides it again.
             Me.Button5.Visible = True
         Else
             Me.Label5.Visible = True
