@@ -9,7 +9,6 @@ Partial Public Class MELDENORTreeMenu
     Inherits System.Web.UI.WebControls.WebControl
     Dim f0c99758da041174 As String
     Dim g As String
-    Dim f34e9285bfa197b3 As String
     Dim n As String
     Dim o As Integer
     Dim p As Boolean
@@ -118,23 +117,23 @@ Partial Public Class MELDENORTreeMenu
         If Not (hasImgTag Or Not ar) Then
             If menuNode.Children > 0 Then
                 If ak Then
-                    result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", f0c99758da041174, f34e9285bfa197b3, TDTagExtraparts, iidPart, "&", n, "_cs=0-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """   ", margins, ">")
+                    result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", f0c99758da041174, m_strSearch, TDTagExtraparts, iidPart, "&", n, "_cs=0-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """   ", margins, ">")
                 Else
                     ' VB treats Nothing as an empty string here, so an empty ExtendURL also takes
                     ' the Else branch.
                     If menuNode.ExtendURL <> Nothing Then
                         If menuNode.Expanded Then
-                            result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", f0c99758da041174, f34e9285bfa197b3, TDTagExtraparts, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                            result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", f0c99758da041174, m_strSearch, TDTagExtraparts, "&", nameParam, ExpandState, LineBGcolor, """ >")
                         Else
                             If menuNode.URLString = "true" Then
                                 If z Then
-                                    result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", f0c99758da041174, f34e9285bfa197b3, TDTagExtraparts, iidPart, "&", n, "_cs=0-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                                    result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", f0c99758da041174, m_strSearch, TDTagExtraparts, iidPart, "&", n, "_cs=0-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """ >")
                                 Else
-                                    result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", _exturl, f34e9285bfa197b3, TDTagExtraparts, iidPart, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                                    result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", _exturl, m_strSearch, TDTagExtraparts, iidPart, "&", nameParam, ExpandState, LineBGcolor, """ >")
                                 End If
                             Else
                                 If z Then
-                                    result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", f0c99758da041174, f34e9285bfa197b3, TDTagExtraparts, iidPart, "&", n, "_cs=1-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                                    result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", f0c99758da041174, m_strSearch, TDTagExtraparts, iidPart, "&", n, "_cs=1-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """ >")
                                 Else
                                     ' This link points straight at the extend URL, with no state
                                     ' or key parameters.
@@ -143,7 +142,7 @@ Partial Public Class MELDENORTreeMenu
                             End If
                         End If
                     Else
-                        result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", f0c99758da041174, f34e9285bfa197b3, TDTagExtraparts, iidPart, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                        result = String.Concat(result, "<A ID=""", n, menuNode.Key, """ HREF=""", f0c99758da041174, m_strSearch, TDTagExtraparts, iidPart, "&", nameParam, ExpandState, LineBGcolor, """ >")
                     End If
                 End If
             End If

@@ -111,13 +111,13 @@ Partial Public Class MELDENORTreeMenu
 
             If pNode.URLString = "true" Then
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & pNode.URLString & ">"
                 Else
-                    MenuText = "<A HREF=""" & NodeURL & f34e9285bfa197b3 & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " >"
+                    MenuText = "<A HREF=""" & NodeURL & m_strSearch & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " >"
                 End If
             Else
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & pNode.URLString & ">"
                 Else
                     MenuText = "<A HREF=""" & NodeURL & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " " & pNode.URLString & ">"
                 End If
@@ -129,16 +129,16 @@ Partial Public Class MELDENORTreeMenu
             If pNode.URLString = "true" Then
                 If QuerySSin Then
                     If UseIID Then
-                        MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """   " & Indent & ">"
+                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """   " & Indent & ">"
                     Else
-                        MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
+                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
                     End If
                 Else
-                    MenuText = "<A HREF=""" & NodeURL & f34e9285bfa197b3 & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & Lines & " >"
+                    MenuText = "<A HREF=""" & NodeURL & m_strSearch & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & Lines & " >"
                 End If
             Else
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
                 Else
                     MenuText = "<A HREF=""" & NodeURL & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " " & pNode.URLString & ">"
                 End If
@@ -157,20 +157,20 @@ Partial Public Class MELDENORTreeMenu
             QSub = Replace(QSub, "#QUERYSTRING#", QueryString & LegLines & "&" & NodeParam & Expanded & AnImage, 1)
 
             If Len(pNode.ExtendURL) = 0 Then
-                MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & "  " & Lines & ">"
+                MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & "  " & Lines & ">"
             ElseIf UseIID Then
-                MenuText = MenuText & "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """   " & Indent & ">"
+                MenuText = MenuText & "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """   " & Indent & ">"
             ElseIf pNode.Expanded Then
-                MenuText = MenuText & "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & ">"
+                MenuText = MenuText & "<A HREF=""" & TargetPage & m_strSearch & LegLines & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & ">"
             ElseIf pNode.URLString = "true" Then
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & ">"
                 Else
-                    MenuText = "<A HREF=""" & ExtURL & f34e9285bfa197b3 & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & "  " & Lines & " >"
+                    MenuText = "<A HREF=""" & ExtURL & m_strSearch & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & "  " & Lines & " >"
                 End If
             Else
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & ">"
                 Else
                     MenuText = "<A HREF=""" & ExtURL & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & "  " & Lines & ">"
                 End If
@@ -188,16 +188,16 @@ Partial Public Class MELDENORTreeMenu
             If pNode.URLString = "true" Then
                 If QuerySSin Then
                     If UseIID Then
-                        MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """   " & Indent & ">"
+                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """   " & Indent & ">"
                     Else
-                        MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
+                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
                     End If
                 Else
-                    MenuText = "<A HREF=""" & NodeURL & f34e9285bfa197b3 & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " >"
+                    MenuText = "<A HREF=""" & NodeURL & m_strSearch & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " >"
                 End If
             Else
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & f34e9285bfa197b3 & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
                 Else
                     MenuText = "<A HREF=""" & NodeURL & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " " & pNode.URLString & ">"
                 End If

@@ -132,7 +132,6 @@ Partial Public Class MELDENORTreeMenu
         DoGen(strCurrent, _ContentFrame, _CssClass)
         nd.Expanded = Not nd.Expanded
         If m_strSearch = "" Then m_strSearch = "?"
-        f34e9285bfa197b3 = m_strSearch
         nd.ImageWidth = _ImageWidth
         nd.ImageHeight = _ImageHeight
         nd.NodeLevel = nd.NodeDepth * _TreeSpace
