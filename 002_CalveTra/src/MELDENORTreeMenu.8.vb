@@ -21,14 +21,11 @@ Partial Public Class MELDENORTreeMenu
         _WebsiteRequestFrontPage = _WebsiteRequest.Path
         TargetPage = _WebsiteRequestFrontPage
         f0c99758da041174 = _WebsiteRequestFrontPage
-        ax = _WebsiteRequest
         currentRequest = _WebsiteRequest
         m_txtLocalMinFileDir = _ImageFileBasePath
-        g = _ImageFileBasePath
         impath = _ImageFileBasePath
         imagesPath = _ImageFileBasePath
         m_MELDENORTreeMenuCallLetter = _MenuID
-        n = _MenuID
         clientPrefix = _MenuID
         m_lTreeStyle = _TMStyle
         CStyle = _TMStyle
@@ -37,9 +34,7 @@ Partial Public Class MELDENORTreeMenu
         m_iHorzPadding = _TreeSpace
         m_iVertPadding = _CellPadding
         m_iIconGap = _ImageWidth
-        o = _CellPadding
         m_strImageAlign = _Align
-        y = _Align
         key = _Align
         imageAlign = _Align
         m_strControlTemplate = _TableBgColorStyle
@@ -50,10 +45,8 @@ Partial Public Class MELDENORTreeMenu
         imgWidth = _ImageWidth
         ImgHeight = _ImageHeight
         lineHeight = _RowHeight
-        ar = _PlusMinus
         expandIcons = _PlusMinus
         QuerySSin = _FrameSet
-        z = _FrameSet
         m_bExpandingMenu = _IE_DHTMLMenu
         fullRollover = _IE_DHTMLMenu
         UseImage = _IE_DHTMLMenu
@@ -63,7 +56,6 @@ Partial Public Class MELDENORTreeMenu
         NetscapeClass = _BrowserType
         SelectedClass = _ActiveStyle
         enableTree = Not _DesignMode
-        ak = UseIID
         m_objNodes = _Nodes
         m_strQueryString = _QueryString
         m_strParamName = "s" & _MenuID
