@@ -7,9 +7,9 @@ Imports Xheo.Licensing
 
 Partial Public Class MELDENORTreeMenu
     Inherits System.Web.UI.WebControls.WebControl
-    Dim f0c99758da041174 As String
-    Dim p As Boolean
-    Dim f5a1e47bab6b01cc As Boolean
+    Dim linkPage As String
+    Dim rawLevelAllowed As Boolean
+    Dim rawLevelOn As Boolean
 
     ''' <summary>
     ''' Builds the spacer image that indents a node by its level, e.g. level 3, CellPadding 2, NodeHeight 16
@@ -17,21 +17,21 @@ Partial Public Class MELDENORTreeMenu
     ''' </summary>
     Private Function GetImgHTML(ByRef menuNode As MELDENORNode) As String
         Dim currentheight As Integer
-        Dim extean As Integer = menuNode.NodeLevel
-        If extean < 0 Then extean = 0
+        Dim level As Integer = menuNode.NodeLevel
+        If level < 0 Then level = 0
 
-        If p And f5a1e47bab6b01cc Then
-            extean = menuNode.NodeLevel
+        If rawLevelAllowed And rawLevelOn Then
+            level = menuNode.NodeLevel
         End If
 
         currentheight = menuNode.NodeHeight + _CellPadding
         If currentheight < 0 Then currentheight = 0
 
-        If extean > 0 Then
+        If level > 0 Then
             If _CellPadding > 0 Then
-                Return String.Concat("<IMG SRC=""", _ImageFileBasePath, "sys/sp.gif"" ", _Align, " WIDTH=""", CStr(extean + 1), """ HEIGHT=""", CStr(currentheight), """ BORDER=""0"">")
+                Return String.Concat("<IMG SRC=""", _ImageFileBasePath, "sys/sp.gif"" ", _Align, " WIDTH=""", CStr(level + 1), """ HEIGHT=""", CStr(currentheight), """ BORDER=""0"">")
             Else
-                Return String.Concat("<IMG SRC=""", _ImageFileBasePath, "sys/sp.gif"" ", _Align, " WIDTH=""", CStr(extean), """ HEIGHT=""", CStr(currentheight), """ BORDER=""0"">")
+                Return String.Concat("<IMG SRC=""", _ImageFileBasePath, "sys/sp.gif"" ", _Align, " WIDTH=""", CStr(level), """ HEIGHT=""", CStr(currentheight), """ BORDER=""0"">")
             End If
         End If
 
@@ -54,8 +54,8 @@ Partial Public Class MELDENORTreeMenu
         Dim curdir As String
 
         If UseIID Then
-            If f0c99758da041174 = "#spacer" Then
-                f0c99758da041174 = ""
+            If linkPage = "#spacer" Then
+                linkPage = ""
             End If
         End If
 
@@ -109,23 +109,23 @@ Partial Public Class MELDENORTreeMenu
         If Not (hasImgTag Or Not _PlusMinus) Then
             If menuNode.Children > 0 Then
                 If UseIID Then
-                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", f0c99758da041174, m_strSearch, TDTagExtraparts, iidPart, "&", _MenuID, "_cs=0-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """   ", margins, ">")
+                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, TDTagExtraparts, iidPart, "&", _MenuID, "_cs=0-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """   ", margins, ">")
                 Else
                     ' VB treats Nothing as an empty string here, so an empty ExtendURL also takes
                     ' the Else branch.
                     If menuNode.ExtendURL <> Nothing Then
                         If menuNode.Expanded Then
-                            result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", f0c99758da041174, m_strSearch, TDTagExtraparts, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                            result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, TDTagExtraparts, "&", nameParam, ExpandState, LineBGcolor, """ >")
                         Else
                             If menuNode.URLString = "true" Then
                                 If _FrameSet Then
-                                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", f0c99758da041174, m_strSearch, TDTagExtraparts, iidPart, "&", _MenuID, "_cs=0-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, TDTagExtraparts, iidPart, "&", _MenuID, "_cs=0-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """ >")
                                 Else
                                     result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", _exturl, m_strSearch, TDTagExtraparts, iidPart, "&", nameParam, ExpandState, LineBGcolor, """ >")
                                 End If
                             Else
                                 If _FrameSet Then
-                                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", f0c99758da041174, m_strSearch, TDTagExtraparts, iidPart, "&", _MenuID, "_cs=1-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, TDTagExtraparts, iidPart, "&", _MenuID, "_cs=1-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """ >")
                                 Else
                                     ' This link points straight at the extend URL, with no state
                                     ' or key parameters.
@@ -134,7 +134,7 @@ Partial Public Class MELDENORTreeMenu
                             End If
                         End If
                     Else
-                        result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", f0c99758da041174, m_strSearch, TDTagExtraparts, iidPart, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                        result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, TDTagExtraparts, iidPart, "&", nameParam, ExpandState, LineBGcolor, """ >")
                     End If
                 End If
             End If

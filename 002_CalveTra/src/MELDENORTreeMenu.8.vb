@@ -20,7 +20,7 @@ Partial Public Class MELDENORTreeMenu
     Private Sub JoinSettings()
         _WebsiteRequestFrontPage = _WebsiteRequest.Path
         TargetPage = _WebsiteRequestFrontPage
-        f0c99758da041174 = _WebsiteRequestFrontPage
+        linkPage = _WebsiteRequestFrontPage
         currentRequest = _WebsiteRequest
         m_txtLocalMinFileDir = _ImageFileBasePath
         impath = _ImageFileBasePath
