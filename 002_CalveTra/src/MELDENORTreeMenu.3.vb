@@ -44,14 +44,14 @@ Partial Public Class MELDENORTreeMenu
     ''' <summary>
     ''' Appends the opening anchor for menuNode to result and writes nothing else.
     ''' </summary>
-    Private Sub CreateNode(ByRef menuNode As MELDENORNode, ByRef curnr As Integer, ByRef linestyle As UTMTLineStyle, ByRef result As String, ByRef UsePics As Boolean, ByRef IsLastAllowedChild As Boolean, ByRef margins As String, ByRef splmargins As String, ByRef tlmargins As String, ByRef TDTagExtraparts As String, ByRef TextBGcolor As String, ByRef LineBGcolor As String)
+    Private Sub CreateNode(ByRef menuNode As MELDENORNode, ByRef curnr As Integer, ByRef linestyle As UTMTLineStyle, ByRef result As String, ByRef UsePics As Boolean, ByRef IsLastAllowedChild As Boolean, ByRef extraAttributes As String, ByRef splmargins As String, ByRef tlmargins As String, ByRef extraQuery As String, ByRef TextBGcolor As String, ByRef stateSuffix As String)
 
         Dim iidPart As String = Nothing
         Dim nameParam As String
         Dim ExpandState As String
         Dim _url As String
         Dim _exturl As String
-        Dim curdir As String
+        Dim appPath As String
 
         If UseIID Then
             If linkPage = "#spacer" Then
@@ -88,19 +88,17 @@ Partial Public Class MELDENORTreeMenu
         ' At the site root ApplicationPath is "/", so it is dropped to avoid "//"; an app at
         ' "/shop" turns "/a.aspx" into "/shop/a.aspx".
         If _WebsiteRequest.ApplicationPath = "/" Then
-            curdir = ""
+            appPath = ""
         Else
-            curdir = _WebsiteRequest.ApplicationPath
+            appPath = _WebsiteRequest.ApplicationPath
         End If
 
-        If Left(_url, 1) = "/" Then _url = String.Concat(curdir, _url)
-        If Left(_exturl, 1) = "/" Then _exturl = String.Concat(curdir, _exturl)
-
-        Dim pos As Integer = InStr(_url, "~")
+        If Left(_url, 1) = "/" Then _url = String.Concat(appPath, _url)
+        If Left(_exturl, 1) = "/" Then _exturl = String.Concat(appPath, _exturl)
 
         ' Replacing the whole string with itself swaps any URL containing "~" for the current
         ' request path.
-        If pos >= 1 Then _url = Replace(_url, _url, _WebsiteRequest.ServerVariables("URL"))
+        If InStr(_url, "~") >= 1 Then _url = Replace(_url, _url, _WebsiteRequest.ServerVariables("URL"))
         If InStr(_exturl, "~") >= 1 Then _exturl = Replace(_exturl, _exturl, _WebsiteRequest.ServerVariables("URL"))
 
         Dim hasImgTag As Boolean = InStr(menuNode.Text, "~img") >= 1
@@ -109,23 +107,23 @@ Partial Public Class MELDENORTreeMenu
         If Not (hasImgTag Or Not _PlusMinus) Then
             If menuNode.Children > 0 Then
                 If UseIID Then
-                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, TDTagExtraparts, iidPart, "&", _MenuID, "_cs=0-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """   ", margins, ">")
+                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, extraQuery, iidPart, "&", _MenuID, "_cs=0-", _exturl, "&", nameParam, ExpandState, stateSuffix, """   ", extraAttributes, ">")
                 Else
                     ' VB treats Nothing as an empty string here, so an empty ExtendURL also takes
                     ' the Else branch.
                     If menuNode.ExtendURL <> Nothing Then
                         If menuNode.Expanded Then
-                            result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, TDTagExtraparts, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                            result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, extraQuery, "&", nameParam, ExpandState, stateSuffix, """ >")
                         Else
                             If menuNode.URLString = "true" Then
                                 If _FrameSet Then
-                                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, TDTagExtraparts, iidPart, "&", _MenuID, "_cs=0-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, extraQuery, iidPart, "&", _MenuID, "_cs=0-", _exturl, "&", nameParam, ExpandState, stateSuffix, """ >")
                                 Else
-                                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", _exturl, m_strSearch, TDTagExtraparts, iidPart, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", _exturl, m_strSearch, extraQuery, iidPart, "&", nameParam, ExpandState, stateSuffix, """ >")
                                 End If
                             Else
                                 If _FrameSet Then
-                                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, TDTagExtraparts, iidPart, "&", _MenuID, "_cs=1-", _exturl, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                                    result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, extraQuery, iidPart, "&", _MenuID, "_cs=1-", _exturl, "&", nameParam, ExpandState, stateSuffix, """ >")
                                 Else
                                     ' This link points straight at the extend URL, with no state
                                     ' or key parameters.
@@ -134,7 +132,7 @@ Partial Public Class MELDENORTreeMenu
                             End If
                         End If
                     Else
-                        result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, TDTagExtraparts, iidPart, "&", nameParam, ExpandState, LineBGcolor, """ >")
+                        result = String.Concat(result, "<A ID=""", _MenuID, menuNode.Key, """ HREF=""", linkPage, m_strSearch, extraQuery, iidPart, "&", nameParam, ExpandState, stateSuffix, """ >")
                     End If
                 End If
             End If

@@ -9,7 +9,7 @@ Imports Xheo.Licensing
 Partial Public Class MELDENORTreeMenu
     Inherits WebControl
 
-    Private Sub DoMenuItemTxt(ByRef pNode As MELDENORNode, ByRef CountLines As Integer, ByRef LineStyle As UTMTLineStyle, ByRef MenuText As String, ByRef RaisOp As Boolean, ByRef LegSelected As Boolean, ByRef Indent As String, ByRef Lines As String, ByRef JoinLines As String, ByRef LegLines As String, ByRef NItemIndent As String, ByRef AnImage As String, ByRef ImageSpace As String, ByRef xS As String)
+    Private Sub DoMenuItemTxt(ByRef pNode As MELDENORNode, ByRef CountLines As Integer, ByRef LineStyle As UTMTLineStyle, ByRef MenuText As String, ByRef LinkOpened As Boolean, ByRef SelectedStyle As Boolean, ByRef ExtraAttributes As String, ByRef TargetAttr As String, ByRef JoinLines As String, ByRef ExtraQuery As String, ByRef ItemAttributes As String, ByRef StateSuffix As String, ByRef LinkAttributes As String, ByRef SelectedKey As String)
         Dim NodeParam As String
         Dim NClass As String
         Dim Expanded As String
@@ -66,7 +66,7 @@ Partial Public Class MELDENORTreeMenu
             Expanded = "Exp=Y"
         End If
 
-        If xS.ToString() = pNode.Key Then
+        If SelectedKey = pNode.Key Then
             If Len(SelectedClass) = 0 Then
                 NClass = pNode.CSSText & BrowserClass
             ElseIf pNode.Expanded Then
@@ -99,11 +99,11 @@ Partial Public Class MELDENORTreeMenu
             ExtURL = Replace(ExtURL, ExtURL, Request.ServerVariables("URL"), 1)
         End If
 
-        ImageSpace = "class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """"
+        LinkAttributes = "class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """"
 
         If Not UseIID And (InStr(pNode.URL, "#spacer") >= 1 Or InStr(pNode.ExtendURL, "#spacer") >= 1) Then
             MenuText = "<SPAN class=""" & NClass & """>"
-            RaisOp = True
+            LinkOpened = True
             Exit Sub
         End If
 
@@ -111,39 +111,39 @@ Partial Public Class MELDENORTreeMenu
 
             If pNode.URLString = "true" Then
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & " " & pNode.URLString & ">"
                 Else
-                    MenuText = "<A HREF=""" & NodeURL & m_strSearch & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " >"
+                    MenuText = "<A HREF=""" & NodeURL & m_strSearch & ExtraQuery & IIDParam & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & " " & TargetAttr & " >"
                 End If
             Else
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & " " & pNode.URLString & ">"
                 Else
-                    MenuText = "<A HREF=""" & NodeURL & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & NodeURL & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & " " & TargetAttr & " " & pNode.URLString & ">"
                 End If
             End If
-            RaisOp = True
+            LinkOpened = True
 
         ElseIf LineStyle <> UTMTLineStyle.None Then
 
             If pNode.URLString = "true" Then
                 If QuerySSin Then
                     If UseIID Then
-                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """   " & Indent & ">"
+                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """   " & ExtraAttributes & ">"
                     Else
-                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
+                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """  " & ExtraAttributes & " " & pNode.URLString & ">"
                     End If
                 Else
-                    MenuText = "<A HREF=""" & NodeURL & m_strSearch & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & Lines & " >"
+                    MenuText = "<A HREF=""" & NodeURL & m_strSearch & ExtraQuery & IIDParam & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """  " & ExtraAttributes & " " & TargetAttr & " >"
                 End If
             Else
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """  " & ExtraAttributes & " " & pNode.URLString & ">"
                 Else
-                    MenuText = "<A HREF=""" & NodeURL & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & NodeURL & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & " " & TargetAttr & " " & pNode.URLString & ">"
                 End If
             End If
-            RaisOp = True
+            LinkOpened = True
 
         ElseIf CountLines = 0 And pNode.Children > 0 Then
 
@@ -154,33 +154,32 @@ Partial Public Class MELDENORTreeMenu
             End If
 
             QSub = Replace(QSub, "#PAGE#", TargetPage, 1)
-            QSub = Replace(QSub, "#QUERYSTRING#", QueryString & LegLines & "&" & NodeParam & Expanded & AnImage, 1)
+            QSub = Replace(QSub, "#QUERYSTRING#", QueryString & ExtraQuery & "&" & NodeParam & Expanded & StateSuffix, 1)
 
             If Len(pNode.ExtendURL) = 0 Then
-                MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & "  " & Lines & ">"
+                MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & "  " & TargetAttr & ">"
             ElseIf UseIID Then
-                MenuText = MenuText & "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """   " & Indent & ">"
+                MenuText = MenuText & "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """   " & ExtraAttributes & ">"
             ElseIf pNode.Expanded Then
-                MenuText = MenuText & "<A HREF=""" & TargetPage & m_strSearch & LegLines & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & ">"
+                MenuText = MenuText & "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & ">"
             ElseIf pNode.URLString = "true" Then
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & ">"
                 Else
-                    MenuText = "<A HREF=""" & ExtURL & m_strSearch & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & "  " & Lines & " >"
+                    MenuText = "<A HREF=""" & ExtURL & m_strSearch & ExtraQuery & IIDParam & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & "  " & TargetAttr & " >"
                 End If
             Else
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=1-" & ExtURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & ">"
                 Else
-                    MenuText = "<A HREF=""" & ExtURL & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & "  " & Lines & ">"
+                    MenuText = "<A HREF=""" & ExtURL & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & "  " & TargetAttr & ">"
                 End If
             End If
 
             JoinLines = ""
-            RaisOp = True
-            Dim TmpS As UTMTStyle = CStyle
-            If TmpS = UTMTStyle.Selected Then
-                LegSelected = True
+            LinkOpened = True
+            If CStyle = UTMTStyle.Selected Then
+                SelectedStyle = True
             End If
 
         Else
@@ -188,21 +187,21 @@ Partial Public Class MELDENORTreeMenu
             If pNode.URLString = "true" Then
                 If QuerySSin Then
                     If UseIID Then
-                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """   " & Indent & ">"
+                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=0-" & ExtURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """   " & ExtraAttributes & ">"
                     Else
-                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
+                        MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=0-" & NodeURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """  " & ExtraAttributes & " " & pNode.URLString & ">"
                     End If
                 Else
-                    MenuText = "<A HREF=""" & NodeURL & m_strSearch & LegLines & IIDParam & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " >"
+                    MenuText = "<A HREF=""" & NodeURL & m_strSearch & ExtraQuery & IIDParam & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & " " & TargetAttr & " >"
                 End If
             Else
                 If QuerySSin Then
-                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & LegLines & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & AnImage & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """  " & Indent & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & TargetPage & m_strSearch & ExtraQuery & IIDParam & "&" & MenuID & "_cs=1-" & NodeURL & "&" & NodeParam & Expanded & StateSuffix & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """  " & ExtraAttributes & " " & pNode.URLString & ">"
                 Else
-                    MenuText = "<A HREF=""" & NodeURL & """ class=""" & NClass & """ " & NItemIndent & " ID=""" & pNode.Key & """ " & Indent & " " & Lines & " " & pNode.URLString & ">"
+                    MenuText = "<A HREF=""" & NodeURL & """ class=""" & NClass & """ " & ItemAttributes & " ID=""" & pNode.Key & """ " & ExtraAttributes & " " & TargetAttr & " " & pNode.URLString & ">"
                 End If
             End If
-            RaisOp = True
+            LinkOpened = True
 
         End If
 
