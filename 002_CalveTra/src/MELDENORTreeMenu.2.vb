@@ -34,7 +34,7 @@ Partial Public Class MELDENORTreeMenu
     ''' Builds the NAME, anchor, query, TARGET, ALT/TITLE and mouse-over strings for one node, then
     ''' hands them to the cell-fill routines. Cell output is written only for the custom tree style.
     ''' </summary>
-    Private Sub BuildNodeCell(ByRef eNode As MELDENORNode, ByRef jScript As String, ByRef sBeginString As String, ByRef sCustomCell As String, ByRef sTextCell As String, ByRef sCellString As String, ByRef sClosingString As String, ByRef sOutput As String)
+    Private Sub BuildNodeCell(ByRef eNode As MELDENORNode, ByRef sSpacer As String, ByRef sBeginString As String, ByRef sCustomCell As String, ByRef sTextCell As String, ByRef sCellString As String, ByRef sClosingString As String, ByRef sOutput As String)
         Dim bExpanded As Boolean
         Dim bSelected As Boolean
         Dim sAlt As String
@@ -145,14 +145,14 @@ Partial Public Class MELDENORTreeMenu
             ' caller passed in.
             If m_lTreeStyle = UTMTStyle.gcST_CUSTOM Then
                 ' Passing 0 makes the spacer include the node's image width and height.
-                SetChildStatus(eNode, jScript, 0)
+                AppendSpacer(eNode, sSpacer, 0)
                 FillCustomCell(eNode, 0, 0, sCustomCell, bExpanded, bSelected, sTitle, sTargetString, sAlt, sKeyQuery, sName, sLinkAnchor, sClosingString, sOutput)
                 FillTextCell(eNode, sTextCell, sAlt, sOutput)
                 FillCellString(eNode, sCellString, bSelected, bExpanded, sTitle, sTargetString, sAlt, sOutput)
             End If
         Else
             If m_lTreeStyle = UTMTStyle.gcST_CUSTOM Then
-                SetChildStatus(eNode, jScript, 0)
+                AppendSpacer(eNode, sSpacer, 0)
                 PrepareCustomCellBeginString(eNode, 0, 0, sBeginString, bExpanded, bSelected, sTitle, sTargetString, sAlt, sKeyQuery, sName, sLinkAnchor)
                 FillCustomCell(eNode, 0, 0, sCustomCell, bExpanded, bSelected, sTitle, sTargetString, sAlt, sKeyQuery, sName, sLinkAnchor, sClosingString, sOutput)
                 FillTextCell(eNode, sTextCell, sAlt, sOutput)
@@ -164,14 +164,14 @@ Partial Public Class MELDENORTreeMenu
     ''' <summary>
     ''' Spacer sized from indentation and padding only, without the node's image dimensions.
     ''' </summary>
-    Private Sub SetChildStatus(ByRef eNode As MELDENORNode, ByRef jScript As String)
-        SetChildStatus(eNode, jScript, 1)
+    Private Sub AppendSpacer(ByRef eNode As MELDENORNode, ByRef sSpacer As String)
+        AppendSpacer(eNode, sSpacer, 1)
     End Sub
 
     ''' <summary>
-    ''' Appends an indent spacer image for eNode to jScript. Nothing in jScript is cleared first.
+    ''' Appends an indent spacer image for eNode to sSpacer. Nothing in sSpacer is cleared first.
     ''' </summary>
-    Private Sub SetChildStatus(ByRef eNode As MELDENORNode, ByRef jScript As String, ByRef linenumber As Integer)
+    Private Sub AppendSpacer(ByRef eNode As MELDENORNode, ByRef sSpacer As String, ByRef sizeMode As Integer)
         Dim iWidth As Integer
         Dim iHeight As Integer
         Dim iTmpWidth As Integer
@@ -205,9 +205,9 @@ Partial Public Class MELDENORTreeMenu
             sAlign = m_strImageAlign
         End If
 
-        ' Example with linenumber other than 1: width 20, ImageWidth 16, vertical padding 2 and
+        ' Example with sizeMode other than 1: width 20, ImageWidth 16, vertical padding 2 and
         ' ImageHeight 16 give a 36 by 18 spacer.
-        If linenumber = 1 Then
+        If sizeMode = 1 Then
             iTmpWidth = iWidth
             iHeight = m_iVertPadding
         Else
@@ -243,22 +243,22 @@ Partial Public Class MELDENORTreeMenu
                         ' more pixel when the spacer pixel is on. Text containing "~img" uses the
                         ' exact width and sAlign. Other cases add 1. m_txtLocalMinFileDir must end
                         ' with a path separator.
-                        jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + m_iIconGap + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
+                        sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + m_iIconGap + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
                     Else
-                        jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + m_iIconGap) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
+                        sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + m_iIconGap) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
                     End If
                 Else
                     If InStr(eNode.Text, "~img") < 1 Then
-                        jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
+                        sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
                     Else
-                        jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & sAlign & " WIDTH=""" & iWidth & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
+                        sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & sAlign & " WIDTH=""" & iWidth & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
                     End If
                 End If
             Else
                 If InStr(eNode.Text, "~img") < 1 Then
-                    jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
+                    sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
                 Else
-                    jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & sAlign & " WIDTH=""" & iWidth & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
+                    sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & sAlign & " WIDTH=""" & iWidth & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
                 End If
             End If
         Else
@@ -266,46 +266,46 @@ Partial Public Class MELDENORTreeMenu
                 If eNode.Image Is Nothing Then
                     If m_bAddSpacerPixel Then
                         If iHeight > 0 Then
-                            jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + m_iIconGap + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
+                            sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + m_iIconGap + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
                         Else
-                            jScript = jScript & ""
+                            sSpacer = sSpacer & ""
                         End If
                     Else
                         If iHeight > 0 Then
-                            jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + m_iIconGap) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
+                            sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + m_iIconGap) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
                         Else
-                            jScript = jScript & ""
+                            sSpacer = sSpacer & ""
                         End If
                     End If
                 Else
                     If InStr(eNode.Text, "~img") < 1 Then
                         If iHeight > 0 Then
-                            jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
+                            sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
                         Else
-                            jScript = jScript & ""
+                            sSpacer = sSpacer & ""
                         End If
                     Else
                         ' For "~img" text at zero width, the height comes from the node's image
                         ' alone, not the padded height.
                         If eNode.ImageHeight > 0 Then
-                            jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & sAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & eNode.ImageHeight & """ BORDER=""0"">"
+                            sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & sAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & eNode.ImageHeight & """ BORDER=""0"">"
                         Else
-                            jScript = jScript & ""
+                            sSpacer = sSpacer & ""
                         End If
                     End If
                 End If
             Else
                 If InStr(eNode.Text, "~img") < 1 Then
                     If iHeight > 0 Then
-                        jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
+                        sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & m_strImageAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & iHeight & """ BORDER=""0"">"
                     Else
-                        jScript = jScript & ""
+                        sSpacer = sSpacer & ""
                     End If
                 Else
                     If eNode.ImageHeight > 0 Then
-                        jScript = jScript & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & sAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & eNode.ImageHeight & """ BORDER=""0"">"
+                        sSpacer = sSpacer & "<IMG SRC=""" & m_txtLocalMinFileDir & "sys/sp.gif"" " & sAlign & " WIDTH=""" & (iWidth + 1) & """ HEIGHT=""" & eNode.ImageHeight & """ BORDER=""0"">"
                     Else
-                        jScript = jScript & ""
+                        sSpacer = sSpacer & ""
                     End If
                 End If
             End If
