@@ -44,7 +44,7 @@ Partial Public Class MELDENORTreeMenu
     ''' <summary>
     ''' Appends the opening anchor for menuNode to result and writes nothing else.
     ''' </summary>
-    Private Sub CreateNode(ByRef menuNode As MELDENORNode, ByRef curnr As Integer, ByRef linestyle As UTMTLineStyle, ByRef result As String, ByRef UsePics As Boolean, ByRef IsLastAllowedChild As Boolean, ByRef extraAttributes As String, ByRef splmargins As String, ByRef tlmargins As String, ByRef extraQuery As String, ByRef TextBGcolor As String, ByRef stateSuffix As String)
+    Private Sub ExpandLink(ByRef menuNode As MELDENORNode, ByRef curnr As Integer, ByRef linestyle As UTMTLineStyle, ByRef result As String, ByRef UsePics As Boolean, ByRef IsLastAllowedChild As Boolean, ByRef extraAttributes As String, ByRef splmargins As String, ByRef tlmargins As String, ByRef extraQuery As String, ByRef TextBGcolor As String, ByRef stateSuffix As String)
 
         Dim iidPart As String = Nothing
         Dim nameParam As String

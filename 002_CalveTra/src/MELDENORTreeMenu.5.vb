@@ -11,18 +11,16 @@ Partial Public Class MELDENORTreeMenu
 
     ''' <summary>
     ''' Appends the image markup for one node to mnuitem, the only argument written back; mNode,
-    ''' attrs and mKey are only read. mKey must not be Nothing, because mKey.ToString is called on
-    ''' it whenever the node is collapsed. The result also depends on the fields showImages,
+    ''' attrs and selectedKey are only read. The result also depends on the fields showImages,
     ''' expandIcons, showFolders, enableTree and fullRollover.
     ''' </summary>
-    Private Sub LoadMenus(ByRef mNode As MELDENORNode, ByRef mnuitem As String, ByRef attrs As String, ByRef mKey As String)
-        Dim img, nd, keyTrue, keyEx, trSuffix As String
-        nd = mNode.Key
-        img = mNode.OverImage
+    Private Sub AppendNodeImages(ByRef mNode As MELDENORNode, ByRef mnuitem As String, ByRef attrs As String, ByRef selectedKey As String)
+        Dim nodeKey, keyTrue, keyEx, trSuffix As String
+        nodeKey = mNode.Key
         ' key1 attributes are emitted only for nodes that have an OverImage. Otherwise keyTrue and
         ' keyEx stay Nothing, which the & operator joins as an empty string, so the attribute
         ' simply drops out.
-        If Len(img) <> 0 Then
+        If Len(mNode.OverImage) <> 0 Then
             keyTrue = " key1=""true"""
             keyEx = " key1=""ex"""
         End If
@@ -59,16 +57,16 @@ Partial Public Class MELDENORTreeMenu
                             ' An expanded node with no ExpandedImage keeps its normal Image and
                             ' the plus icon. key1="true" is written literally here rather than
                             ' through keyTrue, so it appears even without an OverImage.
-                            mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                            mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                 " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " key1=""true""><IMG SRC=""" & impath & _
-                                "sys/pl.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
+                                "sys/pl.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
                         Else
-                            mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/pl.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & _
-                                "><IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                            mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/pl.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & _
+                                "><IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                 " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " key1=""true"">"
                         End If
                     Else
-                        mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                        mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                             " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " key1=""true"">"
                     End If
                 Else
@@ -77,46 +75,46 @@ Partial Public Class MELDENORTreeMenu
                         ' uptree attribute. One with children gets the minus icon instead.
                         If mNode.Children = 0 Then
                             If showFolders Then
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & keyTrue & "><IMG SRC=""" & impath & "sys/fo" & trSuffix & _
-                                    ".gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" >"
+                                    ".gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" >"
                             Else
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/fo" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & _
-                                    " BORDER=""0"" ><IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/fo" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & _
+                                    " BORDER=""0"" ><IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & keyTrue & ">"
                             End If
                         Else
                             If showFolders Then
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " " & keyTrue & "><IMG SRC=""" & impath & _
-                                    "sys/mi.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
+                                    "sys/mi.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
                             Else
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/mi.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & _
-                                    "><IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/mi.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & _
+                                    "><IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " " & keyTrue & ">"
                             End If
                         End If
                     Else
-                        mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                        mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                             " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " " & keyTrue & ">"
                     End If
                 End If
             Else
-                ' The collapsed branch forks on whether mKey equals this node's key.
-                If mKey.ToString = mNode.Key Then
+                ' The collapsed branch forks on whether selectedKey equals this node's key.
+                If selectedKey = mNode.Key Then
                     If mNode.Children > 0 Then
                         If expandIcons Then
                             If showFolders Then
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " " & keyEx & "><IMG SRC=""" & impath & _
-                                    "sys/pl.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
+                                    "sys/pl.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
                             Else
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/pl.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & _
-                                    "><IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/pl.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & _
+                                    "><IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " " & keyEx & ">"
                             End If
                         Else
-                            mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                            mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                 " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " " & keyEx & ">"
                         End If
                     Else
@@ -124,16 +122,16 @@ Partial Public Class MELDENORTreeMenu
                         ' open-folder icon, even though it is not expanded.
                         If expandIcons Then
                             If showFolders Then
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0""  " & keyEx & "><IMG SRC=""" & impath & "sys/fo" & trSuffix & _
-                                    ".gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" >"
+                                    ".gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" >"
                             Else
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/fo" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & _
-                                    " BORDER=""0"" ><IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/fo" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & _
+                                    " BORDER=""0"" ><IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0""  " & keyEx & ">"
                             End If
                         Else
-                            mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                            mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                 " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0""  " & keyEx & ">"
                         End If
                     End If
@@ -141,29 +139,29 @@ Partial Public Class MELDENORTreeMenu
                     If expandIcons Then
                         If mNode.Children > 0 Then
                             If showFolders Then
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " " & keyEx & "><IMG SRC=""" & impath & _
-                                    "sys/pl.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
+                                    "sys/pl.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
                             Else
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/pl.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & _
-                                    "><IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/pl.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & _
+                                    "><IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " " & keyEx & ">"
                             End If
                         Else
                             ' An unmatched leaf uses the closed-folder icon "f" rather than the
                             ' open "fo".
                             If showFolders Then
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0""  " & keyEx & "><IMG SRC=""" & impath & "sys/f" & trSuffix & _
-                                    ".gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" >"
+                                    ".gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" >"
                             Else
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/f" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & _
-                                    " BORDER=""0"" ><IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/f" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & _
+                                    " BORDER=""0"" ><IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                                     " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0""  " & keyEx & ">"
                             End If
                         End If
                     Else
-                        mnuitem &= "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & key & " " & attrs & _
+                        mnuitem &= "<IMG SRC=""" & impath & mNode.Image & """ name=""image"" ID=""" & nodeId & "i"" " & imageAlign & " " & attrs & _
                             " WIDTH=""" & imgWidth & """ HEIGHT=""" & ImgHeight & """ BORDER=""0"" " & upTreeAttr1 & " " & keyEx & ">"
                     End If
                 End If
@@ -178,39 +176,39 @@ Partial Public Class MELDENORTreeMenu
                 If mNode.Expanded Then
                     If expandIcons Then
                         If mNode.Children = 0 Then
-                            mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/fo" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" >"
+                            mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/fo" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" >"
                         Else
-                            mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/mi.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
+                            mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/mi.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
                         End If
                     Else
                         ' Without expand icons, a 1-pixel-wide spacer sized to lineHeight stands
                         ' in for the icon. Spacers carry no ID.
-                        mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/to.gif"" " & key & " " & attrs & " WIDTH=""1"" HEIGHT=""" & lineHeight & """  BORDER=""0"" " & keyEx & ">"
+                        mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/to.gif"" " & imageAlign & " " & attrs & " WIDTH=""1"" HEIGHT=""" & lineHeight & """  BORDER=""0"" " & keyEx & ">"
                     End If
                 Else
-                    If mKey.ToString = mNode.Key Then
+                    If selectedKey = mNode.Key Then
                         If mNode.Children > 0 Then
                             If expandIcons Then
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/pl.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/pl.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
                             Else
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/t.gif"" " & key & " " & attrs & " WIDTH=""1"" HEIGHT=""" & lineHeight & """  BORDER=""0"" " & keyEx & ">"
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/t.gif"" " & imageAlign & " " & attrs & " WIDTH=""1"" HEIGHT=""" & lineHeight & """  BORDER=""0"" " & keyEx & ">"
                             End If
                         Else
                             If expandIcons Then
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/fo" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" >"
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/fo" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" >"
                             Else
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/to.gif"" " & key & " " & attrs & " WIDTH=""1"" HEIGHT=""" & lineHeight & """  BORDER=""0"" " & keyEx & ">"
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/to.gif"" " & imageAlign & " " & attrs & " WIDTH=""1"" HEIGHT=""" & lineHeight & """  BORDER=""0"" " & keyEx & ">"
                             End If
                         End If
                     Else
                         If expandIcons Then
                             If mNode.Children > 0 Then
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/pl.gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/pl.gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" " & upTreeAttr & ">"
                             Else
-                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/f" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & key & " " & attrs & " BORDER=""0"" >"
+                                mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/f" & trSuffix & ".gif"" ID=""" & nodeId & "pm"" " & imageAlign & " " & attrs & " BORDER=""0"" >"
                             End If
                         Else
-                            mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/t.gif"" " & key & " " & attrs & " WIDTH=""1"" HEIGHT=""" & lineHeight & """  BORDER=""0"" " & keyEx & ">"
+                            mnuitem = mnuitem & "<IMG SRC=""" & impath & "sys/t.gif"" " & imageAlign & " " & attrs & " WIDTH=""1"" HEIGHT=""" & lineHeight & """  BORDER=""0"" " & keyEx & ">"
                         End If
                     End If
                 End If
@@ -230,22 +228,22 @@ Partial Public Class MELDENORTreeMenu
                         ' Without it, the call gets only the image that matches the node's current
                         ' state.
                         If fullRollover Then
-                            mnuitem = "<SPAN OnMouseOver=""" & menuId & "US('" & nd & "i','" & mNode.OverImage & "')"" OnMouseOut=""" & _
-                                menuId & "UR('" & nd & "i','" & mNode.Image & "','" & mNode.ExpandedImage & "')"" >" & mnuitem & "</SPAN>"
+                            mnuitem = "<SPAN OnMouseOver=""" & menuId & "US('" & nodeKey & "i','" & mNode.OverImage & "')"" OnMouseOut=""" & _
+                                menuId & "UR('" & nodeKey & "i','" & mNode.Image & "','" & mNode.ExpandedImage & "')"" >" & mnuitem & "</SPAN>"
                         Else
-                            ' The script calls pass nd & "i", built from the bare node key, not
+                            ' The script calls pass nodeKey & "i", built from the bare node key, not
                             ' nodeId, so the argument carries no menuId prefix.
-                            mnuitem = "<SPAN OnMouseOver=""" & menuId & "US('" & nd & "i','" & mNode.OverImage & "')"" OnMouseOut=""" & _
-                                menuId & "UR('" & nd & "i','" & mNode.ExpandedImage & "')"" >" & mnuitem & "</SPAN>"
+                            mnuitem = "<SPAN OnMouseOver=""" & menuId & "US('" & nodeKey & "i','" & mNode.OverImage & "')"" OnMouseOut=""" & _
+                                menuId & "UR('" & nodeKey & "i','" & mNode.ExpandedImage & "')"" >" & mnuitem & "</SPAN>"
                         End If
                     End If
                 Else
                     If fullRollover Then
-                        mnuitem = "<SPAN OnMouseOver=""" & menuId & "US('" & nd & "i','" & mNode.OverImage & "')"" OnMouseOut=""" & _
-                            menuId & "UR('" & nd & "i','" & mNode.Image & "','" & mNode.ExpandedImage & "')"" >" & mnuitem & "</SPAN>"
+                        mnuitem = "<SPAN OnMouseOver=""" & menuId & "US('" & nodeKey & "i','" & mNode.OverImage & "')"" OnMouseOut=""" & _
+                            menuId & "UR('" & nodeKey & "i','" & mNode.Image & "','" & mNode.ExpandedImage & "')"" >" & mnuitem & "</SPAN>"
                     Else
-                        mnuitem = "<SPAN OnMouseOver=""" & menuId & "US('" & nd & "i','" & mNode.OverImage & "')"" OnMouseOut=""" & _
-                            menuId & "UR('" & nd & "i','" & mNode.Image & "')"" >" & mnuitem & "</SPAN>"
+                        mnuitem = "<SPAN OnMouseOver=""" & menuId & "US('" & nodeKey & "i','" & mNode.OverImage & "')"" OnMouseOut=""" & _
+                            menuId & "UR('" & nodeKey & "i','" & mNode.Image & "')"" >" & mnuitem & "</SPAN>"
                     End If
                 End If
             Else

@@ -17,7 +17,7 @@ Partial Public Class MELDENORTreeMenu
 
 #Region "NAV Functions.. "
 
-    Private Sub DoGen(ByVal strCurrent As String, ByVal frm As String, ByVal tClass As String)
+    Private Sub BuildSearch(ByVal strCurrent As String, ByVal frm As String, ByVal tClass As String)
         Dim strID As String
         Dim n As Integer
         Dim tS As Array

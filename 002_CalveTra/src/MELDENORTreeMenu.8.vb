@@ -5,7 +5,7 @@ Partial Public Class MELDENORTreeMenu
 
     ' Settings pieces .4 and .5 read under their own names; JoinSettings gives them the main file's values.
     Private UseIID, QuerySSin, UseOverImage, UseImage, expandIcons, showFolders, fullRollover, enableTree As Boolean
-    Private TargetPage, NetscapeClass, SelectedClass, key, impath As String
+    Private TargetPage, NetscapeClass, SelectedClass, impath As String
     Private CStyle As UTMTStyle
     Private imgWidth, ImgHeight, lineHeight As Integer
 
@@ -35,7 +35,6 @@ Partial Public Class MELDENORTreeMenu
         m_iVertPadding = _CellPadding
         m_iIconGap = _ImageWidth
         m_strImageAlign = _Align
-        key = _Align
         imageAlign = _Align
         m_strControlTemplate = _TableBgColorStyle
         layoutStyle = _TableBgColorStyle
@@ -112,16 +111,16 @@ Partial Public Class MELDENORTreeMenu
         Return True
     End Function
 
-    ' One row: the indent, the node's link with the query DoGen builds for a click on it, its images and text.
+    ' One row: the indent, the node's link with the query BuildSearch builds for a click on it, its images and text.
     Private Function NodeRow(ByVal nd As MELDENORNode, ByVal strCurrent As String, ByVal strSel As String) As String
         Dim sLink As String = "", sImg As String = "", sText As String = "", sIndent As String
         Dim sTarget As String = nd.Target
         Dim sBg As String = nd.BgColor
         Dim bOpen As Boolean
-        ' DoGen writes the state its node has into the query, so it gets the state a click asks for.
+        ' BuildSearch writes the state its node has into the query, so it gets the state a click asks for.
         m_objRootNode = nd
         nd.Expanded = Not nd.Expanded
-        DoGen(strCurrent, _ContentFrame, _CssClass)
+        BuildSearch(strCurrent, _ContentFrame, _CssClass)
         nd.Expanded = Not nd.Expanded
         If m_strSearch = "" Then m_strSearch = "?"
         nd.ImageWidth = _ImageWidth
@@ -129,12 +128,12 @@ Partial Public Class MELDENORTreeMenu
         nd.NodeLevel = nd.NodeDepth * _TreeSpace
         nd.NodeHeight = IIf(nd.RowHeight > 0, nd.RowHeight, _RowHeight)
         sIndent = GetImgHTML(nd)
-        If nd.Children > 0 Then CreateNode(nd, 0, m_lTreeLineStyle, sLink, m_UseImages, False, "", "", "", "", "", "")
+        If nd.Children > 0 Then ExpandLink(nd, 0, m_lTreeLineStyle, sLink, m_UseImages, False, "", "", "", "", "", "")
         If sLink = "" And Len(nd.URL) > 0 Then
             If Len(sTarget) = 0 Then sTarget = _ContentFrame
             DoMenuItemTxt(nd, 1, m_lTreeLineStyle, sLink, bOpen, False, "", IIf(Len(sTarget) > 0, " TARGET=""" & sTarget & """", ""), "", "", "", "", "", strSel)
         End If
-        LoadMenus(nd, sImg, "", strSel)
+        AppendNodeImages(nd, sImg, "", strSel)
         RenderNodeImage(nd, sText, False, False, "", "", "", strSel)
         If sLink <> "" Then sText = sText & "</A>"
         If sLink.StartsWith("<SPAN") Then sText = sText & "</SPAN>"
