@@ -3,20 +3,20 @@ Imports Xheo.Licensing
 Partial Public Class MELDENORTreeMenu
     Inherits System.Web.UI.WebControls.WebControl
 
-    ' Settings pieces .4 and .5 read under their own names; JoinSettings gives them the main file's values.
+    ' Settings that MELDENORTreeMenu.ItemLink.vb and MELDENORTreeMenu.NodeImages.vb read under their own names; JoinSettings gives them the main file's values.
     Private UseIID, QuerySSin, UseOverImage, UseImage, expandIcons, showFolders, fullRollover, enableTree As Boolean
     Private TargetPage, NetscapeClass, SelectedClass, impath As String
     Private CStyle As UTMTStyle
     Private imgWidth, ImgHeight, lineHeight As Integer
 
-    ' Piece .4 reads the request of the page being drawn.
+    ' MELDENORTreeMenu.ItemLink.vb reads the request of the page being drawn.
     Private ReadOnly Property Request() As HttpRequest
         Get
             Return HttpContext.Current.Request
         End Get
     End Property
 
-    ' Gives every piece the settings, request and nodes of the main file under the names it reads them.
+    ' Gives every partial file the settings, request and nodes of the main file under the names it reads them.
     Private Sub JoinSettings()
         _WebsiteRequestFrontPage = _WebsiteRequest.Path
         TargetPage = _WebsiteRequestFrontPage
