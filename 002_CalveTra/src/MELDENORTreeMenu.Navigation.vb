@@ -25,9 +25,8 @@ Partial Public Class MELDENORTreeMenu
         Dim blnFound, blnAbove As Boolean
 
         If m_blnSaveChanges = False Then
-            Dim strT As String = strCurrent.ToString
-            If strT <> "" Then
-                tS = Split(strCurrent.ToString, ",")
+            If strCurrent <> "" Then
+                tS = Split(strCurrent, ",")
                 For n = 0 To UBound(tS)
                     If CStr(tS(n)) <> "" Then
                         blnFound = False
@@ -137,21 +136,21 @@ Partial Public Class MELDENORTreeMenu
 
         Dim sjs As StringBuilder = New StringBuilder
 
-        Dim strMocha As String
-        Dim blnMocha As Boolean
+        Dim strQueryMode As String
+        Dim blnPageToImage As Boolean
         If Right(frame, 4) = "#p2i" Then
-            blnMocha = True
+            blnPageToImage = True
             frame = Replace(frame, "#p2i", "")
         Else
-            blnMocha = False
+            blnPageToImage = False
         End If
-        strMocha = Left(site, 1)
+        strQueryMode = Left(site, 1)
         If Left(site, 2) = "0-" Or Left(site, 2) = "1-" Then site = Mid(site, 3)
 
         sjs.Append("<script language=javascript>")
-        If strMocha = "0" Then
+        If strQueryMode = "0" Then
             sjs.Append("var correct_frame = 0 + (parent.nav ? 1 : 0); if (parent.location.href == self.location.href || !correct_frame){")
-            If blnMocha Then
+            If blnPageToImage Then
                 sjs.Append("parent." & frame & ".location.href = '" & site & "?" & url & "';")
             Else
                 sjs.Append("parent." & frame & ".location.replace('" & site & "?" & url & "');")
@@ -159,7 +158,7 @@ Partial Public Class MELDENORTreeMenu
             sjs.Append("}")
         Else
             sjs.Append("var correct_frame = 0 + (parent.nav ? 1 : 0); if (parent.location.href == self.location.href || !correct_frame){")
-            If blnMocha Then
+            If blnPageToImage Then
                 sjs.Append("parent." & frame & ".location.href = '" & site & "';")
             Else
                 sjs.Append("parent." & frame & ".location.replace('" & site & "');")
@@ -180,15 +179,15 @@ Partial Public Class MELDENORTreeMenu
 
         Dim sjs As StringBuilder = New StringBuilder
 
-        Dim strMocha As String
+        Dim strQueryMode As String
 
-        strMocha = Left(site, 1)
+        strQueryMode = Left(site, 1)
         If Left(site, 2) = "0-" Or Left(site, 2) = "1-" Then site = Mid(site, 3)
         If site = "" Then
             site = devsite
         End If
 
-        If strMocha = "0" Then
+        If strQueryMode = "0" Then
             sjs.Append(site & "?" & url)
         Else
             sjs.Append(site)

@@ -148,7 +148,7 @@ Partial Public Class MELDENORTreeMenu
                 Else
                     html = html & "<IMG SRC=""" & imagesPath & node.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "OV('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "OT('" & nodeKey & "i','" & node.Image & "','" & node.ExpandedImage & "')"" " & upTreeAttr1 & " key=""true"">"
                 End If
-            ElseIf selectedKey.ToString() = node.Key Then
+            ElseIf selectedKey = node.Key Then
                 ' A selected node with no children always shows ExpandedImage and omits
                 ' upTreeAttr1. If ExpandedImage is empty, SRC is just imagesPath.
                 If node.Children <= 0 Then

@@ -266,9 +266,7 @@ Partial Public Class MELDENORTreeMenu
             ' Suffixes are removed from the end in a fixed order: "#re", then "#c" or "#r", then
             ' "#bm" or "#bt". So "100%;300#r#re" gives reset on, right alignment, width "100%" and
             ' height "300".
-            Dim helpString As String = _TableWidth
-
-            If Right(helpString, 3) = "#re" Then
+            If Right(_TableWidth, 3) = "#re" Then
                 'Reset to standard width in NodeMenu
                 _ResetWidth = True
                 _TableWidth = Left(_TableWidth, Len(_TableWidth) - 3)
