@@ -24,7 +24,7 @@ Imports System.ComponentModel
     Private m_strForeColor As String
     Private m_strFullPath As String
     Private m_intChildren As Integer
-    Private m_intDU As Integer
+    Private m_intNodeDepth As Integer
     Private m_blnExpanded As Boolean
     Private m_strURLString As String
     Private m_Parent As MELDENORNode
@@ -270,11 +270,11 @@ Imports System.ComponentModel
     End Property
     Friend Property NodeDepth() As Integer
         Get
-            Return m_intDU
+            Return m_intNodeDepth
         End Get
         Set(ByVal Value As Integer)
 
-            m_intDU = Value
+            m_intNodeDepth = Value
         End Set
     End Property
     Public Property Children() As Integer

@@ -5,7 +5,7 @@ Imports System.ComponentModel
     Implements IEnumerable
     Private m_license As System.ComponentModel.License = Nothing
     Private m_col As Collection
-    Private m_objFirstNode As MELDENORNode
+    Private m_objLastAdded As MELDENORNode
     Public Sub New()
         MyBase.New()
         Class_Initialize_V61()
@@ -26,7 +26,7 @@ Imports System.ComponentModel
 
         objnewmember = objNode
         Dim strKey As String = Trim(objNode.Key)
-        Dim objParent, objParentClone As MELDENORNode
+        Dim objParent As MELDENORNode
         Dim intStop As Integer
 
         If strKey = "" Then
@@ -53,50 +53,49 @@ Imports System.ComponentModel
             If objParent.Children = 1 Then objParent.Child = objnewmember
             With objnewmember
                 If .Relationship = MELDENORTreeMenu.UTMTRelationship.Child Then
-                    If .Relative = m_objFirstNode.Relative Then
-                        m_col.Add(objnewmember, .Key, , m_objFirstNode.Key)
-                    ElseIf .Relative = m_objFirstNode.Key Then
-                        m_col.Add(objnewmember, .Key, , m_objFirstNode.Key)
+                    If .Relative = m_objLastAdded.Relative Then
+                        m_col.Add(objnewmember, .Key, , m_objLastAdded.Key)
+                    ElseIf .Relative = m_objLastAdded.Key Then
+                        m_col.Add(objnewmember, .Key, , m_objLastAdded.Key)
                     Else
                         'find the last node that has the same parent
                         For intStop = m_col.Count To 1 Step -1
                             If intStop <> 0 Then
-                                m_objFirstNode = CType(m_col.Item(intStop), MELDENORNode)
-                                If m_objFirstNode.Relative = .Relative Then Exit For
+                                m_objLastAdded = CType(m_col.Item(intStop), MELDENORNode)
+                                If m_objLastAdded.Relative = .Relative Then Exit For
                             End If
                         Next
                         If intStop = 0 Then
-                            m_objFirstNode = CType(m_col.Item(.Relative), MELDENORNode)
+                            m_objLastAdded = CType(m_col.Item(.Relative), MELDENORNode)
                         End If
 
-                        If m_objFirstNode.Children = 0 Then
-                            m_col.Add(objnewmember, .Key, , m_objFirstNode.Key)
+                        If m_objLastAdded.Children = 0 Then
+                            m_col.Add(objnewmember, .Key, , m_objLastAdded.Key)
                         ElseIf intStop = 0 Then
-                            m_col.Add(objnewmember, .Key, , m_objFirstNode.Key)
+                            m_col.Add(objnewmember, .Key, , m_objLastAdded.Key)
                         Else
                             'need to go down follow subsequent nodes before putting node
                             intStop += 1
                             For intC = intStop To m_col.Count
-                                m_objFirstNode = CType(m_col.Item(intC), MELDENORNode)
-                                If m_objFirstNode.NodeDepth <= .NodeDepth Then Exit For
+                                m_objLastAdded = CType(m_col.Item(intC), MELDENORNode)
+                                If m_objLastAdded.NodeDepth <= .NodeDepth Then Exit For
                             Next
 
                             If m_col.Count = intC - 1 Then
-                                m_col.Add(objnewmember, .Key, , m_objFirstNode.Key)
+                                m_col.Add(objnewmember, .Key, , m_objLastAdded.Key)
                             Else
-                                m_col.Add(objnewmember, .Key, m_objFirstNode.Key)
+                                m_col.Add(objnewmember, .Key, m_objLastAdded.Key)
                             End If
                         End If
                     End If
                 End If
             End With
         End If
-        m_objFirstNode = objnewmember
+        m_objLastAdded = objnewmember
         'Return the object created
         Add = objnewmember
         objnewmember = Nothing
         objParent = Nothing
-        objParentClone = Nothing
         objNode = Nothing
     End Function
     Default Public ReadOnly Property Item(ByVal vntIndexKey As Object) As MELDENORNode
@@ -137,8 +136,8 @@ Imports System.ComponentModel
         For Each obj In m_col
             obj.Dispose2()
         Next
-        If Not m_objFirstNode Is Nothing Then m_objFirstNode.Dispose2()
-        m_objFirstNode = Nothing
+        If Not m_objLastAdded Is Nothing Then m_objLastAdded.Dispose2()
+        m_objLastAdded = Nothing
         m_col = Nothing
         obj = Nothing
     End Sub
