@@ -67,7 +67,7 @@ Inherits System.Web.UI.Page
     End Function
 
     'Gets the Neccessary Basic-Data of Current Menu from DB
-    Private Function GetBasicData3(ByVal strSQL As String, ByVal sConnection As String) As DataView
+    Private Function GetBasicData(ByVal strSQL As String, ByVal sConnection As String) As DataView
 
         'Connection
         Dim selectSql As String = "SELECT * FROM basics WHERE b_menu = @menu"
@@ -119,7 +119,7 @@ Inherits System.Web.UI.Page
     End Function
 
     Public Function GetBasics(ByVal strSQL As String, ByVal strConn As String) As DataView
-        Return GetBasicData3(strSQL, strConn)
+        Return GetBasicData(strSQL, strConn)
     End Function
 
     Public Function GetData(ByVal strAConn As String, ByVal strASQL As String) As SqlDataReader
@@ -127,7 +127,7 @@ Inherits System.Web.UI.Page
     End Function
 
     Public Function GetNodes(ByVal M_strConn As String, ByVal strMID As String, ByVal MenuName As String, ByVal CellBGColor As String, ByVal M_Anchor As Integer) As MELDENORNodes
-        Return GetNodesXMl(M_strConn, strMID, MenuName, CellBGColor, M_Anchor)
+        Return GetTreeNodes(M_strConn, strMID, MenuName, CellBGColor, M_Anchor)
     End Function
 
     'Order of Nodes is determined by:
@@ -135,7 +135,7 @@ Inherits System.Web.UI.Page
     '2: m_child is xxx_x is direct Memeber call
     '3: m_child is xxx_x is IID Lookup
     '4: m_child is xxx_x is direct append to menu name
-    Private Function GetNodesXMl(ByVal M_strConn As String, ByVal strMID As String, ByVal MenuName As String, ByVal CellBGColor As String, ByVal M_Anchor As Integer)
+    Private Function GetTreeNodes(ByVal M_strConn As String, ByVal strMID As String, ByVal MenuName As String, ByVal CellBGColor As String, ByVal M_Anchor As Integer)
 
         Dim tmen As New MELDENORTreeMenu
 

@@ -64,7 +64,7 @@ Public Class C_Activation
     Public Function SetLicData()
         Dim lic As Xheo.Licensing.ExtendedLicense = Me.license
         Dim m_Text As String
-        Dim l_Date As String
+        Dim sDomain As String
         If lic.IsTrial = True Then
             ' m_Text starts as Nothing, which concatenation treats as empty, so the trial notice
             ' leads the text.
@@ -98,8 +98,8 @@ Public Class C_Activation
         If Not (domains Is Nothing) Then
             ' Only the first licensed domain and the first address of the first IP range are
             ' shown.
-            l_Date = domains.Domains(0).ToString
-            m_Text = m_Text & "Licensed Domain:" & l_Date & "<BR>"
+            sDomain = domains.Domains(0).ToString
+            m_Text = m_Text & "Licensed Domain:" & sDomain & "<BR>"
 
         End If
         Dim ipLim As Xheo.Licensing.IPLimit = lic.GetLimit(GetType(Xheo.Licensing.IPLimit))

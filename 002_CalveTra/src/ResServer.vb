@@ -20,10 +20,8 @@ Inherits System.Web.UI.Page
 
     Public Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim Rs As New ResServer()
-        Dim nvc As Specialized.NameValueCollection
-        nvc = Me.Request.QueryString
         Try
-            If (Not nvc("m_script") = "" And Not Request.QueryString("men_name") = "") Then
+            If (Not Request.QueryString("m_script") = "" And Not Request.QueryString("men_name") = "") Then
                 Rs.MServer(Request.QueryString("men_name"), Request.QueryString("m_script"))
             End If
         Finally
