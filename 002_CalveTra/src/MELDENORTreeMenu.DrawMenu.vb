@@ -134,7 +134,7 @@ Partial Public Class MELDENORTreeMenu
             DoMenuItemTxt(nd, 1, m_lTreeLineStyle, sLink, bOpen, False, "", IIf(Len(sTarget) > 0, " TARGET=""" & sTarget & """", ""), "", "", "", "", "", strSel)
         End If
         AppendNodeImages(nd, sImg, "", strSel)
-        RenderNodeImage(nd, sText, False, False, "", "", "", strSel)
+        AppendNodeText(nd, sText, False, False, "", "", "", strSel)
         If sLink <> "" Then sText = sText & "</A>"
         If sLink.StartsWith("<SPAN") Then sText = sText & "</SPAN>"
         If nd.Expanded And Len(nd.BgColorExpand) > 0 Then sBg = nd.BgColorExpand

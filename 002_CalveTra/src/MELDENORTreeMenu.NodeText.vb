@@ -16,7 +16,7 @@ Partial Public Class MELDENORTreeMenu
     Private alternateLink As Boolean
     Private currentRequest As System.Web.HttpRequest
 
-    Private Sub RenderNodeImage(ByRef node As MELDENORNode, ByRef html As String, ByRef renderLink As Boolean, ByRef linkOpened As Boolean, ByRef reserved1 As String, ByRef reserved2 As String, ByRef extraAttributes As String, ByRef selectedKey As String)
+    Private Sub AppendNodeText(ByRef node As MELDENORNode, ByRef html As String, ByRef renderLink As Boolean, ByRef linkOpened As Boolean, ByRef reserved1 As String, ByRef reserved2 As String, ByRef extraAttributes As String, ByRef selectedKey As String)
         Dim alignAttr As String
         Dim nodeText As String = ""
         Dim token, imageName, textHtml As String
