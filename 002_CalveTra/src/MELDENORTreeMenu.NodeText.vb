@@ -16,7 +16,7 @@ Partial Public Class MELDENORTreeMenu
     Private alternateLink As Boolean
     Private currentRequest As System.Web.HttpRequest
 
-    Private Sub RenderNodeImage(ByRef node As MELDENORNode, ByRef html As String, ByRef renderLink As Boolean, ByRef linkOpened As Boolean, ByRef reserved1 As String, ByRef reserved2 As String, ByRef extraAttributes As String, ByRef selectedKey As String)
+    Private Sub AppendNodeText(ByRef node As MELDENORNode, ByRef html As String, ByRef renderLink As Boolean, ByRef linkOpened As Boolean, ByRef reserved1 As String, ByRef reserved2 As String, ByRef extraAttributes As String, ByRef selectedKey As String)
         Dim alignAttr As String
         Dim nodeText As String = ""
         Dim token, imageName, textHtml As String
@@ -148,7 +148,7 @@ Partial Public Class MELDENORTreeMenu
                 Else
                     html = html & "<IMG SRC=""" & imagesPath & node.ExpandedImage & """ name=""eximage"" ID=""" & nodeId & "i"" " & imageAlignAttr & " " & imageExtra & " BORDER=""0"" OnMouseOver=""" & clientPrefix & "OV('" & nodeKey & "i','" & node.OverImage & "')"" OnMouseOut=""" & clientPrefix & "OT('" & nodeKey & "i','" & node.Image & "','" & node.ExpandedImage & "')"" " & upTreeAttr1 & " key=""true"">"
                 End If
-            ElseIf selectedKey.ToString() = node.Key Then
+            ElseIf selectedKey = node.Key Then
                 ' A selected node with no children always shows ExpandedImage and omits
                 ' upTreeAttr1. If ExpandedImage is empty, SRC is just imagesPath.
                 If node.Children <= 0 Then

@@ -3,32 +3,29 @@ Imports Xheo.Licensing
 Partial Public Class MELDENORTreeMenu
     Inherits System.Web.UI.WebControls.WebControl
 
-    ' Settings pieces .4 and .5 read under their own names; JoinSettings gives them the main file's values.
+    ' Settings that MELDENORTreeMenu.ItemLink.vb and MELDENORTreeMenu.NodeImages.vb read under their own names; JoinSettings gives them the main file's values.
     Private UseIID, QuerySSin, UseOverImage, UseImage, expandIcons, showFolders, fullRollover, enableTree As Boolean
-    Private TargetPage, NetscapeClass, SelectedClass, key, impath As String
+    Private TargetPage, NetscapeClass, SelectedClass, impath As String
     Private CStyle As UTMTStyle
     Private imgWidth, ImgHeight, lineHeight As Integer
 
-    ' Piece .4 reads the request of the page being drawn.
+    ' MELDENORTreeMenu.ItemLink.vb reads the request of the page being drawn.
     Private ReadOnly Property Request() As HttpRequest
         Get
             Return HttpContext.Current.Request
         End Get
     End Property
 
-    ' Gives every piece the settings, request and nodes of the main file under the names it reads them.
+    ' Gives every partial file the settings, request and nodes of the main file under the names it reads them.
     Private Sub JoinSettings()
         _WebsiteRequestFrontPage = _WebsiteRequest.Path
         TargetPage = _WebsiteRequestFrontPage
-        f0c99758da041174 = _WebsiteRequestFrontPage
-        ax = _WebsiteRequest
+        linkPage = _WebsiteRequestFrontPage
         currentRequest = _WebsiteRequest
         m_txtLocalMinFileDir = _ImageFileBasePath
-        g = _ImageFileBasePath
         impath = _ImageFileBasePath
         imagesPath = _ImageFileBasePath
         m_MELDENORTreeMenuCallLetter = _MenuID
-        n = _MenuID
         clientPrefix = _MenuID
         m_lTreeStyle = _TMStyle
         CStyle = _TMStyle
@@ -37,10 +34,7 @@ Partial Public Class MELDENORTreeMenu
         m_iHorzPadding = _TreeSpace
         m_iVertPadding = _CellPadding
         m_iIconGap = _ImageWidth
-        o = _CellPadding
         m_strImageAlign = _Align
-        y = _Align
-        key = _Align
         imageAlign = _Align
         m_strControlTemplate = _TableBgColorStyle
         layoutStyle = _TableBgColorStyle
@@ -50,10 +44,8 @@ Partial Public Class MELDENORTreeMenu
         imgWidth = _ImageWidth
         ImgHeight = _ImageHeight
         lineHeight = _RowHeight
-        ar = _PlusMinus
         expandIcons = _PlusMinus
         QuerySSin = _FrameSet
-        z = _FrameSet
         m_bExpandingMenu = _IE_DHTMLMenu
         fullRollover = _IE_DHTMLMenu
         UseImage = _IE_DHTMLMenu
@@ -63,7 +55,6 @@ Partial Public Class MELDENORTreeMenu
         NetscapeClass = _BrowserType
         SelectedClass = _ActiveStyle
         enableTree = Not _DesignMode
-        ak = UseIID
         m_objNodes = _Nodes
         m_strQueryString = _QueryString
         m_strParamName = "s" & _MenuID
@@ -120,31 +111,30 @@ Partial Public Class MELDENORTreeMenu
         Return True
     End Function
 
-    ' One row: the indent, the node's link with the query DoGen builds for a click on it, its images and text.
+    ' One row: the indent, the node's link with the query BuildSearch builds for a click on it, its images and text.
     Private Function NodeRow(ByVal nd As MELDENORNode, ByVal strCurrent As String, ByVal strSel As String) As String
         Dim sLink As String = "", sImg As String = "", sText As String = "", sIndent As String
         Dim sTarget As String = nd.Target
         Dim sBg As String = nd.BgColor
         Dim bOpen As Boolean
-        ' DoGen writes the state its node has into the query, so it gets the state a click asks for.
+        ' BuildSearch writes the state its node has into the query, so it gets the state a click asks for.
         m_objRootNode = nd
         nd.Expanded = Not nd.Expanded
-        DoGen(strCurrent, _ContentFrame, _CssClass)
+        BuildSearch(strCurrent, _ContentFrame, _CssClass)
         nd.Expanded = Not nd.Expanded
         If m_strSearch = "" Then m_strSearch = "?"
-        f34e9285bfa197b3 = m_strSearch
         nd.ImageWidth = _ImageWidth
         nd.ImageHeight = _ImageHeight
         nd.NodeLevel = nd.NodeDepth * _TreeSpace
         nd.NodeHeight = IIf(nd.RowHeight > 0, nd.RowHeight, _RowHeight)
         sIndent = GetImgHTML(nd)
-        If nd.Children > 0 Then CreateNode(nd, 0, m_lTreeLineStyle, sLink, m_UseImages, False, "", "", "", "", "", "")
+        If nd.Children > 0 Then ExpandLink(nd, 0, m_lTreeLineStyle, sLink, m_UseImages, False, "", "", "", "", "", "")
         If sLink = "" And Len(nd.URL) > 0 Then
             If Len(sTarget) = 0 Then sTarget = _ContentFrame
             DoMenuItemTxt(nd, 1, m_lTreeLineStyle, sLink, bOpen, False, "", IIf(Len(sTarget) > 0, " TARGET=""" & sTarget & """", ""), "", "", "", "", "", strSel)
         End If
-        LoadMenus(nd, sImg, "", strSel)
-        RenderNodeImage(nd, sText, False, False, "", "", "", strSel)
+        AppendNodeImages(nd, sImg, "", strSel)
+        AppendNodeText(nd, sText, False, False, "", "", "", strSel)
         If sLink <> "" Then sText = sText & "</A>"
         If sLink.StartsWith("<SPAN") Then sText = sText & "</SPAN>"
         If nd.Expanded And Len(nd.BgColorExpand) > 0 Then sBg = nd.BgColorExpand
