@@ -628,10 +628,7 @@ Partial Public Class MELDENORTreeMenu
         Dim e As MELDENORNode
         Dim keys As String = ""
 
-        d = _Nodes
-        n = _MenuID
-        c49dc36b2f55ccf0 = _GlobalVariable
-        fb846e1be87a2485 = _AutoMatic
+        m_strQueryString = _GlobalVariable
         p_uniqueKey = _MenuID
         tMenuKey = _MenuID
         mControlName = _MenuID
@@ -687,7 +684,7 @@ Partial Public Class MELDENORTreeMenu
         p_selectedKey = _Rq.QueryString("s" & _MenuID) & ""
         For Each k As String In Split(_Rq.QueryString(_MenuID) & "", ",")
             If k <> "" Then
-                e = d(k)
+                e = _Nodes(k)
                 While e IsNot Nothing
                     e.Expanded = True
                     e = e.Parent
@@ -696,21 +693,21 @@ Partial Public Class MELDENORTreeMenu
         Next
         Select Case _Rq.QueryString(IIf(_MenuID = "Node", "", _MenuID) & "Exp")
             Case "Y"
-                d(p_selectedKey).Expanded = True
+                _Nodes(p_selectedKey).Expanded = True
             Case "N"
-                d(p_selectedKey).Expanded = False
+                _Nodes(p_selectedKey).Expanded = False
         End Select
-        For Each e In d
+        For Each e In _Nodes
             If e.Expanded And IsShown(e) Then keys = keys & e.Key & ","
         Next
 
         _w.Write("<TABLE WIDTH=""" & _TbWidth & """" & _TbHeight & _TbAlign & " BGCOLOR=""" & _TbColor & """ CELLSPACING=""" & _CellSpace & """ CELLPADDING=""" & _CellPad & """ BORDER=""0"" CLASS=""" & _CSSClass & """>")
-        For Each e In d
+        For Each e In _Nodes
             If IsShown(e) Then
                 Dim tString As String = "", tStringWysiwyg As String = "", iTabs As String = "", func_call_1 As String = "", func_call_2 As String = "", func_call_3 As String = "", dynamic_targets As String = ""
-                f1fd09386b5d213e = e
+                m_objRootNode = e
                 funWriteLink(keys, _Content, "")
-                mQuery = f34e9285bfa197b3
+                mQuery = m_strSearch
                 tQueryString = mQuery
                 p_hierarchySeparator = mQuery
                 createLine(e, tString, tStringWysiwyg, iTabs, func_call_1, func_call_2, func_call_3, dynamic_targets)

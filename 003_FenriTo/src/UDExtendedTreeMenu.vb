@@ -5,26 +5,23 @@ Imports System.Web
 Partial Public Class MELDENORTreeMenu
     Inherits System.Web.UI.WebControls.WebControl
 
-    Private d As MELDENORNodes
-    Private f1fd09386b5d213e As MELDENORNode
-    Private fb846e1be87a2485 As Boolean
-    Private f34e9285bfa197b3 As String
-    Private c49dc36b2f55ccf0 As String
-    Private n As String
+    Private m_objRootNode As MELDENORNode
+    Private m_strSearch As String
+    Private m_strQueryString As String
 
 #Region "for back compatibility"
     ''' <summary>
-    ''' Builds the query string of open branch keys into f34e9285bfa197b3. A listed key is dropped
-    ''' when it is f1fd09386b5d213e or one of its ancestors. It is also dropped when
-    ''' f1fd09386b5d213e is collapsed and the key belongs to one of its descendants. The key of
-    ''' f1fd09386b5d213e is added if it is expanded; otherwise its parent's key is added.
+    ''' Builds the query string of open branch keys into m_strSearch. A listed key is dropped
+    ''' when it is m_objRootNode or one of its ancestors. It is also dropped when
+    ''' m_objRootNode is collapsed and the key belongs to one of its descendants. The key of
+    ''' m_objRootNode is added if it is expanded; otherwise its parent's key is added.
     ''' </summary>
     Private Sub funWriteLink(ByVal KeysList As String, ByVal FrameNameVar As String, ByVal NewURL As String)
         Dim strKeyValue As String
         Dim ArKeyList As System.Array
         Dim uTemp As MELDENORNode
 
-        If Me.fb846e1be87a2485 = False Then
+        If Me._AutoMatic = False Then
 
             If KeysList.ToString <> "" Then
 
@@ -38,7 +35,7 @@ Partial Public Class MELDENORTreeMenu
                         bln_Open = False
                         bln_Select = False
 
-                        uTemp = Me.f1fd09386b5d213e
+                        uTemp = Me.m_objRootNode
                         While uTemp IsNot Nothing
                             If CStr(ArKeyList.GetValue(intArrIndex)) = uTemp.Key Then
                                 bln_Open = True
@@ -49,14 +46,14 @@ Partial Public Class MELDENORTreeMenu
 
                         ' Every listed key must exist in the node collection; an unknown key makes
                         ' the lookup raise an error.
-                        uTemp = Me.d(ArKeyList.GetValue(intArrIndex))
+                        uTemp = Me._Nodes(ArKeyList.GetValue(intArrIndex))
 
                         ' The descendant walk runs only for a collapsed node and a deeper listed
                         ' node, so collapsing a branch removes its open sub-branches from the
                         ' link.
-                        If Not Me.f1fd09386b5d213e.Expanded And uTemp.ExtraLevels > Me.f1fd09386b5d213e.ExtraLevels Then
+                        If Not Me.m_objRootNode.Expanded And uTemp.ExtraLevels > Me.m_objRootNode.ExtraLevels Then
                             While uTemp.Parent IsNot Nothing
-                                If uTemp.Parent.Key = Me.f1fd09386b5d213e.Key Then
+                                If uTemp.Parent.Key = Me.m_objRootNode.Key Then
                                     bln_Select = True
                                     Exit While
                                 End If
@@ -65,7 +62,7 @@ Partial Public Class MELDENORTreeMenu
                         End If
 
                         If bln_Open = False And Not bln_Select Then
-                            strKeyValue = strKeyValue & "&" & Me.n & "=" & CStr(ArKeyList.GetValue(intArrIndex))
+                            strKeyValue = strKeyValue & "&" & Me._MenuID & "=" & CStr(ArKeyList.GetValue(intArrIndex))
                         End If
                     End If
                 Next
@@ -73,33 +70,33 @@ Partial Public Class MELDENORTreeMenu
         End If
 
         ' A collapsed node without a parent adds nothing here.
-        If Me.f1fd09386b5d213e.Expanded Then
-            strKeyValue = strKeyValue & "&" & Me.n & "=" & Me.f1fd09386b5d213e.Key
-        ElseIf Me.f1fd09386b5d213e.Parent IsNot Nothing Then
-            strKeyValue = strKeyValue & "&" & Me.n & "=" & Me.f1fd09386b5d213e.Parent.Key
+        If Me.m_objRootNode.Expanded Then
+            strKeyValue = strKeyValue & "&" & Me._MenuID & "=" & Me.m_objRootNode.Key
+        ElseIf Me.m_objRootNode.Parent IsNot Nothing Then
+            strKeyValue = strKeyValue & "&" & Me._MenuID & "=" & Me.m_objRootNode.Parent.Key
         End If
 
         If Len(strKeyValue) = 0 Then
-            If Me.f1fd09386b5d213e.Expanded Then
-                strKeyValue = strKeyValue & "&" & Me.n & "=" & Me.f1fd09386b5d213e.Key
+            If Me.m_objRootNode.Expanded Then
+                strKeyValue = strKeyValue & "&" & Me._MenuID & "=" & Me.m_objRootNode.Key
             End If
         End If
 
         ' The Mid statement swaps the first character in place, so "&K=a&K=c" becomes "?K=a&K=c".
         If Left(strKeyValue, 1) = "&" Then Mid(strKeyValue, 1, 1) = "?"
-        Me.f34e9285bfa197b3 = strKeyValue
+        Me.m_strSearch = strKeyValue
 
         ' A leading "&" on the extra parameters is stripped so no "&&" appears. With keys "?K=a"
         ' and extras "&x=1" the result is "?K=a&x=1"; with no keys the result is "?x=1".
-        Select Case Trim(Me.c49dc36b2f55ccf0)
+        Select Case Trim(Me.m_strQueryString)
             Case ""
             Case Else
-                If Left(Me.c49dc36b2f55ccf0, 1) = "&" Then Me.c49dc36b2f55ccf0 = Mid(Me.c49dc36b2f55ccf0, 2)
-                Select Case Trim(Me.f34e9285bfa197b3)
+                If Left(Me.m_strQueryString, 1) = "&" Then Me.m_strQueryString = Mid(Me.m_strQueryString, 2)
+                Select Case Trim(Me.m_strSearch)
                     Case ""
-                        Me.f34e9285bfa197b3 = "?" & Me.c49dc36b2f55ccf0
+                        Me.m_strSearch = "?" & Me.m_strQueryString
                     Case Else
-                        Me.f34e9285bfa197b3 = Me.f34e9285bfa197b3 & "&" & Me.c49dc36b2f55ccf0
+                        Me.m_strSearch = Me.m_strSearch & "&" & Me.m_strQueryString
                 End Select
         End Select
 
