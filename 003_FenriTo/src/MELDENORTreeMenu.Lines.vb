@@ -9,25 +9,15 @@ Imports Xheo.Licensing
 
 Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebControl
 
-    Dim p_treeVoiceSeparatorForeground As String
-    Dim p_dynamic As Boolean
     Dim p_treeStyle As UTMTStyle
     Dim p_lineStyle As UTMTLineStyle
-    Dim p_hierarchySeparator As String
     Dim p_uniqueKey As String
-    Dim p_subMarginTop As Integer
-    Dim p_subMarginLeft As Integer
-    Dim p_collapsedTrees As Boolean
     Dim p_collapsabelTrees As Boolean
-    Dim p_treeVoiceSeparatorBackground As String
     Dim p_isPopUp As Boolean
     Dim p_autoSelect As Boolean
-    Dim p_WysiwygStyle As Boolean
     Dim p_iconWidth As Integer
-    Dim p_bar As String
     Dim p_MenuAtLevel As Boolean
     Dim p_toolTip As String
-    Dim p_useMargins As Boolean
     Dim p_selectedKey As String
 
     REM /// create line browse
@@ -47,9 +37,9 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
         Dim targetText As String
         Dim titleText As String
 
-        ' linkHref is assigned only for dynamic menus with a non-empty LinkAnchor. Otherwise it
+        ' linkHref is assigned only with _Link and a non-empty LinkAnchor. Otherwise it
         ' reaches the builders unassigned.
-        If p_dynamic Then
+        If _Link Then
 
             nameText = " NAME=""" & p_uniqueKey & e.Key & """ "
 
@@ -70,10 +60,10 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
                         linkHref = ""
                     End If
 
-                    ' Popup menus point parents at the "expcss" anchor when trees are collapsed.
+                    ' Popup menus point parents at the "expcss" anchor with _DHTML.
                     ' With p_MenuAtLevel, leaves get no href.
                     If p_isPopUp Then
-                        If p_collapsedTrees Then
+                        If _DHTML Then
                             If e.Children > 0 Then
                                 If Len(e.ExtendURL) <> 0 Then
                                     If p_uniqueKey <> e.LinkAnchor Then
@@ -104,9 +94,9 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
 
         End If
 
-        ' With no hierarchy separator, this parameter starts the query string; otherwise it is
+        ' With no mQuery, this parameter starts the query string; otherwise it is
         ' appended to one. For example, key "m1" and e.Key "5" give "?sm1=5" or "&sm1=5".
-        If Len(p_hierarchySeparator) = 0 Then
+        If Len(mQuery) = 0 Then
             queryText = "?s" & p_uniqueKey & "=" & e.Key
         Else
             queryText = "&s" & p_uniqueKey & "=" & e.Key
@@ -130,9 +120,9 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
             titleText = ""
         End If
 
-        If p_collapsedTrees Then
+        If _DHTML Then
 
-            If p_useMargins Then
+            If _Hilight Then
                 If e.ExtraLevels = 0 Then
                     ' The first argument is 0 for root entries and 1 for nested ones. For example,
                     ' key "m1", level 0 and key "5" give m1KD(0,'0','5');. This script text is
@@ -155,7 +145,7 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
 
             If p_treeStyle = UTMTStyle.Tree Then
                 go_Line(e, tString, 0)
-                ' The wysiwyg line is built only for non-collapsed trees, and before the tabbed
+                ' The wysiwyg line is built only without _DHTML, and before the tabbed
                 ' line.
                 createWysiwygLine(e, 0, 0, tStringWysiwyg, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref)
                 createTabbedLine(e, 0, 0, iTabs, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref, func_call_3, dynamic_targets)
@@ -173,7 +163,7 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
 #Region "browse"
     ''' <summary>
     ''' Appends one transparent spacer image to tString for entry e. A level of 1 marks a root line:
-    ''' the width is only the level indent, and the height is only p_subMarginLeft, with no e.Margin
+    ''' the width is only the level indent, and the height is only _RowHeight, with no e.Margin
     ''' or e.Rows added. When neither width nor height is positive, nothing is appended.
     ''' </summary>
     Private Sub go_Line(ByRef e As MELDENORNode, ByRef tString As String, ByRef level As Integer)
@@ -184,33 +174,33 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
         Dim i As Integer
         Dim imgAlign As String
 
-        ' Adds p_subMarginTop once per level, skipping the first level unless the line style is
-        ' Indented. For example, with Level 3 and p_subMarginTop 10, this gives 20, or 30 when
+        ' Adds _TreeSpace once per level, skipping the first level unless the line style is
+        ' Indented. For example, with Level 3 and _TreeSpace 10, this gives 20, or 30 when
         ' Indented. Level 0 gives 0.
         For i = 1 To e.ExtraLevels
             If i = 1 Then
                 If p_lineStyle = UTMTLineStyle.Indented Then
-                    cellWidth = cellWidth + p_subMarginTop
+                    cellWidth = cellWidth + _TreeSpace
                 End If
             Else
-                cellWidth = cellWidth + p_subMarginTop
+                cellWidth = cellWidth + _TreeSpace
             End If
         Next
 
-        ' A bar ending in "#bt" or "#bm" takes p_treeVoiceSeparatorBackground in place of middle
+        ' An _AlignMarker ending in "#bt" or "#bm" takes _TbAlign in place of middle
         ' alignment. This alignment is used only for entries whose text holds "~img".
-        If Right(p_bar, 3) <> "#bt" And Right(p_bar, 3) <> "#bm" Then
+        If Right(_AlignMarker, 3) <> "#bt" And Right(_AlignMarker, 3) <> "#bm" Then
             imgAlign = " ALIGN=""middle"""
         Else
-            imgAlign = p_treeVoiceSeparatorBackground
+            imgAlign = _TbAlign
         End If
 
         If level = 1 Then
             newWidth = cellWidth
-            cellHeight = p_subMarginLeft
+            cellHeight = _RowHeight
         Else
             newWidth = cellWidth + e.Margin
-            cellHeight = p_subMarginLeft + e.Rows
+            cellHeight = _RowHeight + e.Rows
         End If
 
         ' A negative e.Margin can push the width below zero, so it is clamped here.
@@ -220,12 +210,12 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
             cellWidth = newWidth
         End If
 
-        ' In collapsed trees with margins, these two steps replace the computed indent entirely.
-        ' The result is 0 for "#bt" and "#bm" bars, or the raw e.Margin otherwise.
-        If p_collapsedTrees And p_useMargins And (Right(p_bar, 3) = "#bm" Or Right(p_bar, 3) = "#bt") Then
+        ' With _DHTML and _Hilight, these two steps replace the computed indent entirely.
+        ' The result is 0 for "#bt" and "#bm" markers, or the raw e.Margin otherwise.
+        If _DHTML And _Hilight And (Right(_AlignMarker, 3) = "#bm" Or Right(_AlignMarker, 3) = "#bt") Then
             cellWidth = 0
         End If
-        If p_collapsedTrees And p_useMargins And Not (Right(p_bar, 3) = "#bm" Or Right(p_bar, 3) = "#bt") Then
+        If _DHTML And _Hilight And Not (Right(_AlignMarker, 3) = "#bm" Or Right(_AlignMarker, 3) = "#bt") Then
             cellWidth = e.Margin
         End If
 
@@ -237,42 +227,42 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
             ' Entries without an image get p_iconWidth added so their text lines up with entries
             ' that have an icon. autoSelect adds one more pixel. For example, width 20 with
             ' p_iconWidth 16 and autoSelect gives 37.
-            If p_WysiwygStyle Then
+            If _ShowImages Then
                 If e.Image Is Nothing Then
                     If p_autoSelect Then
-                        tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                        tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & _TbAlign & _
                             " WIDTH=""" & CStr(cellWidth + p_iconWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
                     Else
-                        tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                        tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & _TbAlign & _
                             " WIDTH=""" & CStr(cellWidth + p_iconWidth) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
                     End If
                 ElseIf InStr(e.Text, "~img") < 1 Then
-                    tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                    tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & _TbAlign & _
                         " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
                 Else
-                    tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & imgAlign & _
+                    tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & imgAlign & _
                         " WIDTH=""" & CStr(cellWidth) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
                 End If
             ElseIf InStr(e.Text, "~img") < 1 Then
-                tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & _TbAlign & _
                     " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
             Else
-                tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & imgAlign & _
+                tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & imgAlign & _
                     " WIDTH=""" & CStr(cellWidth) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
             End If
         Else
-            If p_WysiwygStyle Then
+            If _ShowImages Then
                 If e.Image Is Nothing Then
                     If p_autoSelect Then
                         If cellHeight > 0 Then
-                            tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                            tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & _TbAlign & _
                                 " WIDTH=""" & CStr(cellWidth + p_iconWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
                         Else
                             tString = tString & ""
                         End If
                     Else
                         If cellHeight > 0 Then
-                            tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                            tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & _TbAlign & _
                                 " WIDTH=""" & CStr(cellWidth + p_iconWidth) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
                         Else
                             tString = tString & ""
@@ -280,7 +270,7 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
                     End If
                 ElseIf InStr(e.Text, "~img") < 1 Then
                     If cellHeight > 0 Then
-                        tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                        tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & _TbAlign & _
                             " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
                     Else
                         tString = tString & ""
@@ -289,7 +279,7 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
                     ' With no positive width, "~img" entries size the spacer by e.Rows alone
                     ' rather than cellHeight, and are skipped when e.Rows is not positive.
                     If e.Rows > 0 Then
-                        tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & imgAlign & _
+                        tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & imgAlign & _
                             " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(e.Rows) & """ BORDER=""0"">"
                     Else
                         tString = tString & ""
@@ -297,14 +287,14 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
                 End If
             ElseIf InStr(e.Text, "~img") < 1 Then
                 If cellHeight > 0 Then
-                    tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                    tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & _TbAlign & _
                         " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
                 Else
                     tString = tString & ""
                 End If
             Else
                 If e.Rows > 0 Then
-                    tString = tString & "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & imgAlign & _
+                    tString = tString & "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & imgAlign & _
                         " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(e.Rows) & """ BORDER=""0"">"
                 Else
                     tString = tString & ""
@@ -329,24 +319,24 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
         If cellWidth < 0 Then
             cellWidth = 0
         End If
-        If p_collapsedTrees And p_useMargins Then
+        If _DHTML And _Hilight Then
             cellWidth = e.Margin
         End If
 
-        ' For example, Rows 4 and p_subMarginLeft 2 give a height of 6. The height is clamped at
+        ' For example, Rows 4 and _RowHeight 2 give a height of 6. The height is clamped at
         ' 0.
-        cellHeight = e.Rows + p_subMarginLeft
+        cellHeight = e.Rows + _RowHeight
         If cellHeight < 0 Then
             cellHeight = 0
         End If
 
         If cellWidth > 0 Then
-            ' The extra pixel is added only when p_subMarginLeft is positive.
-            If p_subMarginLeft > 0 Then
-                Return "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+            ' The extra pixel is added only when _RowHeight is positive.
+            If _RowHeight > 0 Then
+                Return "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & _TbAlign & _
                     " WIDTH=""" & CStr(cellWidth + 1) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
             Else
-                Return "<IMG SRC=""" & p_treeVoiceSeparatorForeground & "sys/sp.gif"" " & p_treeVoiceSeparatorBackground & _
+                Return "<IMG SRC=""" & _WebImages & "sys/sp.gif"" " & _TbAlign & _
                     " WIDTH=""" & CStr(cellWidth) & """ HEIGHT=""" & CStr(cellHeight) & """ BORDER=""0"">"
             End If
         End If

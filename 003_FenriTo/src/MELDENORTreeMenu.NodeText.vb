@@ -12,7 +12,6 @@ Partial Public Class MELDENORTreeMenu
     Private imageId As String
     Private linkAttributes As String
     Private imageAttributes As String
-    Private alignMarker As String
     Private expandOnClick As Boolean
     Private currentRequest As System.Web.HttpRequest
 
@@ -137,7 +136,7 @@ Partial Public Class MELDENORTreeMenu
         Else
             ' Only markers ending in "#bt" or "#bm" use defaultImageAlign; every other marker gets
             ' middle alignment.
-            If Right(alignMarker, 3) <> "#bt" And Right(alignMarker, 3) <> "#bm" Then
+            If Right(_AlignMarker, 3) <> "#bt" And Right(_AlignMarker, 3) <> "#bm" Then
                 imageAlign = " ALIGN=""middle"""
             Else
                 imageAlign = defaultImageAlign

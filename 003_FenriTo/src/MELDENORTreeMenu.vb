@@ -78,7 +78,7 @@ Partial Public Class MELDENORTreeMenu
     Private _js_E As String
     Private _im As String
     Private _furn As String
-    Private _EnBaseUrl As String
+    Private _AlignMarker As String
     Private _RightEdge As Boolean
     Private _MenuTarget As String
     Private _Trans As Boolean = False
@@ -282,7 +282,7 @@ Partial Public Class MELDENORTreeMenu
 
             ' This is taken after the edge and alignment suffixes are removed but before the
             ' base suffix is, so "180;400#bt#r#re" stores "180;400#bt" here.
-            _EnBaseUrl = _TbWidth
+            _AlignMarker = _TbWidth
 
             If Right(_TbWidth, 3) = "#bm" Then
                 _TbWidth = Left(_TbWidth, Len(_TbWidth) - 3)
@@ -636,12 +636,8 @@ Partial Public Class MELDENORTreeMenu
         clientPrefix = _MenuID
         gifpath = _WebImages
         imagePath = _WebImages
-        p_treeVoiceSeparatorForeground = _WebImages
         rgt = _TbAlign
         defaultImageAlign = _TbAlign
-        p_treeVoiceSeparatorBackground = _TbAlign
-        p_bar = _EnBaseUrl
-        alignMarker = _EnBaseUrl
         r = _Rq
         mRequest = _Rq
         currentRequest = _Rq
@@ -656,7 +652,6 @@ Partial Public Class MELDENORTreeMenu
         m_showExpander = _PlusMinus
         OverImage = _ShowImages
         mUseImages = _ShowImages
-        p_WysiwygStyle = _ShowImages
         transparentRows = _ShowImages
         RightToLeft = _RightEdge
         mPictureDisabled = _RightEdge
@@ -665,14 +660,9 @@ Partial Public Class MELDENORTreeMenu
         p_iconWidth = _ImageWidth
         m_imageHeight = _ImageHeight
         imgHeight = _RowHeight
-        p_subMarginLeft = _RowHeight
-        p_subMarginTop = _TreeSpace
         m_imageFirst = _CheckFirst
         BeThere = _UpdateTree
-        p_useMargins = _Hilight
         p_isPopUp = _WinOpen
-        p_dynamic = _Link
-        p_collapsedTrees = _DHTML
         p_toolTip = ToolTip
         mNetscapeCSS = _Browser
         mSelectedCSS = _ActiveClass
@@ -709,7 +699,6 @@ Partial Public Class MELDENORTreeMenu
                 funWriteLink(keys, _Content, "")
                 mQuery = m_strSearch
                 tQueryString = mQuery
-                p_hierarchySeparator = mQuery
                 createLine(e, tString, tStringWysiwyg, iTabs, func_call_1, func_call_2, func_call_3, dynamic_targets)
                 _w.Write("<TR><TD NOWRAP>" & tString & tStringWysiwyg & iTabs & func_call_3 & func_call_1 & func_call_2 & "</TD></TR>")
             End If
