@@ -15,7 +15,6 @@ Partial Public Class MELDENORTreeMenu
     Private bPostMenu As Boolean
     Private bNewNav As Boolean
     Private bShowLinks As Boolean
-    Private r As System.Web.HttpRequest
 
 #Region "Private Deisgner Functions"
 
@@ -71,10 +70,10 @@ Partial Public Class MELDENORTreeMenu
         tExtURL = cNode.ExtendURL
 
         'GET SERVER PATH
-        If r.ApplicationPath = "/" Then
+        If _Rq.ApplicationPath = "/" Then
             tAppPath = ""
         Else
-            tAppPath = r.ApplicationPath
+            tAppPath = _Rq.ApplicationPath
         End If
         If Left(tURL, 1) = "/" Then
             tURL = tAppPath + tURL
@@ -86,10 +85,10 @@ Partial Public Class MELDENORTreeMenu
         ' This runs after the prefixing. Any "~" replaces the whole URL with the current page
         ' path.
         If InStr(tURL, "~") >= 1 Then
-            tURL = Replace(tURL, tURL, r.ServerVariables("URL"))
+            tURL = Replace(tURL, tURL, _Rq.ServerVariables("URL"))
         End If
         If InStr(tExtURL, "~") >= 1 Then
-            tExtURL = Replace(tExtURL, tExtURL, r.ServerVariables("URL"))
+            tExtURL = Replace(tExtURL, tExtURL, _Rq.ServerVariables("URL"))
         End If
 
         ' bNoImage is True only when the text lacks "~img".

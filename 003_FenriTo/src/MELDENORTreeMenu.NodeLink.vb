@@ -3,7 +3,7 @@ Partial Public Class MELDENORTreeMenu
 
     ' Set by Page_Init from the control's settings and request, mQuery for each node.
     Private mPage, mQuery, mControlName, mNetscapeCSS, mSelectedCSS As String
-    Private mUseQueryString, mMaintainState, mPictureDisabled, mUseImages As Boolean
+    Private mUseQueryString, mMaintainState, mUseImages As Boolean
     Private mMenuStyle As MELDENORTreeMenu.UTMTStyle
     Private mRequest As System.Web.HttpRequest
 
@@ -133,9 +133,9 @@ Partial Public Class MELDENORTreeMenu
                 Exit Sub
             End If
 
-            ' In query-string mode a spacer becomes a SPAN only when pictures are disabled;
+            ' In query-string mode a spacer becomes a SPAN only with _RightEdge;
             ' otherwise it renders as a link.
-            If mUseQueryString And mPictureDisabled And (InStr(xNode.URL, "#spacer") >= 1 Or InStr(xNode.ExtendURL, "#spacer") >= 1) Then
+            If mUseQueryString And _RightEdge And (InStr(xNode.URL, "#spacer") >= 1 Or InStr(xNode.ExtendURL, "#spacer") >= 1) Then
                 sBuffer = "<SPAN class=""" & sInClass & """>"
                 bLast = True
                 Exit Sub
@@ -244,12 +244,12 @@ Partial Public Class MELDENORTreeMenu
                 If xNode.Expanded Then
                     If xNode.Children = 0 Then
                         sBuffer = sBuffer
-                    ElseIf mPictureDisabled Then
+                    ElseIf _RightEdge Then
                         sBuffer = "<SPAN OnMouseOver=""" & mControlName & "US('" & sKey & "i','" & xNode.OverImage & "')"" OnMouseOut=""" & mControlName & "UR('" & sKey & "i','" & xNode.Image & "','" & xNode.ExpandedImage & "')"" >" & sBuffer
                     Else
                         sBuffer = "<SPAN OnMouseOver=""" & mControlName & "US('" & sKey & "i','" & xNode.OverImage & "')"" OnMouseOut=""" & mControlName & "UR('" & sKey & "i','" & xNode.ExpandedImage & "')"" >" & sBuffer
                     End If
-                ElseIf mPictureDisabled Then
+                ElseIf _RightEdge Then
                     sBuffer = "<SPAN OnMouseOver=""" & mControlName & "US('" & sKey & "i','" & xNode.OverImage & "')"" OnMouseOut=""" & mControlName & "UR('" & sKey & "i','" & xNode.Image & "','" & xNode.ExpandedImage & "')"" >" & sBuffer
                 Else
                     sBuffer = "<SPAN OnMouseOver=""" & mControlName & "US('" & sKey & "i','" & xNode.OverImage & "')"" OnMouseOut=""" & mControlName & "UR('" & sKey & "i','" & xNode.Image & "')"" >" & sBuffer
