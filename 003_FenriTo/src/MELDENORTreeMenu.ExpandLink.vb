@@ -33,8 +33,7 @@ Partial Public Class MELDENORTreeMenu
         Dim bNoImage As Boolean
 
         If bNewNav Then
-            Dim cKey As String = ""
-            tID = cKey
+            tID = ""
             ' This clears the field itself, so later nodes also get an empty base URL.
             If tBaseURL = "#spacer" Then
                 tBaseURL = ""

@@ -87,7 +87,7 @@ Partial Public Class MELDENORTreeMenu
             End If
 
             'Check to see which CSS settings to use for the current node...
-            If sInLink.ToString() = xNode.Key Then
+            If sInLink = xNode.Key Then
                 If Len(mSelectedCSS) = 0 Then
                     sInClass = xNode.CSSText & sBrowserCss
                 ElseIf xNode.Expanded Then

@@ -160,7 +160,7 @@ Partial Public Class MELDENORTreeMenu
             Else
                 ' A selected node with children shows its normal image. A selected leaf shows
                 ' ExpandedImage, without imageAttributes.
-                If selectedKey.ToString = node.Key Then
+                If selectedKey = node.Key Then
                     If node.Children > 0 Then
                         If Len(node.ExpandedImage) = 0 Then
                             html = html & "<IMG SRC=""" & imagePath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlign & " " & styleText & " BORDER=""0"" " & imageAttributes & ">"

@@ -303,8 +303,7 @@ Partial Public Class MELDENORTreeMenu
                 S = Split(_TbWidth, ";")
 
                 If Not S.GetValue(0) Is Nothing Then
-                    Dim Str As Array = S
-                    Twidth = Str.GetValue(0).ToString()
+                    Twidth = S.GetValue(0).ToString()
                 Else
                     Twidth = "100%"
                 End If

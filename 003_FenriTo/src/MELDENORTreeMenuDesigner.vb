@@ -102,9 +102,9 @@ Partial Public Class MELDENORTreeMenu
 					End If
 				End If
 			Else
-				' selKey must not be Nothing, or ToString throws. A selected leaf shows its
+				' A selected leaf shows its
 				' ExpandedImage with the open-folder marker even when it is not expanded.
-				If selKey.ToString() = node.Key Then
+				If selKey = node.Key Then
 					If node.Children > 0 Then
 						If m_showExpander Then
 							If m_imageFirst Then
@@ -164,7 +164,7 @@ Partial Public Class MELDENORTreeMenu
 						rtxt = rtxt & "<IMG SRC=""" & gifpath & "sys/to.gif"" " & _TbAlign & " " & altText & " WIDTH=""1"" HEIGHT=""" & CStr(imgHeight) & """  BORDER=""0"" " & exKey & ">"
 					End If
 				Else
-					If selKey.ToString() = node.Key Then
+					If selKey = node.Key Then
 						If node.Children > 0 Then
 							If m_showExpander Then
 								rtxt = rtxt & "<IMG SRC=""" & gifpath & "sys/pl.gif"" ID=""" & m_nodeId & "pm"" " & _TbAlign & " " & altText & " BORDER=""0"" " & m_upTree & ">"

@@ -23,9 +23,9 @@ Partial Public Class MELDENORTreeMenu
 
         If Me._AutoMatic = False Then
 
-            If KeysList.ToString <> "" Then
+            If KeysList <> "" Then
 
-                ArKeyList = Split(KeysList.ToString, ",")
+                ArKeyList = Split(KeysList, ",")
 
                 For intArrIndex As Integer = 0 To UBound(ArKeyList)
                     If CStr(ArKeyList.GetValue(intArrIndex)) <> "" Then
@@ -110,11 +110,9 @@ Partial Public Class MELDENORTreeMenu
     ''' </summary>
     Private Function funOpenLink(ByVal FrameNameVar As String, ByVal NewLocationVar As String, ByVal NewURL As String) As String
         Dim sbNavigate As New System.Text.StringBuilder
-        Dim str_HT As String
         Dim bln_P2IOpen As Boolean
         ' A frame name ending in "#p2i" has the marker removed and is reached through parent.
-        str_HT = Right(FrameNameVar, 4)
-        If str_HT = "#p2i" Then
+        If Right(FrameNameVar, 4) = "#p2i" Then
             bln_P2IOpen = True
             FrameNameVar = Replace(FrameNameVar, "#p2i", "")
         Else
