@@ -22,12 +22,12 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
 
     REM /// create line browse
 
-    Private Sub createLine(ByRef e As MELDENORNode, ByRef tString As String, ByRef tStringWysiwyg As String, _
-    ByRef iTabs As String, ByRef func_call_1 As String, ByRef func_call_2 As String, ByRef func_call_3 As String, ByRef dynamic_targets As String)
+    Private Sub createLine(ByRef e As MELDENORNode, ByRef spacerHtml As String, ByRef expandLink As String, _
+    ByRef imagesHtml As String, ByRef textHtml As String, ByRef textCloseTags As String, ByRef textOpenTag As String, ByRef textAttributes As String)
 
         ' Builds the shared attribute fragments for one entry, then hands them to the line and
         ' call builders. wasClosed and NeedAddClose are passed by reference from the line builders
-        ' into createSecondCall, so those calls must keep their order.
+        ' into closeText, so those calls must keep their order.
         Dim wasClosed As Boolean
         Dim NeedAddClose As Boolean
         Dim altText As String
@@ -134,23 +134,23 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
             End If
 
             If p_treeStyle = UTMTStyle.Tree Then
-                ' The spacer is appended to tString before any line builder runs.
-                go_Line(e, tString, 0)
-                createTabbedLine(e, 0, 0, iTabs, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref, func_call_3, dynamic_targets)
-                createFirstCall(e, func_call_1, altText, dynamic_targets)
-                createSecondCall(e, func_call_2, NeedAddClose, wasClosed, titleText, targetText, altText, dynamic_targets)
+                ' The spacer is appended to spacerHtml before any line builder runs.
+                go_Line(e, spacerHtml, 0)
+                createImagesAndOpenTag(e, 0, 0, imagesHtml, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref, textOpenTag, textAttributes)
+                createText(e, textHtml, altText, textAttributes)
+                closeText(e, textCloseTags, NeedAddClose, wasClosed, titleText, targetText, altText, textAttributes)
             End If
 
         Else
 
             If p_treeStyle = UTMTStyle.Tree Then
-                go_Line(e, tString, 0)
-                ' The wysiwyg line is built only without _DHTML, and before the tabbed
-                ' line.
-                createWysiwygLine(e, 0, 0, tStringWysiwyg, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref)
-                createTabbedLine(e, 0, 0, iTabs, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref, func_call_3, dynamic_targets)
-                createFirstCall(e, func_call_1, altText, dynamic_targets)
-                createSecondCall(e, func_call_2, NeedAddClose, wasClosed, titleText, targetText, altText, dynamic_targets)
+                go_Line(e, spacerHtml, 0)
+                ' The expand link is built only without _DHTML, and before the images and
+                ' the opening tag.
+                createExpandLink(e, 0, 0, expandLink, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref)
+                createImagesAndOpenTag(e, 0, 0, imagesHtml, wasClosed, NeedAddClose, titleText, targetText, altText, queryText, nameText, linkHref, textOpenTag, textAttributes)
+                createText(e, textHtml, altText, textAttributes)
+                closeText(e, textCloseTags, NeedAddClose, wasClosed, titleText, targetText, altText, textAttributes)
             End If
 
         End If
@@ -347,39 +347,39 @@ Partial Public Class MELDENORTreeMenu : Inherits System.Web.UI.WebControls.WebCo
 
     ''' <summary>
     ''' For a menu whose branches the server opens, starts e's line with the link that opens or closes
-    ''' e; MNode writes it for nodes with children only. NeedAddClose asks createTabbedLine to close it.
+    ''' e; MNode writes it for nodes with children only. NeedAddClose asks createImagesAndOpenTag to close it.
     ''' </summary>
-    Private Sub createWysiwygLine(ByRef e As MELDENORNode, ByRef lLevel As Integer, ByRef lNr As Integer, ByRef tStringWysiwyg As String, ByRef wasClosed As Boolean, ByRef NeedAddClose As Boolean, _
+    Private Sub createExpandLink(ByRef e As MELDENORNode, ByRef lLevel As Integer, ByRef lNr As Integer, ByRef expandLink As String, ByRef wasClosed As Boolean, ByRef NeedAddClose As Boolean, _
     ByRef titleText As String, ByRef targetText As String, ByRef altText As String, ByRef queryText As String, ByRef nameText As String, ByRef linkHref As String)
-        MNode(e, lLevel, p_lineStyle, tStringWysiwyg, wasClosed, False, nameText & titleText, "", "", queryText, "", linkHref)
-        NeedAddClose = Len(tStringWysiwyg) > 0
+        MNode(e, lLevel, p_lineStyle, expandLink, wasClosed, False, nameText & titleText, "", "", queryText, "", linkHref)
+        NeedAddClose = Len(expandLink) > 0
     End Sub
 
     ''' <summary>
-    ''' Writes e's images into iTabs, closing the link createWysiwygLine opened, and the tag that opens
-    ''' e's text into func_call_3. NeedAddClose and wasClosed then tell createSecondCall whether that
+    ''' Writes e's images into imagesHtml, closing the link createExpandLink opened, and the tag that opens
+    ''' e's text into textOpenTag. NeedAddClose and wasClosed then tell closeText whether that
     ''' text needs a closing A and a closing SPAN.
     ''' </summary>
-    Private Sub createTabbedLine(ByRef e As MELDENORNode, ByRef lLevel As Integer, ByRef lNr As Integer, ByRef iTabs As String, ByRef wasClosed As Boolean, ByRef NeedAddClose As Boolean, _
-    ByRef titleText As String, ByRef targetText As String, ByRef altText As String, ByRef queryText As String, ByRef nameText As String, ByRef linkHref As String, ByRef func_call_3 As String, ByRef dynamic_targets As String)
+    Private Sub createImagesAndOpenTag(ByRef e As MELDENORNode, ByRef lLevel As Integer, ByRef lNr As Integer, ByRef imagesHtml As String, ByRef wasClosed As Boolean, ByRef NeedAddClose As Boolean, _
+    ByRef titleText As String, ByRef targetText As String, ByRef altText As String, ByRef queryText As String, ByRef nameText As String, ByRef linkHref As String, ByRef textOpenTag As String, ByRef textAttributes As String)
         Dim sOut As String = ""
-        BuildNodeImage(e, iTabs, altText, p_selectedKey)
-        If NeedAddClose Then iTabs = iTabs & "</A>"
-        RenderNode(e, e.ExtraLevels, p_lineStyle, func_call_3, NeedAddClose, wasClosed, targetText & titleText, "", sOut, queryText, nameText, linkHref, dynamic_targets, p_selectedKey)
-        NeedAddClose = InStr(func_call_3, "<A ") >= 1
-        wasClosed = InStr(func_call_3, "<SPAN") >= 1
+        BuildNodeImage(e, imagesHtml, altText, p_selectedKey)
+        If NeedAddClose Then imagesHtml = imagesHtml & "</A>"
+        RenderNode(e, e.ExtraLevels, p_lineStyle, textOpenTag, NeedAddClose, wasClosed, targetText & titleText, "", sOut, queryText, nameText, linkHref, textAttributes, p_selectedKey)
+        NeedAddClose = InStr(textOpenTag, "<A ") >= 1
+        wasClosed = InStr(textOpenTag, "<SPAN") >= 1
     End Sub
 
-    'writes e's text, with the pictures it names, into func_call_1
-    Private Sub createFirstCall(ByRef e As MELDENORNode, ByRef func_call_1 As String, ByRef altText As String, ByRef dynamic_targets As String)
-        RenderNodeImage(e, func_call_1, False, False, "", dynamic_targets, altText, p_selectedKey)
+    'writes e's text, with the pictures it names, into textHtml
+    Private Sub createText(ByRef e As MELDENORNode, ByRef textHtml As String, ByRef altText As String, ByRef textAttributes As String)
+        RenderNodeImage(e, textHtml, False, False, "", textAttributes, altText, p_selectedKey)
     End Sub
 
-    'closes the tags createTabbedLine opened around e's text
-    Private Sub createSecondCall(ByRef e As MELDENORNode, ByRef func_call_2 As String, ByRef NeedAddClose As Boolean, ByRef wasClosed As Boolean, _
-    ByRef titleText As String, ByRef targetText As String, ByRef altText As String, ByRef dynamic_targets As String)
-        If NeedAddClose Then func_call_2 = func_call_2 & "</A>"
-        If wasClosed Then func_call_2 = func_call_2 & "</SPAN>"
+    'closes the tags createImagesAndOpenTag opened around e's text
+    Private Sub closeText(ByRef e As MELDENORNode, ByRef textCloseTags As String, ByRef NeedAddClose As Boolean, ByRef wasClosed As Boolean, _
+    ByRef titleText As String, ByRef targetText As String, ByRef altText As String, ByRef textAttributes As String)
+        If NeedAddClose Then textCloseTags = textCloseTags & "</A>"
+        If wasClosed Then textCloseTags = textCloseTags & "</SPAN>"
     End Sub
 
 End Class

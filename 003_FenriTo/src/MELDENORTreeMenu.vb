@@ -686,13 +686,13 @@ Partial Public Class MELDENORTreeMenu
         _w.Write("<TABLE WIDTH=""" & _TbWidth & """" & _TbHeight & _TbAlign & " BGCOLOR=""" & _TbColor & """ CELLSPACING=""" & _CellSpace & """ CELLPADDING=""" & _CellPad & """ BORDER=""0"" CLASS=""" & _CSSClass & """>")
         For Each e In _Nodes
             If IsShown(e) Then
-                Dim tString As String = "", tStringWysiwyg As String = "", iTabs As String = "", func_call_1 As String = "", func_call_2 As String = "", func_call_3 As String = "", dynamic_targets As String = ""
+                Dim spacerHtml As String = "", expandLink As String = "", imagesHtml As String = "", textHtml As String = "", textCloseTags As String = "", textOpenTag As String = "", textAttributes As String = ""
                 m_objRootNode = e
                 funWriteLink(keys, _Content, "")
                 mQuery = m_strSearch
                 tQueryString = mQuery
-                createLine(e, tString, tStringWysiwyg, iTabs, func_call_1, func_call_2, func_call_3, dynamic_targets)
-                _w.Write("<TR><TD NOWRAP>" & tString & tStringWysiwyg & iTabs & func_call_3 & func_call_1 & func_call_2 & "</TD></TR>")
+                createLine(e, spacerHtml, expandLink, imagesHtml, textHtml, textCloseTags, textOpenTag, textAttributes)
+                _w.Write("<TR><TD NOWRAP>" & spacerHtml & expandLink & imagesHtml & textOpenTag & textHtml & textCloseTags & "</TD></TR>")
             End If
         Next
         _w.Write("</TABLE>")
