@@ -29,16 +29,16 @@ Partial Public Class MELDENORTreeMenu
 
                 For intArrIndex As Integer = 0 To UBound(ArKeyList)
                     If CStr(ArKeyList.GetValue(intArrIndex)) <> "" Then
-                        Dim bln_Open As Boolean
-                        Dim bln_Select As Boolean
+                        Dim bln_OnPath As Boolean
+                        Dim bln_Below As Boolean
 
-                        bln_Open = False
-                        bln_Select = False
+                        bln_OnPath = False
+                        bln_Below = False
 
                         uTemp = Me.m_objRootNode
                         While uTemp IsNot Nothing
                             If CStr(ArKeyList.GetValue(intArrIndex)) = uTemp.Key Then
-                                bln_Open = True
+                                bln_OnPath = True
                                 Exit While
                             End If
                             uTemp = uTemp.Parent
@@ -54,14 +54,14 @@ Partial Public Class MELDENORTreeMenu
                         If Not Me.m_objRootNode.Expanded And uTemp.ExtraLevels > Me.m_objRootNode.ExtraLevels Then
                             While uTemp.Parent IsNot Nothing
                                 If uTemp.Parent.Key = Me.m_objRootNode.Key Then
-                                    bln_Select = True
+                                    bln_Below = True
                                     Exit While
                                 End If
                                 uTemp = uTemp.Parent
                             End While
                         End If
 
-                        If bln_Open = False And Not bln_Select Then
+                        If bln_OnPath = False And Not bln_Below Then
                             strKeyValue = strKeyValue & "&" & Me._MenuID & "=" & CStr(ArKeyList.GetValue(intArrIndex))
                         End If
                     End If
@@ -119,17 +119,17 @@ Partial Public Class MELDENORTreeMenu
             bln_P2IOpen = False
         End If
 
-        Dim strParentRef As String
+        Dim strMode As String
         ' Only the first character picks the mode: "0" uses location.replace, which adds no
         ' history entry, with the location alone. Any other value appends "?" and NewURL. "0-" and
         ' "1-" are removed wherever they occur, so "0-page.aspx" becomes "page.aspx".
-        strParentRef = Left(NewLocationVar, 1)
+        strMode = Left(NewLocationVar, 1)
         NewLocationVar = Replace(NewLocationVar, "0-", "")
         NewLocationVar = Replace(NewLocationVar, "1-", "")
 
 
         sbNavigate.Append("<script language=javascript>")
-        If strParentRef = "0" Then
+        If strMode = "0" Then
             sbNavigate.Append("var correct_frame = 0 + (parent.nav ? 1 : 0); if (parent.location.href == self.location.href || !correct_frame){")
             If bln_P2IOpen Then
                 sbNavigate.Append("parent." & FrameNameVar & ".location.replace('" & NewLocationVar & "');")
@@ -153,18 +153,18 @@ Partial Public Class MELDENORTreeMenu
     End Function
 
     ''' <summary>
-    ''' Keeps a per-session control name under the key newP text plus a fixed suffix. A blank
+    ''' Keeps a per-session control name under the key navKey text plus a fixed suffix. A blank
     ''' strName keeps the earlier stored choice. Path "ctl/" and name "menu" give "ctl/menu.ascx".
     ''' With nothing stored, strPath &amp; strDefault is returned without ".ascx" added.
     ''' </summary>
-    Private Function funSetNav(ByVal newP As Object, ByVal strName As String, ByVal strPath As String, ByVal strDefault As String) As String
+    Private Function funSetNav(ByVal navKey As Object, ByVal strName As String, ByVal strPath As String, ByVal strDefault As String) As String
         If strName <> "" Then
-            Me._Ses1(newP.ToString & "udn5787b") = strName
+            Me._Ses1(navKey.ToString & "udn5787b") = strName
         End If
 
-        If Me._Ses1(newP.ToString & "udn5787b") IsNot Nothing Then
+        If Me._Ses1(navKey.ToString & "udn5787b") IsNot Nothing Then
             Try
-                funSetNav = strPath & Me._Ses1(newP.ToString & "udn5787b").ToString() & ".ascx"
+                funSetNav = strPath & Me._Ses1(navKey.ToString & "udn5787b").ToString() & ".ascx"
             Catch ex As Exception
                 funSetNav = strPath & strDefault
             End Try
