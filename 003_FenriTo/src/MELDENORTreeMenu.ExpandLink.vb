@@ -22,7 +22,7 @@ Partial Public Class MELDENORTreeMenu
     ''' Appends the opening link tag for one node to tMnu. Nodes without children, image items,
     ''' or a menu with links turned off leave tMnu as it was.
     ''' </summary>
-    Private Sub MNode(ByRef cNode As MELDENORNode, ByRef lLevel As Integer, ByRef nLineStyle As UTMTLineStyle, ByRef tMnu As String, ByRef iLast As Boolean, ByRef bFromChild As Boolean, ByRef tImgTrue As String, ByRef tImgFalse As String, ByRef tRos0 As String, ByRef tRos As String, ByRef tRSelos0 As String, ByRef tRSelos As String)
+    Private Sub MNode(ByRef cNode As MELDENORNode, ByRef lLevel As Integer, ByRef nLineStyle As UTMTLineStyle, ByRef tMnu As String, ByRef iLast As Boolean, ByRef bFromChild As Boolean, ByRef tAttributes As String, ByRef tImgFalse As String, ByRef tRos0 As String, ByRef tKeyQuery As String, ByRef tRSelos0 As String, ByRef tAnchor As String)
         Dim tIID As String = Nothing
         Dim tID As String
         Dim tMenuName As String
@@ -99,19 +99,19 @@ Partial Public Class MELDENORTreeMenu
 
         If cNode.Children > 0 Then
             If bNewNav Then
-                tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tRos + tIID + "&" + tMenuKey + "_cs=0-" + tExtURL + "&" + tMenuName + tExp + tRSelos) + """   " + tImgTrue + ">"
+                tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tKeyQuery + tIID + "&" + tMenuKey + "_cs=0-" + tExtURL + "&" + tMenuName + tExp + tAnchor) + """   " + tAttributes + ">"
             ElseIf cNode.ExtendURL <> Nothing Then
                 If cNode.Expanded Then
-                    tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tRos + "&" + tMenuName + tExp + tRSelos) + """ >"
+                    tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tKeyQuery + "&" + tMenuName + tExp + tAnchor) + """ >"
                 ElseIf cNode.URLString = "true" Then
                     If bPostMenu Then
-                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tRos + tIID + "&" + tMenuKey + "_cs=0-" + tExtURL + "&" + tMenuName + tExp + tRSelos) + """ >"
+                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tKeyQuery + tIID + "&" + tMenuKey + "_cs=0-" + tExtURL + "&" + tMenuName + tExp + tAnchor) + """ >"
                     Else
-                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tExtURL + tQueryString + tRos + tIID + "&" + tMenuName + tExp + tRSelos) + """ >"
+                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tExtURL + tQueryString + tKeyQuery + tIID + "&" + tMenuName + tExp + tAnchor) + """ >"
                     End If
                 Else
                     If bPostMenu Then
-                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tRos + tIID + "&" + tMenuKey + "_cs=1-" + tExtURL + "&" + tMenuName + tExp + tRSelos) + """ >"
+                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tKeyQuery + tIID + "&" + tMenuKey + "_cs=1-" + tExtURL + "&" + tMenuName + tExp + tAnchor) + """ >"
                     Else
                         ' Without postback the link goes straight to the extended URL and
                         ' carries no menu state.
@@ -119,7 +119,7 @@ Partial Public Class MELDENORTreeMenu
                     End If
                 End If
             Else
-                tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tRos + tIID + "&" + tMenuName + tExp + tRSelos) + """ >"
+                tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tKeyQuery + tIID + "&" + tMenuName + tExp + tAnchor) + """ >"
             End If
         Else
             tMnu = tMnu

@@ -13,7 +13,7 @@ Partial Public Class MELDENORTreeMenu
     ''' and sOut, through ByRef. Every path sets bLast to True. bSetLast is only ever set to True
     ''' here, never cleared. Opened SPAN and A tags are left for the caller to close.
     ''' </summary>
-    Private Sub RenderNode(ByRef xNode As MELDENORNode, ByRef Level As Integer, ByRef Style As MELDENORTreeMenu.UTMTLineStyle, ByRef sBuffer As String, ByRef bLast As Boolean, ByRef bSetLast As Boolean, ByRef lStartImage As String, ByRef sOver As String, ByRef sOut As String, ByRef sProb As String, ByRef sNorm As String, ByRef sInTitle As String, ByRef sBCss As String, ByRef sInLink As String)
+    Private Sub RenderNode(ByRef xNode As MELDENORNode, ByRef Level As Integer, ByRef Style As MELDENORTreeMenu.UTMTLineStyle, ByRef sBuffer As String, ByRef bLast As Boolean, ByRef bSetLast As Boolean, ByRef sAttributes As String, ByRef sOver As String, ByRef sOut As String, ByRef sKeyQuery As String, ByRef sName As String, ByRef sAnchor As String, ByRef sBCss As String, ByRef sSelectedKey As String)
         Dim sIIDQuery As String
         Dim sSHREF As String
         Dim sInQuery As String
@@ -87,7 +87,7 @@ Partial Public Class MELDENORTreeMenu
             End If
 
             'Check to see which CSS settings to use for the current node...
-            If sInLink = xNode.Key Then
+            If sSelectedKey = xNode.Key Then
                 If Len(mSelectedCSS) = 0 Then
                     sInClass = xNode.CSSText & sBrowserCss
                 ElseIf xNode.Expanded Then
@@ -124,7 +124,7 @@ Partial Public Class MELDENORTreeMenu
             End If
 
             ' This is set before the spacer exits, so the caller gets sBCss for spacer nodes too.
-            sBCss = "class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """"
+            sBCss = "class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """"
 
             'Spacers only get a span
             If Not mUseQueryString And (InStr(xNode.URL, "#spacer") >= 1 Or InStr(xNode.ExtendURL, "#spacer") >= 1) Then
@@ -145,15 +145,15 @@ Partial Public Class MELDENORTreeMenu
             If Not (Len(xNode.URL) = 0) And Level > 0 Then
                 If xNode.URLString = "true" Then
                     If mMaintainState Then
-                        sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=0-" & sUse & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & " " & xNode.URLString & ">"
+                        sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=0-" & sUse & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & " " & xNode.URLString & ">"
                     Else
-                        sBuffer = "<A HREF=""" & sUse & mQuery & sProb & sIIDQuery & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & " " & sOver & " >"
+                        sBuffer = "<A HREF=""" & sUse & mQuery & sKeyQuery & sIIDQuery & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & " " & sOver & " >"
                     End If
                 Else
                     If mMaintainState Then
-                        sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=1-" & sUse & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & " " & xNode.URLString & ">"
+                        sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=1-" & sUse & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & " " & xNode.URLString & ">"
                     Else
-                        sBuffer = "<A HREF=""" & sUse & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & " " & sOver & " " & xNode.URLString & ">"
+                        sBuffer = "<A HREF=""" & sUse & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & " " & sOver & " " & xNode.URLString & ">"
                     End If
                 End If
                 bLast = True
@@ -169,25 +169,25 @@ Partial Public Class MELDENORTreeMenu
                     End If
 
                     sSHREF = Replace(sSHREF, "#PAGE#", mPage)
-                    sSHREF = Replace(sSHREF, "#QUERYSTRING#", mQuery & sProb & "&" & sInQuery & sExpand & sInTitle)
+                    sSHREF = Replace(sSHREF, "#QUERYSTRING#", mQuery & sKeyQuery & "&" & sInQuery & sExpand & sAnchor)
 
                     If Len(xNode.ExtendURL) = 0 Then
-                        sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & "  " & sOver & ">"
+                        sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & "  " & sOver & ">"
                     ElseIf mUseQueryString Then
-                        sBuffer = sBuffer & "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=0-" & sExtendURL & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """   " & lStartImage & ">"
+                        sBuffer = sBuffer & "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=0-" & sExtendURL & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """   " & sAttributes & ">"
                     ElseIf xNode.Expanded Then
-                        sBuffer = sBuffer & "<A HREF=""" & mPage & mQuery & sProb & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & ">"
+                        sBuffer = sBuffer & "<A HREF=""" & mPage & mQuery & sKeyQuery & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & ">"
                     ElseIf xNode.URLString = "true" Then
                         If mMaintainState Then
-                            sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=0-" & sExtendURL & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & ">"
+                            sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=0-" & sExtendURL & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & ">"
                         Else
-                            sBuffer = "<A HREF=""" & sExtendURL & mQuery & sProb & sIIDQuery & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & "  " & sOver & " >"
+                            sBuffer = "<A HREF=""" & sExtendURL & mQuery & sKeyQuery & sIIDQuery & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & "  " & sOver & " >"
                         End If
                     Else
                         If mMaintainState Then
-                            sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=1-" & sExtendURL & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & ">"
+                            sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=1-" & sExtendURL & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & ">"
                         Else
-                            sBuffer = "<A HREF=""" & sExtendURL & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & "  " & sOver & ">"
+                            sBuffer = "<A HREF=""" & sExtendURL & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & "  " & sOver & ">"
                         End If
                     End If
 
@@ -201,18 +201,18 @@ Partial Public Class MELDENORTreeMenu
                     If xNode.URLString = "true" Then
                         If mMaintainState Then
                             If mUseQueryString Then
-                                sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=0-" & sExtendURL & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """   " & lStartImage & ">"
+                                sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=0-" & sExtendURL & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """   " & sAttributes & ">"
                             Else
-                                sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=0-" & sUse & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """  " & lStartImage & " " & xNode.URLString & ">"
+                                sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=0-" & sUse & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """  " & sAttributes & " " & xNode.URLString & ">"
                             End If
                         Else
-                            sBuffer = "<A HREF=""" & sUse & mQuery & sProb & sIIDQuery & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & " " & sOver & " >"
+                            sBuffer = "<A HREF=""" & sUse & mQuery & sKeyQuery & sIIDQuery & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & " " & sOver & " >"
                         End If
                     Else
                         If mMaintainState Then
-                            sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=1-" & sUse & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """  " & lStartImage & " " & xNode.URLString & ">"
+                            sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=1-" & sUse & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """  " & sAttributes & " " & xNode.URLString & ">"
                         Else
-                            sBuffer = "<A HREF=""" & sUse & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & " " & sOver & " " & xNode.URLString & ">"
+                            sBuffer = "<A HREF=""" & sUse & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & " " & sOver & " " & xNode.URLString & ">"
                         End If
                     End If
                     bLast = True
@@ -222,18 +222,18 @@ Partial Public Class MELDENORTreeMenu
                 If xNode.URLString = "true" Then
                     If mMaintainState Then
                         If mUseQueryString Then
-                            sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=0-" & sExtendURL & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """   " & lStartImage & ">"
+                            sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=0-" & sExtendURL & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """   " & sAttributes & ">"
                         Else
-                            sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=0-" & sUse & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """  " & lStartImage & " " & xNode.URLString & ">"
+                            sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=0-" & sUse & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """  " & sAttributes & " " & xNode.URLString & ">"
                         End If
                     Else
-                        sBuffer = "<A HREF=""" & sUse & mQuery & sProb & sIIDQuery & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """  " & lStartImage & " " & sOver & " >"
+                        sBuffer = "<A HREF=""" & sUse & mQuery & sKeyQuery & sIIDQuery & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """  " & sAttributes & " " & sOver & " >"
                     End If
                 Else
                     If mMaintainState Then
-                        sBuffer = "<A HREF=""" & mPage & mQuery & sProb & sIIDQuery & "&" & mControlName & "_cs=1-" & sUse & "&" & sInQuery & sExpand & sInTitle & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """  " & lStartImage & " " & xNode.URLString & ">"
+                        sBuffer = "<A HREF=""" & mPage & mQuery & sKeyQuery & sIIDQuery & "&" & mControlName & "_cs=1-" & sUse & "&" & sInQuery & sExpand & sAnchor & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """  " & sAttributes & " " & xNode.URLString & ">"
                     Else
-                        sBuffer = "<A HREF=""" & sUse & """ class=""" & sInClass & """ " & sNorm & " ID=""" & xNode.Key & """ " & lStartImage & " " & sOver & " " & xNode.URLString & ">"
+                        sBuffer = "<A HREF=""" & sUse & """ class=""" & sInClass & """ " & sName & " ID=""" & xNode.Key & """ " & sAttributes & " " & sOver & " " & xNode.URLString & ">"
                     End If
                 End If
                 bLast = True
