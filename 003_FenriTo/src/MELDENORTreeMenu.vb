@@ -78,7 +78,7 @@ Partial Public Class MELDENORTreeMenu
     Private _js_E As String
     Private _im As String
     Private _furn As String
-    Private _EnBaseUrl As String
+    Private _AlignMarker As String
     Private _RightEdge As Boolean
     Private _MenuTarget As String
     Private _Trans As Boolean = False
@@ -282,7 +282,7 @@ Partial Public Class MELDENORTreeMenu
 
             ' This is taken after the edge and alignment suffixes are removed but before the
             ' base suffix is, so "180;400#bt#r#re" stores "180;400#bt" here.
-            _EnBaseUrl = _TbWidth
+            _AlignMarker = _TbWidth
 
             If Right(_TbWidth, 3) = "#bm" Then
                 _TbWidth = Left(_TbWidth, Len(_TbWidth) - 3)
@@ -303,8 +303,7 @@ Partial Public Class MELDENORTreeMenu
                 S = Split(_TbWidth, ";")
 
                 If Not S.GetValue(0) Is Nothing Then
-                    Dim Str As Array = S
-                    Twidth = Str.GetValue(0).ToString()
+                    Twidth = S.GetValue(0).ToString()
                 Else
                     Twidth = "100%"
                 End If
@@ -628,24 +627,14 @@ Partial Public Class MELDENORTreeMenu
         Dim e As MELDENORNode
         Dim keys As String = ""
 
-        d = _Nodes
-        n = _MenuID
-        c49dc36b2f55ccf0 = _GlobalVariable
-        fb846e1be87a2485 = _AutoMatic
+        m_strQueryString = _GlobalVariable
         p_uniqueKey = _MenuID
         tMenuKey = _MenuID
         mControlName = _MenuID
-        USF = _MenuID
         clientPrefix = _MenuID
         gifpath = _WebImages
         imagePath = _WebImages
-        p_treeVoiceSeparatorForeground = _WebImages
-        rgt = _TbAlign
         defaultImageAlign = _TbAlign
-        p_treeVoiceSeparatorBackground = _TbAlign
-        p_bar = _EnBaseUrl
-        alignMarker = _EnBaseUrl
-        r = _Rq
         mRequest = _Rq
         currentRequest = _Rq
         tBaseURL = _Rq.Path
@@ -657,25 +646,15 @@ Partial Public Class MELDENORTreeMenu
         mMaintainState = _KeepMenu
         bShowLinks = _PlusMinus
         m_showExpander = _PlusMinus
-        OverImage = _ShowImages
         mUseImages = _ShowImages
-        p_WysiwygStyle = _ShowImages
         transparentRows = _ShowImages
-        RightToLeft = _RightEdge
-        mPictureDisabled = _RightEdge
         fullScript = _RightEdge
         m_imageWidth = _ImageWidth
         p_iconWidth = _ImageWidth
         m_imageHeight = _ImageHeight
         imgHeight = _RowHeight
-        p_subMarginLeft = _RowHeight
-        p_subMarginTop = _TreeSpace
         m_imageFirst = _CheckFirst
-        BeThere = _UpdateTree
-        p_useMargins = _Hilight
         p_isPopUp = _WinOpen
-        p_dynamic = _Link
-        p_collapsedTrees = _DHTML
         p_toolTip = ToolTip
         mNetscapeCSS = _Browser
         mSelectedCSS = _ActiveClass
@@ -687,7 +666,7 @@ Partial Public Class MELDENORTreeMenu
         p_selectedKey = _Rq.QueryString("s" & _MenuID) & ""
         For Each k As String In Split(_Rq.QueryString(_MenuID) & "", ",")
             If k <> "" Then
-                e = d(k)
+                e = _Nodes(k)
                 While e IsNot Nothing
                     e.Expanded = True
                     e = e.Parent
@@ -696,25 +675,24 @@ Partial Public Class MELDENORTreeMenu
         Next
         Select Case _Rq.QueryString(IIf(_MenuID = "Node", "", _MenuID) & "Exp")
             Case "Y"
-                d(p_selectedKey).Expanded = True
+                _Nodes(p_selectedKey).Expanded = True
             Case "N"
-                d(p_selectedKey).Expanded = False
+                _Nodes(p_selectedKey).Expanded = False
         End Select
-        For Each e In d
+        For Each e In _Nodes
             If e.Expanded And IsShown(e) Then keys = keys & e.Key & ","
         Next
 
         _w.Write("<TABLE WIDTH=""" & _TbWidth & """" & _TbHeight & _TbAlign & " BGCOLOR=""" & _TbColor & """ CELLSPACING=""" & _CellSpace & """ CELLPADDING=""" & _CellPad & """ BORDER=""0"" CLASS=""" & _CSSClass & """>")
-        For Each e In d
+        For Each e In _Nodes
             If IsShown(e) Then
-                Dim tString As String = "", tStringWysiwyg As String = "", iTabs As String = "", func_call_1 As String = "", func_call_2 As String = "", func_call_3 As String = "", dynamic_targets As String = ""
-                f1fd09386b5d213e = e
+                Dim spacerHtml As String = "", expandLink As String = "", imagesHtml As String = "", textHtml As String = "", textCloseTags As String = "", textOpenTag As String = "", textAttributes As String = ""
+                m_objRootNode = e
                 funWriteLink(keys, _Content, "")
-                mQuery = f34e9285bfa197b3
+                mQuery = m_strSearch
                 tQueryString = mQuery
-                p_hierarchySeparator = mQuery
-                createLine(e, tString, tStringWysiwyg, iTabs, func_call_1, func_call_2, func_call_3, dynamic_targets)
-                _w.Write("<TR><TD NOWRAP>" & tString & tStringWysiwyg & iTabs & func_call_3 & func_call_1 & func_call_2 & "</TD></TR>")
+                createLine(e, spacerHtml, expandLink, imagesHtml, textHtml, textCloseTags, textOpenTag, textAttributes)
+                _w.Write("<TR><TD NOWRAP>" & spacerHtml & expandLink & imagesHtml & textOpenTag & textHtml & textCloseTags & "</TD></TR>")
             End If
         Next
         _w.Write("</TABLE>")

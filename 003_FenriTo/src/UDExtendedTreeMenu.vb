@@ -5,43 +5,40 @@ Imports System.Web
 Partial Public Class MELDENORTreeMenu
     Inherits System.Web.UI.WebControls.WebControl
 
-    Private d As MELDENORNodes
-    Private f1fd09386b5d213e As MELDENORNode
-    Private fb846e1be87a2485 As Boolean
-    Private f34e9285bfa197b3 As String
-    Private c49dc36b2f55ccf0 As String
-    Private n As String
+    Private m_objRootNode As MELDENORNode
+    Private m_strSearch As String
+    Private m_strQueryString As String
 
 #Region "for back compatibility"
     ''' <summary>
-    ''' Builds the query string of open branch keys into f34e9285bfa197b3. A listed key is dropped
-    ''' when it is f1fd09386b5d213e or one of its ancestors. It is also dropped when
-    ''' f1fd09386b5d213e is collapsed and the key belongs to one of its descendants. The key of
-    ''' f1fd09386b5d213e is added if it is expanded; otherwise its parent's key is added.
+    ''' Builds the query string of open branch keys into m_strSearch. A listed key is dropped
+    ''' when it is m_objRootNode or one of its ancestors. It is also dropped when
+    ''' m_objRootNode is collapsed and the key belongs to one of its descendants. The key of
+    ''' m_objRootNode is added if it is expanded; otherwise its parent's key is added.
     ''' </summary>
     Private Sub funWriteLink(ByVal KeysList As String, ByVal FrameNameVar As String, ByVal NewURL As String)
         Dim strKeyValue As String
         Dim ArKeyList As System.Array
         Dim uTemp As MELDENORNode
 
-        If Me.fb846e1be87a2485 = False Then
+        If Me._AutoMatic = False Then
 
-            If KeysList.ToString <> "" Then
+            If KeysList <> "" Then
 
-                ArKeyList = Split(KeysList.ToString, ",")
+                ArKeyList = Split(KeysList, ",")
 
                 For intArrIndex As Integer = 0 To UBound(ArKeyList)
                     If CStr(ArKeyList.GetValue(intArrIndex)) <> "" Then
-                        Dim bln_Open As Boolean
-                        Dim bln_Select As Boolean
+                        Dim bln_OnPath As Boolean
+                        Dim bln_Below As Boolean
 
-                        bln_Open = False
-                        bln_Select = False
+                        bln_OnPath = False
+                        bln_Below = False
 
-                        uTemp = Me.f1fd09386b5d213e
+                        uTemp = Me.m_objRootNode
                         While uTemp IsNot Nothing
                             If CStr(ArKeyList.GetValue(intArrIndex)) = uTemp.Key Then
-                                bln_Open = True
+                                bln_OnPath = True
                                 Exit While
                             End If
                             uTemp = uTemp.Parent
@@ -49,23 +46,23 @@ Partial Public Class MELDENORTreeMenu
 
                         ' Every listed key must exist in the node collection; an unknown key makes
                         ' the lookup raise an error.
-                        uTemp = Me.d(ArKeyList.GetValue(intArrIndex))
+                        uTemp = Me._Nodes(ArKeyList.GetValue(intArrIndex))
 
                         ' The descendant walk runs only for a collapsed node and a deeper listed
                         ' node, so collapsing a branch removes its open sub-branches from the
                         ' link.
-                        If Not Me.f1fd09386b5d213e.Expanded And uTemp.ExtraLevels > Me.f1fd09386b5d213e.ExtraLevels Then
+                        If Not Me.m_objRootNode.Expanded And uTemp.ExtraLevels > Me.m_objRootNode.ExtraLevels Then
                             While uTemp.Parent IsNot Nothing
-                                If uTemp.Parent.Key = Me.f1fd09386b5d213e.Key Then
-                                    bln_Select = True
+                                If uTemp.Parent.Key = Me.m_objRootNode.Key Then
+                                    bln_Below = True
                                     Exit While
                                 End If
                                 uTemp = uTemp.Parent
                             End While
                         End If
 
-                        If bln_Open = False And Not bln_Select Then
-                            strKeyValue = strKeyValue & "&" & Me.n & "=" & CStr(ArKeyList.GetValue(intArrIndex))
+                        If bln_OnPath = False And Not bln_Below Then
+                            strKeyValue = strKeyValue & "&" & Me._MenuID & "=" & CStr(ArKeyList.GetValue(intArrIndex))
                         End If
                     End If
                 Next
@@ -73,33 +70,33 @@ Partial Public Class MELDENORTreeMenu
         End If
 
         ' A collapsed node without a parent adds nothing here.
-        If Me.f1fd09386b5d213e.Expanded Then
-            strKeyValue = strKeyValue & "&" & Me.n & "=" & Me.f1fd09386b5d213e.Key
-        ElseIf Me.f1fd09386b5d213e.Parent IsNot Nothing Then
-            strKeyValue = strKeyValue & "&" & Me.n & "=" & Me.f1fd09386b5d213e.Parent.Key
+        If Me.m_objRootNode.Expanded Then
+            strKeyValue = strKeyValue & "&" & Me._MenuID & "=" & Me.m_objRootNode.Key
+        ElseIf Me.m_objRootNode.Parent IsNot Nothing Then
+            strKeyValue = strKeyValue & "&" & Me._MenuID & "=" & Me.m_objRootNode.Parent.Key
         End If
 
         If Len(strKeyValue) = 0 Then
-            If Me.f1fd09386b5d213e.Expanded Then
-                strKeyValue = strKeyValue & "&" & Me.n & "=" & Me.f1fd09386b5d213e.Key
+            If Me.m_objRootNode.Expanded Then
+                strKeyValue = strKeyValue & "&" & Me._MenuID & "=" & Me.m_objRootNode.Key
             End If
         End If
 
         ' The Mid statement swaps the first character in place, so "&K=a&K=c" becomes "?K=a&K=c".
         If Left(strKeyValue, 1) = "&" Then Mid(strKeyValue, 1, 1) = "?"
-        Me.f34e9285bfa197b3 = strKeyValue
+        Me.m_strSearch = strKeyValue
 
         ' A leading "&" on the extra parameters is stripped so no "&&" appears. With keys "?K=a"
         ' and extras "&x=1" the result is "?K=a&x=1"; with no keys the result is "?x=1".
-        Select Case Trim(Me.c49dc36b2f55ccf0)
+        Select Case Trim(Me.m_strQueryString)
             Case ""
             Case Else
-                If Left(Me.c49dc36b2f55ccf0, 1) = "&" Then Me.c49dc36b2f55ccf0 = Mid(Me.c49dc36b2f55ccf0, 2)
-                Select Case Trim(Me.f34e9285bfa197b3)
+                If Left(Me.m_strQueryString, 1) = "&" Then Me.m_strQueryString = Mid(Me.m_strQueryString, 2)
+                Select Case Trim(Me.m_strSearch)
                     Case ""
-                        Me.f34e9285bfa197b3 = "?" & Me.c49dc36b2f55ccf0
+                        Me.m_strSearch = "?" & Me.m_strQueryString
                     Case Else
-                        Me.f34e9285bfa197b3 = Me.f34e9285bfa197b3 & "&" & Me.c49dc36b2f55ccf0
+                        Me.m_strSearch = Me.m_strSearch & "&" & Me.m_strQueryString
                 End Select
         End Select
 
@@ -113,28 +110,26 @@ Partial Public Class MELDENORTreeMenu
     ''' </summary>
     Private Function funOpenLink(ByVal FrameNameVar As String, ByVal NewLocationVar As String, ByVal NewURL As String) As String
         Dim sbNavigate As New System.Text.StringBuilder
-        Dim str_HT As String
         Dim bln_P2IOpen As Boolean
         ' A frame name ending in "#p2i" has the marker removed and is reached through parent.
-        str_HT = Right(FrameNameVar, 4)
-        If str_HT = "#p2i" Then
+        If Right(FrameNameVar, 4) = "#p2i" Then
             bln_P2IOpen = True
             FrameNameVar = Replace(FrameNameVar, "#p2i", "")
         Else
             bln_P2IOpen = False
         End If
 
-        Dim strParentRef As String
+        Dim strMode As String
         ' Only the first character picks the mode: "0" uses location.replace, which adds no
         ' history entry, with the location alone. Any other value appends "?" and NewURL. "0-" and
         ' "1-" are removed wherever they occur, so "0-page.aspx" becomes "page.aspx".
-        strParentRef = Left(NewLocationVar, 1)
+        strMode = Left(NewLocationVar, 1)
         NewLocationVar = Replace(NewLocationVar, "0-", "")
         NewLocationVar = Replace(NewLocationVar, "1-", "")
 
 
         sbNavigate.Append("<script language=javascript>")
-        If strParentRef = "0" Then
+        If strMode = "0" Then
             sbNavigate.Append("var correct_frame = 0 + (parent.nav ? 1 : 0); if (parent.location.href == self.location.href || !correct_frame){")
             If bln_P2IOpen Then
                 sbNavigate.Append("parent." & FrameNameVar & ".location.replace('" & NewLocationVar & "');")
@@ -158,18 +153,18 @@ Partial Public Class MELDENORTreeMenu
     End Function
 
     ''' <summary>
-    ''' Keeps a per-session control name under the key newP text plus a fixed suffix. A blank
+    ''' Keeps a per-session control name under the key navKey text plus a fixed suffix. A blank
     ''' strName keeps the earlier stored choice. Path "ctl/" and name "menu" give "ctl/menu.ascx".
     ''' With nothing stored, strPath &amp; strDefault is returned without ".ascx" added.
     ''' </summary>
-    Private Function funSetNav(ByVal newP As Object, ByVal strName As String, ByVal strPath As String, ByVal strDefault As String) As String
+    Private Function funSetNav(ByVal navKey As Object, ByVal strName As String, ByVal strPath As String, ByVal strDefault As String) As String
         If strName <> "" Then
-            Me._Ses1(newP.ToString & "udn5787b") = strName
+            Me._Ses1(navKey.ToString & "udn5787b") = strName
         End If
 
-        If Me._Ses1(newP.ToString & "udn5787b") IsNot Nothing Then
+        If Me._Ses1(navKey.ToString & "udn5787b") IsNot Nothing Then
             Try
-                funSetNav = strPath & Me._Ses1(newP.ToString & "udn5787b").ToString() & ".ascx"
+                funSetNav = strPath & Me._Ses1(navKey.ToString & "udn5787b").ToString() & ".ascx"
             Catch ex As Exception
                 funSetNav = strPath & strDefault
             End Try

@@ -15,7 +15,6 @@ Partial Public Class MELDENORTreeMenu
     Private bPostMenu As Boolean
     Private bNewNav As Boolean
     Private bShowLinks As Boolean
-    Private r As System.Web.HttpRequest
 
 #Region "Private Deisgner Functions"
 
@@ -23,7 +22,7 @@ Partial Public Class MELDENORTreeMenu
     ''' Appends the opening link tag for one node to tMnu. Nodes without children, image items,
     ''' or a menu with links turned off leave tMnu as it was.
     ''' </summary>
-    Private Sub MNode(ByRef cNode As MELDENORNode, ByRef lLevel As Integer, ByRef nLineStyle As UTMTLineStyle, ByRef tMnu As String, ByRef iLast As Boolean, ByRef bFromChild As Boolean, ByRef tImgTrue As String, ByRef tImgFalse As String, ByRef tRos0 As String, ByRef tRos As String, ByRef tRSelos0 As String, ByRef tRSelos As String)
+    Private Sub MNode(ByRef cNode As MELDENORNode, ByRef lLevel As Integer, ByRef nLineStyle As UTMTLineStyle, ByRef tMnu As String, ByRef iLast As Boolean, ByRef bFromChild As Boolean, ByRef tAttributes As String, ByRef tImgFalse As String, ByRef tRos0 As String, ByRef tKeyQuery As String, ByRef tRSelos0 As String, ByRef tAnchor As String)
         Dim tIID As String = Nothing
         Dim tID As String
         Dim tMenuName As String
@@ -34,8 +33,7 @@ Partial Public Class MELDENORTreeMenu
         Dim bNoImage As Boolean
 
         If bNewNav Then
-            Dim cKey As String = ""
-            tID = cKey
+            tID = ""
             ' This clears the field itself, so later nodes also get an empty base URL.
             If tBaseURL = "#spacer" Then
                 tBaseURL = ""
@@ -71,10 +69,10 @@ Partial Public Class MELDENORTreeMenu
         tExtURL = cNode.ExtendURL
 
         'GET SERVER PATH
-        If r.ApplicationPath = "/" Then
+        If _Rq.ApplicationPath = "/" Then
             tAppPath = ""
         Else
-            tAppPath = r.ApplicationPath
+            tAppPath = _Rq.ApplicationPath
         End If
         If Left(tURL, 1) = "/" Then
             tURL = tAppPath + tURL
@@ -86,10 +84,10 @@ Partial Public Class MELDENORTreeMenu
         ' This runs after the prefixing. Any "~" replaces the whole URL with the current page
         ' path.
         If InStr(tURL, "~") >= 1 Then
-            tURL = Replace(tURL, tURL, r.ServerVariables("URL"))
+            tURL = Replace(tURL, tURL, _Rq.ServerVariables("URL"))
         End If
         If InStr(tExtURL, "~") >= 1 Then
-            tExtURL = Replace(tExtURL, tExtURL, r.ServerVariables("URL"))
+            tExtURL = Replace(tExtURL, tExtURL, _Rq.ServerVariables("URL"))
         End If
 
         ' bNoImage is True only when the text lacks "~img".
@@ -101,19 +99,19 @@ Partial Public Class MELDENORTreeMenu
 
         If cNode.Children > 0 Then
             If bNewNav Then
-                tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tRos + tIID + "&" + tMenuKey + "_cs=0-" + tExtURL + "&" + tMenuName + tExp + tRSelos) + """   " + tImgTrue + ">"
+                tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tKeyQuery + tIID + "&" + tMenuKey + "_cs=0-" + tExtURL + "&" + tMenuName + tExp + tAnchor) + """   " + tAttributes + ">"
             ElseIf cNode.ExtendURL <> Nothing Then
                 If cNode.Expanded Then
-                    tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tRos + "&" + tMenuName + tExp + tRSelos) + """ >"
+                    tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tKeyQuery + "&" + tMenuName + tExp + tAnchor) + """ >"
                 ElseIf cNode.URLString = "true" Then
                     If bPostMenu Then
-                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tRos + tIID + "&" + tMenuKey + "_cs=0-" + tExtURL + "&" + tMenuName + tExp + tRSelos) + """ >"
+                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tKeyQuery + tIID + "&" + tMenuKey + "_cs=0-" + tExtURL + "&" + tMenuName + tExp + tAnchor) + """ >"
                     Else
-                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tExtURL + tQueryString + tRos + tIID + "&" + tMenuName + tExp + tRSelos) + """ >"
+                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tExtURL + tQueryString + tKeyQuery + tIID + "&" + tMenuName + tExp + tAnchor) + """ >"
                     End If
                 Else
                     If bPostMenu Then
-                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tRos + tIID + "&" + tMenuKey + "_cs=1-" + tExtURL + "&" + tMenuName + tExp + tRSelos) + """ >"
+                        tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tKeyQuery + tIID + "&" + tMenuKey + "_cs=1-" + tExtURL + "&" + tMenuName + tExp + tAnchor) + """ >"
                     Else
                         ' Without postback the link goes straight to the extended URL and
                         ' carries no menu state.
@@ -121,7 +119,7 @@ Partial Public Class MELDENORTreeMenu
                     End If
                 End If
             Else
-                tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tRos + tIID + "&" + tMenuName + tExp + tRSelos) + """ >"
+                tMnu = tMnu + "<A ID=""" + HtmlAttributeEncode(tMenuKey + cNode.Key) + """ HREF=""" + HtmlAttributeEncode(tBaseURL + tQueryString + tKeyQuery + tIID + "&" + tMenuName + tExp + tAnchor) + """ >"
             End If
         Else
             tMnu = tMnu

@@ -12,7 +12,6 @@ Partial Public Class MELDENORTreeMenu
     Private imageId As String
     Private linkAttributes As String
     Private imageAttributes As String
-    Private alignMarker As String
     Private expandOnClick As Boolean
     Private currentRequest As System.Web.HttpRequest
 
@@ -137,7 +136,7 @@ Partial Public Class MELDENORTreeMenu
         Else
             ' Only markers ending in "#bt" or "#bm" use defaultImageAlign; every other marker gets
             ' middle alignment.
-            If Right(alignMarker, 3) <> "#bt" And Right(alignMarker, 3) <> "#bm" Then
+            If Right(_AlignMarker, 3) <> "#bt" And Right(_AlignMarker, 3) <> "#bm" Then
                 imageAlign = " ALIGN=""middle"""
             Else
                 imageAlign = defaultImageAlign
@@ -161,7 +160,7 @@ Partial Public Class MELDENORTreeMenu
             Else
                 ' A selected node with children shows its normal image. A selected leaf shows
                 ' ExpandedImage, without imageAttributes.
-                If selectedKey.ToString = node.Key Then
+                If selectedKey = node.Key Then
                     If node.Children > 0 Then
                         If Len(node.ExpandedImage) = 0 Then
                             html = html & "<IMG SRC=""" & imagePath & node.Image & """ name=""image"" ID=""" & imageId & "i"" " & imageAlign & " " & styleText & " BORDER=""0"" " & imageAttributes & ">"
