@@ -8,8 +8,7 @@ Public Class CheckVers
     Function Version() As String
         ' Reads the assembly that holds this class, not the caller's.
         Dim curVer As System.Version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
-        Dim strCurVer As String = curVer.ToString()
-        Return strCurVer.ToString
+        Return curVer.ToString()
 
     End Function
 

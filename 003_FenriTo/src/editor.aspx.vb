@@ -11,7 +11,7 @@ Public Class editor
 
     Sub New()
         rm = ResourceManager.CreateFileBasedResourceManager("language", Server.MapPath("../lang"), nothing)
-        rs = rm.GetResourceSet( New CultureInfo(Configuration.ConfigurationSettings.AppSettings("Lang").toString()),true,true)
+        rs = rm.GetResourceSet( New CultureInfo(Configuration.ConfigurationSettings.AppSettings("Lang")),true,true)
         license = System.ComponentModel.LicenseManager.Validate(GetType(editor), Me)
     End Sub
 

@@ -104,7 +104,7 @@ Public Class remove_cache
 
         If Page.IsPostBack Then
             Cache.Remove("CalveTra" + Session("table"))
-            Dim rB = Cache.Remove("CalveTraBasics" + Session("table"))
+            Cache.Remove("CalveTraBasics" + Session("table"))
 
             refcache.Visible = True
             cacheerr.Visible = True

@@ -11,7 +11,7 @@ Public Class resource : Inherits Page
     Public rs As ResourceSet
     Public Sub New()
         rm = ResourceManager.CreateFileBasedResourceManager("language", Server.MapPath("lang"), Nothing)
-        rs = rm.GetResourceSet(New CultureInfo(ConfigurationSettings.AppSettings("Lang").ToString), True, True)
+        rs = rm.GetResourceSet(New CultureInfo(ConfigurationSettings.AppSettings("Lang")), True, True)
         appLicense = LicenseManager.Validate(GetType(resource), Me)
     End Sub
     Public Sub Dispose()
