@@ -42,16 +42,16 @@ public Class child_insert_power
         If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
-        Dim sd As Object
+        Dim dbAdmin As Object
         If Cache("utm_db_conn").ToString = "OleDbConn" Then
-            sd = New AdminOleDb
+            dbAdmin = New AdminOleDb
         Else
-            sd = New AdminSql
+            dbAdmin = New AdminSql
         End If
-        PI = sd.PI
-        sd = Nothing
+        PI = dbAdmin.PI
+        dbAdmin = Nothing
         Update.Text = rs.GetString("8-update")
-        Call digg()
+        Call FindNewChildKey()
         Call read_struc()
     End Sub
 
@@ -82,8 +82,8 @@ public Class child_insert_power
     End Sub
 
 
-    Private Sub digg()
-        Dim neu As String
+    Private Sub FindNewChildKey()
+        Dim lastPart As String
         Dim objData As DataSet
         Dim MyCommand As Object
         Dim strASQL_parent As String = "select * from " & Session("table") & " where m_id=" & CInt(Session("iid"))
@@ -129,16 +129,16 @@ public Class child_insert_power
 
         Else
             Dim nochild As String = objChildData.Tables("child").Rows(0).Item("maxchild")
-            Dim tdoblid As Array, dd As Integer, i As Integer
-            tdoblid = Split(nochild, "_")
-            For i = 1 To UBound(tdoblid)
-                neu = tdoblid(i)
+            Dim keyParts As Array, newNumber As Integer, i As Integer
+            keyParts = Split(nochild, "_")
+            For i = 1 To UBound(keyParts)
+                lastPart = keyParts(i)
             Next
 
-            Dim num As Integer = Integer.Parse(neu)
-            dd = num + 1
+            Dim num As Integer = Integer.Parse(lastPart)
+            newNumber = num + 1
 
-            sql_child = strParentChild & "_" & CStr(dd)
+            sql_child = strParentChild & "_" & newNumber
 
             sql_parent = strParentChild
 
@@ -148,12 +148,12 @@ public Class child_insert_power
 
 
     Private Sub reload()
-        Dim nw As String = "<script language=javascript>"
-        nw = nw & "parent.menu.location.reload();"
-        nw = nw & "</" & "script>"
+        Dim script As String = "<script language=javascript>"
+        script = script & "parent.menu.location.reload();"
+        script = script & "</" & "script>"
 
         If Not IsClientScriptBlockRegistered("reload") Then
-            RegisterClientScriptBlock("reload", nw)
+            RegisterClientScriptBlock("reload", script)
         End If
 
     End Sub
@@ -175,13 +175,13 @@ public Class child_insert_power
 
             If CInt(Request.Form("anz")) > 0 Then
                 For c As Integer = 1 To anz
-                    Dim ost As String
-                    Dim aa As String = "<tr>"
-                    aa = aa & "<td width=""30%"" align=""right"" class=""tab1"">Node-Text " & c & ":</td>"
-                    Dim bb As String = "<td width=""70%"" class=""tab2""><input name=""n_text" & c & """ type=""text"" class=""TBInput"" id=""n_text" & c & """ value="""" size=""35"" maxlength=""255""></td>"
-                    ost = aa + bb
-                    Dim cc As String = ost & "</tr>"
-                    ArBox.Add(cc)
+                    Dim cells As String
+                    Dim labelCell As String = "<tr>"
+                    labelCell = labelCell & "<td width=""30%"" align=""right"" class=""tab1"">Node-Text " & c & ":</td>"
+                    Dim inputCell As String = "<td width=""70%"" class=""tab2""><input name=""n_text" & c & """ type=""text"" class=""TBInput"" id=""n_text" & c & """ value="""" size=""35"" maxlength=""255""></td>"
+                    cells = labelCell + inputCell
+                    Dim row As String = cells & "</tr>"
+                    ArBox.Add(row)
                 Next
                 Boxes.DataSource = ArBox
                 Boxes.DataBind()
@@ -205,8 +205,8 @@ public Class child_insert_power
             Dim MyCommand As Object
             Dim objDBAdmin As Object
             Dim sqlCheck As String
-            Dim gtitle, m_parent, m_child, str_css, m_link, m_target, m_value As String
-            Dim m_lfd, m_sort As Integer
+            Dim nodeText, m_parent, m_child, str_css, image, overImage, exImage As String
+            Dim iid, m_sort As Integer
 
             If CInt(Request.Form("anz")) > PI Then
                 ErrMess.Text = rs.GetString("8-errmess")
@@ -223,17 +223,17 @@ public Class child_insert_power
                     strAConn = GlobConn.SqlConn
                 End If
 
-                gtitle = IIf(Len(Request.Params("n_text" & intAdd & "")) > 0, Request.Params("n_text" & intAdd & ""), "Node - " & intAdd & "")
-                If InStr(gtitle, "~") < 1 Then
+                nodeText = IIf(Len(Request.Params("n_text" & intAdd & "")) > 0, Request.Params("n_text" & intAdd & ""), "Node - " & intAdd & "")
+                If InStr(nodeText, "~") < 1 Then
                 Else
-                    gtitle = Replace(gtitle, "~", "(~)")
+                    nodeText = Replace(nodeText, "~", "(~)")
                 End If
 
-                Call digg()
+                Call FindNewChildKey()
                 m_parent = sql_parent
                 m_child = sql_child
 
-                m_lfd = Session("iid")
+                iid = Session("iid")
 
 
                 sqlCheck = "select max(m_sort)as maxchild from " & Session("table") & " where m_parent='" & Replace(Session("child").ToString(), "'", "''") & "'"
@@ -259,9 +259,9 @@ public Class child_insert_power
                     m_sort = 0
                 End If
 
-                m_link = ""
-                m_target = ""
-                m_value = ""
+                image = ""
+                overImage = ""
+                exImage = ""
                 If str_css_g <> Nothing Then
 
                     str_css = Left(str_css_g, Len(str_css_g) - 4)
@@ -269,8 +269,8 @@ public Class child_insert_power
                     str_css = ""
                 End If
 
-                objDBAdmin.ChildInsert(Session("table"), strAConn, gtitle, m_parent, m_child, m_sort, Session("m_lfd"), str_css, m_link, m_target, m_value, strMember)
-                objDBAdmin.URLUpdate(Session("table"), strAConn, m_lfd)
+                objDBAdmin.ChildInsert(Session("table"), strAConn, nodeText, m_parent, m_child, m_sort, Session("m_lfd"), str_css, image, overImage, exImage, strMember)
+                objDBAdmin.URLUpdate(Session("table"), strAConn, iid)
                 objDBAdmin = Nothing
             Next
 
