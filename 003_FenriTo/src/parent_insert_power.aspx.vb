@@ -36,18 +36,18 @@ Private objLicense As System.ComponentModel.License = Nothing
         If Not LoginMark.IsValid(Request.Cookies("utmlogin_ok")) Then
             Response.Redirect("err.aspx")
         End If
-        Dim fm
+        Dim dbAdmin
         If Cache("utm_db_conn").ToString = "OleDbConn" Then
-            fm = New AdminOleDb
+            dbAdmin = New AdminOleDb
         Else
-            fm = New AdminSql
+            dbAdmin = New AdminSql
         End If
-        PI = fm.PI
-        fm = Nothing
+        PI = dbAdmin.PI
+        dbAdmin = Nothing
 
         Update.Text = rs.GetString("9-update")
-        Call sql_inserta()
-        Call Statistik()
+        Call get_parent_child()
+        Call get_css()
     End Sub
 
     Sub Page_Error(ByVal Source As System.Object, ByVal E As System.EventArgs)
@@ -57,24 +57,24 @@ Private objLicense As System.ComponentModel.License = Nothing
         Response.Redirect("error.aspx?errmess=" & Server.UrlEncode(strMess))
     End Sub
 
-    Private Sub Statistik()
+    Private Sub get_css()
         strASQL = "SELECT * FROM basics where b_menu='" & Replace(CStr(Session("table")), "'", "''") & "'"
-        Dim fm
+        Dim dbAdmin
         If Cache("utm_db_conn").ToString = "OleDbConn" Then
-            fm = New AdminOleDb
+            dbAdmin = New AdminOleDb
             strAConn = GlobConn.OleConn
         Else
-            fm = New AdminSql
+            dbAdmin = New AdminSql
             strAConn = GlobConn.SqlConn
         End If
-        BR = fm.GetData(strAConn, strASQL)
+        BR = dbAdmin.GetData(strAConn, strASQL)
         BR.Read()
         str_css_g = BR("b_cssfile")
         BR.Close()
-        fm = Nothing
+        dbAdmin = Nothing
     End Sub
 
-    Private Sub sql_inserta()
+    Private Sub get_parent_child()
         Dim dtsparent As DataSet
         Dim dtaparent
         Dim SQLParent = "select max(m_lfd)as maxchild from " & Session("table")
@@ -100,11 +100,11 @@ Private objLicense As System.ComponentModel.License = Nothing
     End Sub
 
     Private Sub reload()
-        Dim rln As String = "<script language=javascript>"
-        rln &= "parent.menu.location.reload();"
-        rln &= "</" + "script>"
+        Dim script As String = "<script language=javascript>"
+        script &= "parent.menu.location.reload();"
+        script &= "</" + "script>"
         If Not IsClientScriptBlockRegistered("reload") Then
-            RegisterClientScriptBlock("reload", rln)
+            RegisterClientScriptBlock("reload", script)
         End If
     End Sub
 
@@ -112,7 +112,7 @@ Private objLicense As System.ComponentModel.License = Nothing
         Dim i As Integer
         Dim strBox As String
         Dim col_as As New ArrayList
-        Dim nl As Integer = Request.Form("anz")
+        Dim count As Integer = Request.Form("anz")
         Select Case CInt(Request.Form("anz"))
             Case Is > PI
                 ErrMess.Visible = True
@@ -126,7 +126,7 @@ Private objLicense As System.ComponentModel.License = Nothing
         End Select
         ErrMess.Visible = False
         If CInt(Request.Form("anz")) > 0 Then
-            For i = 1 To nl
+            For i = 1 To count
                 strBox = "<tr>"
                 strBox &= "<td width=""30%"" align=""right"" class=""tab1"">" & "Node-Text " & i & ":</td>"
                 strBox &= "<td width=""70%"" class=""tab2""><input name=""n_text" & i & """ type=""text"" class=""TBInput"" id=""n_text" & i & """ value="""" size=""35"" maxlength=""255""></td>"
@@ -148,14 +148,14 @@ Private objLicense As System.ComponentModel.License = Nothing
         If Me.Page.IsPostBack Then
             Dim reqCol As Collections.Specialized.NameValueCollection
             reqCol = Request.Form
-            Dim ErrMess As String
+            Dim exImage As String
             Dim Node_Text As String
-            Dim strParent As String
-            Dim strTarget As String
+            Dim image As String
+            Dim overImage As String
             Dim str_css As String
             Dim nParent As Integer
-            Dim ConnOutDB
-            Dim sp, i As Integer
+            Dim dbAdmin
+            Dim lfd, i As Integer
             Dim dtsparentc As DataSet
             Dim dtaparentc
             Dim strSQLSort
@@ -188,10 +188,10 @@ Private objLicense As System.ComponentModel.License = Nothing
                     sql_sort = 0
                 End If
                 If Cache("utm_db_conn").ToString = "OleDbConn" Then
-                    ConnOutDB = New AdminOleDb
+                    dbAdmin = New AdminOleDb
                     strAConn = GlobConn.OleConn
                 Else
-                    ConnOutDB = New AdminSql
+                    dbAdmin = New AdminSql
                     strAConn = GlobConn.SqlConn
                 End If
                 Node_Text = IIf(Len(Request.Params("n_text" & i & "")) > 0, Request.Params("n_text" & i & ""), "Node - " & i & "")
@@ -199,22 +199,22 @@ Private objLicense As System.ComponentModel.License = Nothing
                     Node_Text = Replace(Node_Text, "~", "(~)")
                 End If
                 nParent = 0
-                strParent = ""
-                strTarget = ""
-                ErrMess = ""
-                Call sql_inserta()
+                image = ""
+                overImage = ""
+                exImage = ""
+                Call get_parent_child()
                 If sql_child = 0 Then
-                    sp = 1
+                    lfd = 1
                 Else
-                    sp = Integer.Parse(sql_child) + 1
+                    lfd = sql_child + 1
                 End If
                 If str_css_g <> Nothing Then
                     str_css = Left(str_css_g, Len(str_css_g) - 4)
                 Else
                     str_css = ""
                 End If
-                ConnOutDB.NodeInsert(Session("table"), strAConn, Node_Text, nParent, sp, sql_sort, str_css, strParent, strTarget, ErrMess)
-                ConnOutDB = Nothing
+                dbAdmin.NodeInsert(Session("table"), strAConn, Node_Text, nParent, lfd, sql_sort, str_css, image, overImage, exImage)
+                dbAdmin = Nothing
             Next
             Call reload()
         End If
