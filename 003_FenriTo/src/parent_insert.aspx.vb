@@ -92,18 +92,18 @@ Imports system.Data
 
     End Sub
     Private Sub dorefresh()
-        Dim s_secAsc As String
-        s_secAsc = "<script language=javascript>"
-        s_secAsc &= "parent.menu.location.reload();"
-        s_secAsc &= "</"
-        s_secAsc &= "script>"
+        Dim script As String
+        script = "<script language=javascript>"
+        script &= "parent.menu.location.reload();"
+        script &= "</"
+        script &= "script>"
         If Not (IsClientScriptBlockRegistered("reload")) Then
-            RegisterClientScriptBlock("reload", s_secAsc)
+            RegisterClientScriptBlock("reload", script)
         End If
     End Sub
     Sub Node_Insert(ByVal Sender As Object, ByVal E As EventArgs)
         If Page.IsPostBack Then
-            Dim sql_str As String
+            Dim nodeText As String
             Dim sqlstr_parent As Object
             Dim odap As Object
             Dim ds As DataSet
@@ -145,9 +145,9 @@ Imports system.Data
                 checktext = True
                 If n_text <> "" Then
                     If InStr(n_text, "~") >= 1 Then
-                        sql_str = Replace(n_text, "~", "(~)")
+                        nodeText = Replace(n_text, "~", "(~)")
                     Else
-                        sql_str = n_text
+                        nodeText = n_text
                     End If
                 Else
                     Message.Text = rs.GetString("7-message")
@@ -159,9 +159,9 @@ Imports system.Data
             If Request("node") = "image" Then
                 checkimage = True
                 If n_image <> "" Then
-                    sql_str = "~img-" & Request.Params("n_image")
+                    nodeText = "~img-" & Request.Params("n_image")
                 Else
-                    sql_str = "~img-"
+                    nodeText = "~img-"
                 End If
                 If (Request("m_image") = "" And Request("m_eximage") = "") Or (Request("m_image") <> "" And Request("m_eximage") = "") Or (Request("m_image") = "" And Request("m_eximage") <> "") Then
                     Message1.Text = rs.GetString("7-message1")
@@ -174,12 +174,12 @@ Imports system.Data
             Dim sql_parent As Integer = 0
             Dim sql_image As String = IIf(Request.Params("m_image") <> "", Request.Params("m_image"), "")
             Dim overimage As String = IIf(Request.Params("m_overimage") <> "", Request.Params("m_overimage"), "")
-            Dim sqlstr As String = IIf(Request.Params("m_eximage") <> "", Request.Params("m_eximage"), "")
-            Dim asqlc As Integer
+            Dim exImage As String = IIf(Request.Params("m_eximage") <> "", Request.Params("m_eximage"), "")
+            Dim lfd As Integer
             If sql_child = 0 Then
-                asqlc = 1
+                lfd = 1
             Else
-                asqlc = System.Int32.Parse(sql_child) + 1
+                lfd = sql_child + 1
             End If
             Dim sql_css As String
             If checkimage Then
@@ -191,7 +191,7 @@ Imports system.Data
                     sql_css = ""
                 End If
             End If
-            dbAdmin.NodeInsert(Session("table"), strAConn, sql_str, sql_parent, asqlc, sql_sort, sql_css, sql_image, overimage, sqlstr)
+            dbAdmin.NodeInsert(Session("table"), strAConn, nodeText, sql_parent, lfd, sql_sort, sql_css, sql_image, overimage, exImage)
             dbAdmin = Nothing
             dorefresh()
         End If
