@@ -65,35 +65,35 @@ Imports System.Web.UI.WebControls
     Private Sub ConnData()
         Dim sqlmaxchild As String = "select * from " & Session("table") & " where m_id=" & Session("iid")
         Dim childs As String
-        Dim objAdmin, objAdminChild
+        Dim adapter, childAdapter
         If Not Cache("utm_db_conn").ToString = "OleDbConn" Then
             strAConn = GlobConn.SqlConn
             Dim objConn As New SqlClient.SqlConnection(strAConn)
-            objAdmin = New SqlClient.SqlDataAdapter(sqlmaxchild, objConn)
+            adapter = New SqlClient.SqlDataAdapter(sqlmaxchild, objConn)
             objConn.Close()
         Else
             strAConn = GlobConn.OleConn
             Dim objConn As New OleDb.OleDbConnection(strAConn)
-            objAdmin = New OleDb.OleDbDataAdapter(sqlmaxchild, objConn)
+            adapter = New OleDb.OleDbDataAdapter(sqlmaxchild, objConn)
             objConn.Close()
         End If
         Dim dsmaxchild As New DataSet
-        objAdmin.Fill(dsmaxchild, "parent")
+        adapter.Fill(dsmaxchild, "parent")
         strChildName = dsmaxchild.Tables("parent").Rows(0).Item("m_text")
         Dim sqlmaxchildname As String = "select (m_child)as maxchild from " & Session("table") & " where m_parent='" & dsmaxchild.Tables("parent").Rows(0).Item("m_child") & "' GROUP BY m_child  ORDER BY Len(m_child) DESC, m_child DESC"
         If Not Cache("utm_db_conn").ToString = "OleDbConn" Then
             strAConn = GlobConn.SqlConn
             Dim objChildConn As New SqlClient.SqlConnection(strAConn)
-            objAdminChild = New SqlClient.SqlDataAdapter(sqlmaxchildname, objChildConn)
+            childAdapter = New SqlClient.SqlDataAdapter(sqlmaxchildname, objChildConn)
             objChildConn.Close()
         Else
             strAConn = GlobConn.OleConn
             Dim objChildConn As New OleDb.OleDbConnection(strAConn)
-            objAdminChild = New OleDb.OleDbDataAdapter(sqlmaxchildname, objChildConn)
+            childAdapter = New OleDb.OleDbDataAdapter(sqlmaxchildname, objChildConn)
             objChildConn.Close()
         End If
         Dim dsmaxchildname As New DataSet
-        objAdminChild.Fill(dsmaxchildname, "child")
+        childAdapter.Fill(dsmaxchildname, "child")
         childs = dsmaxchild.Tables("parent").Rows(0).Item("m_child").ToString
         strMember = dsmaxchild.Tables("parent").Rows(0).Item("m_member").ToString
         If dsmaxchildname.Tables("child").Rows.Count > 0 Then
@@ -128,7 +128,7 @@ Imports System.Web.UI.WebControls
     Public Sub Node_Insert(ByVal Sender As System.Object, ByVal E As System.EventArgs)
         If Page.IsPostBack Then
             Dim DBType As String = Cache("utm_db_conn").ToString
-            Dim objAdmin, objAdminInsert
+            Dim objAdmin, sortAdapter
             Dim ds As DataSet
             Dim sql
             Dim iid, maxchild As Integer
@@ -177,16 +177,16 @@ Imports System.Web.UI.WebControls
             If Cache("utm_db_conn").ToString = "OleDbConn" Then
                 strAConn = GlobConn.OleConn
                 Dim objConn As New OleDb.OleDbConnection(strAConn)
-                objAdminInsert = New OleDb.OleDbDataAdapter(sql, objConn)
+                sortAdapter = New OleDb.OleDbDataAdapter(sql, objConn)
                 objConn.Close()
             Else
                 strAConn = GlobConn.SqlConn
                 Dim objConn As New SqlClient.SqlConnection(strAConn)
-                objAdminInsert = New SqlClient.SqlDataAdapter(sql, objConn)
+                sortAdapter = New SqlClient.SqlDataAdapter(sql, objConn)
                 objConn.Close()
             End If
             ds = New DataSet
-            objAdminInsert.Fill(ds, "parent")
+            sortAdapter.Fill(ds, "parent")
             If IsDBNull(ds.Tables("parent").Rows(0).Item("maxchild")) Then
                 maxchild = 0
             ElseIf ds.Tables("parent").Rows(0).Item("maxchild") > 0 Then
