@@ -74,8 +74,7 @@ Public Class remove_cache
 '========================================================
 '= Do this block of code if the admin selects 'write scripts'
 '========================================================
-        Dim guid As String = Request("action")
-        Select Case guid
+        Select Case action
 
             Case "writescripts"
                 cacheheader.Text = rs.GetString("21-flyer1")
