@@ -29,7 +29,7 @@ Inherits System.Web.UI.Page
             serv.GetJavaScript(Request.QueryString("s_script"))
         End If
         If Request.QueryString("m_script") <> "" And Request.QueryString("men_name") <> "" Then
-            serv.BuildeMenu(Request.QueryString("men_name"), Request.QueryString("m_script"))
+            serv.BuildMenu(Request.QueryString("men_name"), Request.QueryString("m_script"))
         End If
         If Request.QueryString("s_css") <> "" Then
             If Request.QueryString("s_css") = "designer.css" Then
@@ -176,7 +176,7 @@ Inherits System.Web.UI.Page
     End Sub
 
     'METODO QUE DEVUELVE EL SCRIPT DE UN MENU DEL ARCHIVO DE RECURSOS DEL DESIGNER
-    Private Sub BuildeMenu(ByVal manifestResourceName As String, ByVal men_name As String)
+    Private Sub BuildMenu(ByVal menuName As String, ByVal scriptName As String)
         Dim resourceNames As String() = CType(HttpContext.Current.Application("UTMRServerMJava"), String())
         If resourceNames Is Nothing Then
             ' get the names of all resources 
@@ -189,11 +189,11 @@ Inherits System.Web.UI.Page
         End If
         If resourceNames.Length > 0 Then
             ' search the resource that fits  
-            Dim index As Integer = Array.BinarySearch(resourceNames, men_name, Collections.CaseInsensitiveComparer.Default)
+            Dim index As Integer = Array.BinarySearch(resourceNames, scriptName, Collections.CaseInsensitiveComparer.Default)
             If index > -1 Then
-                getItemMenu(manifestResourceName, resourceNames(index), True)
+                getItemMenu(menuName, resourceNames(index), True)
             Else
-                Throw New ArgumentException(String.Format("The '{0}' assembly does not contain a resource called '{1}'", "UTMResServer", men_name), men_name)
+                Throw New ArgumentException(String.Format("The '{0}' assembly does not contain a resource called '{1}'", "UTMResServer", scriptName), scriptName)
             End If
         Else
             Throw New ArgumentException(String.Format("The assembly '{0}' contains no resources", "UTMResServer"), "UTMResServer")
@@ -201,13 +201,13 @@ Inherits System.Web.UI.Page
     End Sub
 
 
-    Private Sub getItemMenu(ByVal manifestResourceName As String, ByVal resourceName As String, ByVal addCachingHeaders As Boolean)
+    Private Sub getItemMenu(ByVal menuName As String, ByVal resourceName As String, ByVal addCachingHeaders As Boolean)
         Dim thisAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
         'tomamos el archivo de sus recursos
         Dim Acceso As New System.IO.StreamReader(thisAssembly.GetManifestResourceStream(resourceName))
         Dim Java As String = Acceso.ReadToEnd
         Acceso.Close()
-        Java = Replace(Java, "#MENU#", HttpUtility.JavaScriptStringEncode(manifestResourceName))
+        Java = Replace(Java, "#MENU#", HttpUtility.JavaScriptStringEncode(menuName))
         With HttpContext.Current.Response
             If addCachingHeaders Then
                 .Cache.SetExpires(Date.Now.AddHours(2))
