@@ -56,20 +56,18 @@ Public Class header
                 Cache("utm_db_conn") = "OleDbConn"
             End If
         End If
-        Dim strConn As New connections
+        Dim conns As New connections
 
         If Cache("utm_db_conn").ToString = "OleDbConn" Then
             m_modus.Text = "MS- Access"
-            Dim mystr As Boolean = strConn.sgo
-            If mystr = True Then
+            If conns.sgo = True Then
                 status.Text = rs.GetString("2-status_loc") & " " & SystemInformation.ComputerName.ToString
             Else
                 status.Text = rs.GetString("2-status_rem")
             End If
         Else
             m_modus.Text = "SQL Server"
-            Dim mystr As Boolean = strConn.sgo
-            If mystr = True Then
+            If conns.sgo = True Then
                 status.Text = rs.GetString("2-status_loc") & " " & SystemInformation.ComputerName.ToString
             Else
                 status.Text = rs.GetString("2-status_rem")
