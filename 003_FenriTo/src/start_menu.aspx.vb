@@ -50,9 +50,7 @@ Public Class start_menu
                upass = ConfigurationSettings.AppSettings("Password") Then
                 Response.Cookies("utmlogin_ok").Value = LoginMark.Make("utmlogin_ok")
                 Response.Cookies("utmcookie").Value = LoginMark.Make("utmcookie")
-                Dim exp As DateTime = Now()
-                Dim exp_tage As System.Collections.Specialized.NameValueCollection = System.Configuration.ConfigurationSettings.AppSettings
-                Response.Cookies("utmcookie").Expires = exp.AddDays(CInt(exp_tage("CookieExp")))
+                Response.Cookies("utmcookie").Expires = Now().AddDays(CInt(ConfigurationSettings.AppSettings("CookieExp")))
                 RegisterMenuScript("login_ok.aspx", "loginok", True)
             Else
                 Msg.Text = rs.GetString("20-msg")
