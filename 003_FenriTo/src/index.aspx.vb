@@ -51,15 +51,15 @@ Public Class index
                 Case Else
                     ref = "&" & Request.QueryString.ToString
             End Select
-            Dim laenge As String
+            Dim formData As String
             Select Case Request.Form.ToString
                 Case ""
-                    laenge = ""
+                    formData = ""
                 Case Else
-                    laenge = "&" & Request.Form.ToString
+                    formData = "&" & Request.Form.ToString
             End Select
 
-            Dim str_veri As String = ref & laenge
+            Dim str_veri As String = ref & formData
             Response.Write("<noscript><meta http-equiv=" & Chr(34) & "refresh" & Chr(34) & " content=" & Chr(34) & "0;URL=" & Request.ServerVariables("URL") & "?utm_noscript=true" & str_veri & Chr(34) & "></noscript>")
         End If
 
