@@ -43,9 +43,9 @@ Public Class slidemenu
     End Sub
 
     sub Page_Load(sender as Object, e as EventArgs)
-        Dim sess As Object = (Session("table") Is Nothing)    
+        Dim noTable As Object = (Session("table") Is Nothing)    
    
-        If sess Or ((Session ("table") = "basics")) Then
+        If noTable Or ((Session ("table") = "basics")) Then
             edit_menu.Enabled = False
             copy_menu.Enabled = False
             edit_basics.Enabled = False
