@@ -298,9 +298,9 @@ Imports Xheo.Licensing
 
     Private Sub del()
 
-        Dim fx As String = Request.QueryString("FileDelete")
+        Dim fileName As String = Request.QueryString("FileDelete")
         Try
-            Dim strTarget As String = Server.MapPath(Session("idir") + Session("sdir") + fx)
+            Dim strTarget As String = Server.MapPath(Session("idir") + Session("sdir") + fileName)
             If IsInImageFolder(strTarget) Then
                 System.IO.File.Delete(strTarget)
             End If
