@@ -109,21 +109,21 @@ Public Class basics_select
         ra = Nothing
 
         '-------------------------------------------------------------------
-        load_funcs("load_basics", True)
+        Load_Frames("load_basics", True)
         '-------------------------------------------------------------------
     End Sub
-    Private Sub load_funcs(ByVal strDo As String, ByVal intpage As Boolean)
-        Dim strTest As String = "<script language=javascript>"
-        If intpage Then
-            strTest = strTest & "content('" & "basics.aspx" & "');" & _
+    Private Sub Load_Frames(ByVal ScriptKey As String, ByVal WithFrames As Boolean)
+        Dim strScript As String = "<script language=javascript>"
+        If WithFrames Then
+            strScript = strScript & "content('" & "basics.aspx" & "');" & _
             "header('" & "header.aspx" & "');" & _
             ""
         End If
 
-        strTest = strTest & "</" & "script>"
+        strScript = strScript & "</" & "script>"
 
-        If Not IsClientScriptBlockRegistered(strDo) Then
-            RegisterClientScriptBlock(strDo, strTest)
+        If Not IsClientScriptBlockRegistered(ScriptKey) Then
+            RegisterClientScriptBlock(ScriptKey, strScript)
         End If
     End Sub
     Function udsel(ByVal str As String) As String
