@@ -125,11 +125,11 @@ Inherits System.Web.UI.Page
             d_shadow = False
             d_mouse = False
         Else
-            Dim a As String
-            a = UR("b_querystring").ToString
+            Dim query As String
+            query = UR("b_querystring").ToString
             Dim ext As String
             ext = Right(UR("b_querystring"), 5)
-            a = Left(a, Len(a) - 5)
+            query = Left(query, Len(query) - 5)
 
             If Right(ext, 5).StartsWith("0") Then
                 d_slide = False
@@ -157,26 +157,26 @@ Inherits System.Web.UI.Page
                 d_cells = True
             End If
 
-            If Right(a, 5) = "#link" Then
+            If Right(query, 5) = "#link" Then
                 str_b_link = "#link"
-                str_b_querystring = Left(a, Len(a) - 5)
+                str_b_querystring = Left(query, Len(query) - 5)
             Else
-                str_b_querystring = a
+                str_b_querystring = query
             End If
         End If
     End Sub
-    Private Sub createHTML(ByVal filepath As String, ByVal reverse As Boolean)
-        Dim letop As String
-        letop = "<script language=javascript>"
-        If reverse = True Then
-            letop = letop & "header('header.aspx');"
-            letop = letop & "menu('menu.aspx?" & Replace(Session(Session("table") & "_cs"), Session("table") & "_cs", "c_s") & "');"
+    Private Sub Reload_Frames(ByVal ScriptKey As String, ByVal WithHeader As Boolean)
+        Dim strScript As String
+        strScript = "<script language=javascript>"
+        If WithHeader = True Then
+            strScript = strScript & "header('header.aspx');"
+            strScript = strScript & "menu('menu.aspx?" & Replace(Session(Session("table") & "_cs"), Session("table") & "_cs", "c_s") & "');"
         Else
-            letop = letop & "menu('menu.aspx?" & Replace(Session(Session("table") & "_cs"), Session("table") & "_cs", "c_s") & "');"
+            strScript = strScript & "menu('menu.aspx?" & Replace(Session(Session("table") & "_cs"), Session("table") & "_cs", "c_s") & "');"
         End If
-        letop = letop & "</script>"
-        If Not IsClientScriptBlockRegistered(filepath) Then
-            RegisterClientScriptBlock(filepath, letop)
+        strScript = strScript & "</script>"
+        If Not IsClientScriptBlockRegistered(ScriptKey) Then
+            RegisterClientScriptBlock(ScriptKey, strScript)
         End If
     End Sub
     Sub Basics_Update(ByVal Sender As Object, ByVal E As EventArgs)
@@ -283,7 +283,7 @@ Inherits System.Web.UI.Page
                 cssup = Nothing
             End If
             BasicsTable()
-            Call createHTML("menu_update_total", True)
+            Call Reload_Frames("menu_update_total", True)
         End If
     End Sub
     Private Sub processRequest(ByVal e As String, ByVal tbl As String, ByVal r_tbnm As String)
