@@ -230,8 +230,8 @@ Public Class csslist_designer
     End Sub
 
     Sub Add_Style(ByVal sender As Object, ByVal e As EventArgs)
-        Dim line, sr As String
-        Dim s As StreamReader
+        Dim line, template As String
+        Dim templateReader As StreamReader
 
         If Request.Params("add_name") = "style" And Request.Params("add_style") = "" Then
             lblErrAdd.Text = rs.GetString("12-lblerradd")
@@ -246,9 +246,9 @@ Public Class csslist_designer
                 sr1.Close()
                 Dim repStyle As String = Server.MapPath(Session("strdir") + "templates/style_temp.css")
                 Dim s_temp As StreamReader = New StreamReader(repStyle)
-                sr = s_temp.ReadToEnd()
+                template = s_temp.ReadToEnd()
                 s_temp.Close()
-                line = line & vbCrLf & vbCrLf & sr
+                line = line & vbCrLf & vbCrLf & template
 
             Case Else
                 Dim newStyle As String = Server.MapPath(Session("strdir") + StyleFileName(CStr(Session("addstyle"))))
@@ -256,10 +256,10 @@ Public Class csslist_designer
                 line = sr1.ReadToEnd()
                 sr1.Close()
                 Dim repStyle As String = Server.MapPath(Session("strdir") + "templates/td_temp.css")
-                s = New StreamReader(repStyle)
-                sr = s.ReadToEnd()
-                s.Close()
-                line = sr & vbCrLf & vbCrLf & line
+                templateReader = New StreamReader(repStyle)
+                template = templateReader.ReadToEnd()
+                templateReader.Close()
+                line = template & vbCrLf & vbCrLf & line
         End Select
 
         Dim fl_cssname As String = Left(Session("addstyle"), Len(Session("addstyle")) - 4)
