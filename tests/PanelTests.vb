@@ -95,7 +95,7 @@ Public Class PanelTests
     Public Sub InstallerButtonsStartTheirProgram(ByVal leaf As String, ByVal button As String, ByVal program As String)
         Dim start As String = IO.Directory.GetCurrentDirectory()
         ' Shell finds the installer in the panel's folder, where the panel is started.
-        IO.Directory.SetCurrentDirectory(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../001_wwwbrinevancom/src/bin/Debug/net48"))
+        IO.Directory.SetCurrentDirectory(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../wwwbrinevancom/src/bin/Debug/net48"))
         Try
             Tree().SelectedNode = Node(leaf)
             CType(Find(button), Button).PerformClick()
