@@ -1,4 +1,4 @@
-' The designer's site in the host that serves it here: 003_FenriTo/start lays it out and starts
+' The designer's site in the host that serves it here: FenriTo/start lays it out and starts
 ' fastcgi-mono-server4 and nginx on loopback. Licensed: that site's bin/ also holds the test-only
 ' assembly tests/TestLicence, which installs a trial licence at application start. Started once
 ' for every test class in the collection "Designer" and stopped after them.
@@ -30,9 +30,9 @@ Public Class DesignerHost
     End Property
 
     Private Shared Sub Start(ParamArray args As String())
-        Dim p As Diagnostics.Process = Diagnostics.Process.Start("sh", IO.Path.Combine(Root, "003_FenriTo/start") & " " & String.Join(" ", args))
+        Dim p As Diagnostics.Process = Diagnostics.Process.Start("sh", IO.Path.Combine(Root, "FenriTo/start") & " " & String.Join(" ", args))
         p.WaitForExit()
-        If p.ExitCode <> 0 Then Throw New InvalidOperationException("003_FenriTo/start " & String.Join(" ", args) & " failed")
+        If p.ExitCode <> 0 Then Throw New InvalidOperationException("FenriTo/start " & String.Join(" ", args) & " failed")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -35,7 +35,7 @@ Public Class SqlStandIn
     ' A copy of menus.sql's sample menu (its table and its row in basics) under another name.
     ' Its m_id and keys: 1 '1', 2 '2', 3 '2_1', 4 '2_2', 5 '3', 6 '3_1'.
     Public Shared Sub CopySample(ByVal name As String)
-        Dim schema As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../003_FenriTo/db/menus.sql"))
+        Dim schema As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../FenriTo/db/menus.sql"))
         For Each statement As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(schema, "(CREATE TABLE samplemenu|INSERT INTO) .*?\);", Text.RegularExpressions.RegexOptions.Singleline)
             Query(statement.Value.Replace("samplemenu", name))
         Next
